@@ -1,0 +1,3 @@
+namespace BoAddonBiz_FreightForwarder.Resource
+{
+}

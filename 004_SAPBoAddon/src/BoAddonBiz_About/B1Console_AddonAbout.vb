@@ -1,0 +1,6 @@
+Namespace BoAddonBiz_About
+Public Class B1Console_AddonAbout
+
+
+End Class
+End Namespace
