@@ -17,12 +17,12 @@ namespace CrystalReportPrintService
         private static string ResolveReportPath(string baseFolder, string fileName)
         {
             string path = baseFolder + "\\" + fileName;
-            string root = Path.GetFullPath(baseFolder + "\\");
+            string root = Path.GetFullPath((baseFolder + "\\").Replace('\\', Path.DirectorySeparatorChar));
             // The trailing separator stops a sibling folder with the same prefix from passing. For
             // example, "C:\Reports" would otherwise match "C:\ReportsOld\a.rpt".
             if (!root.EndsWith(Path.DirectorySeparatorChar.ToString()))
                 root += Path.DirectorySeparatorChar;
-            string full = Path.GetFullPath(path);
+            string full = Path.GetFullPath(path.Replace('\\', Path.DirectorySeparatorChar));
             if (!full.StartsWith(root, StringComparison.OrdinalIgnoreCase))
                 throw new ArgumentException("FileName");
             // The check runs on the normalized path, but the caller gets the joined, unnormalized
@@ -45,7 +45,7 @@ namespace CrystalReportPrintService
                 // reaches the printer.
                 FilePath = ResolveReportPath(FilePath, FileName);
                 Logger.Writer(UserName + "  报表文件：" + FilePath + " ; 参数：" + Parameter);
-                CPClass.CrystalReportPrint(OperateType.PrintOnly, FilePath, plist, null);
+                CPClass.CrystalReportPrint(OperateType.Print, FilePath, plist, null);
                 Logger.Writer(UserName + "  sucessful");
                 return true;
             }
@@ -71,7 +71,7 @@ namespace CrystalReportPrintService
                 FilePath = ResolveReportPath(FilePath, FileName);
                 Logger.Writer(UserName + "  报表文件：" + FilePath + " ; 参数：" + Parameter + " ； 打印机：" + PrinterName);
                 // Same as the default-printer call except that PrinterName is passed through.
-                CPClass.CrystalReportPrint(OperateType.PrintOnly, FilePath, plist, PrinterName);
+                CPClass.CrystalReportPrint(OperateType.Print, FilePath, plist, PrinterName);
                 Logger.Writer(UserName + "  sucessful");
                 return true;
 
