@@ -230,7 +230,7 @@ namespace TaxService
 
                 foreach (XmlNode InvoiceNode in returnXml.SelectNodes("//T_FPHDR_OUT"))
                 {                
-                    string INCOME_INVOICE_NUM = InvoiceNode.SelectSingleNode("..//INCOME_INVOICE_NUM").InnerText;
+                    string INCOME_INVOICE_NUM = InvoiceNode.SelectSingleNode("INCOME_INVOICE_NUM").InnerText;
                     bool existsInvoice = InvoiceExists(ddb, INCOME_INVOICE_NUM);
 
                     if (!existsInvoice)
@@ -240,9 +240,9 @@ namespace TaxService
                         return doc.OuterXml;
                     }
 
-                    string TAX_INVOICE_NUM = InvoiceNode.SelectSingleNode("..//TAX_INVOICE_NUM").InnerText;
-                    string TOTAL_MONEY = InvoiceNode.SelectSingleNode("..//TOTAL_MONEY").InnerText;
-                    string INVOICE_STATU = InvoiceNode.SelectSingleNode("..//INVOICE_STATU").InnerText;
+                    string TAX_INVOICE_NUM = InvoiceNode.SelectSingleNode("TAX_INVOICE_NUM").InnerText;
+                    string TOTAL_MONEY = InvoiceNode.SelectSingleNode("TOTAL_MONEY").InnerText;
+                    string INVOICE_STATU = InvoiceNode.SelectSingleNode("INVOICE_STATU").InnerText;
 
                     if (INVOICE_STATU.Trim() == "0")
                     {
@@ -263,17 +263,17 @@ namespace TaxService
 
                         foreach (XmlNode itemNode in returnXml.SelectNodes("//T_FPITEM_OUT[INCOME_INVOICE_NUM='" + INCOME_INVOICE_NUM + "']"))
                         {
-                            string INCOME_INVOICE_LINE_ID = itemNode.SelectSingleNode("..//INCOME_INVOICE_LINE_ID").InnerText;
-                            string TAXES = itemNode.SelectSingleNode("..//TAXES").InnerText;
-                            string NO_TAX_AMOUNT = itemNode.SelectSingleNode("..//NO_TAX_AMOUNT").InnerText;
-                            string TOTAL_TAX_PRICE = itemNode.SelectSingleNode("..//TOTAL_TAX_PRICE").InnerText;
+                            string INCOME_INVOICE_LINE_ID = itemNode.SelectSingleNode("INCOME_INVOICE_LINE_ID").InnerText;
+                            string TAXES = itemNode.SelectSingleNode("TAXES").InnerText;
+                            string NO_TAX_AMOUNT = itemNode.SelectSingleNode("NO_TAX_AMOUNT").InnerText;
+                            string TOTAL_TAX_PRICE = itemNode.SelectSingleNode("TOTAL_TAX_PRICE").InnerText;
 
                             strSql = @"UPDATE [@PELVIVIO_INV1] SET U_TaxAmount = {2},U_Amount= {3},U_AmountTotal = {4} Where DocEntry = {0} And LineId = {1}";
                             ddb.ExceuteNonQuery(string.Format(strSql, SqlNumber(INCOME_INVOICE_NUM), SqlNumber(INCOME_INVOICE_LINE_ID), SqlNumber(TAXES), SqlNumber(NO_TAX_AMOUNT), SqlNumber(TOTAL_TAX_PRICE)));
                         }
                     }
                     //红字发票，金税开红票成功。
-                    if (INVOICE_STATU == "2")
+                    else if (INVOICE_STATU == "2")
                     {
                         strSql = @"UPDATE [@PELVIVIO_OINV] 
                                 SET U_Status = 'P',Canceled = 'N',U_InvoiceDate = GETDATE(),U_InvoiceNum = '{1}',U_InvoiceAmount = {2},U_Comments = '红字发票'                                    
@@ -308,10 +308,10 @@ namespace TaxService
 
                         foreach (XmlNode itemNode in returnXml.SelectNodes("//T_FPITEM_OUT[INCOME_INVOICE_NUM='" + INCOME_INVOICE_NUM + "']"))
                         {
-                            string INCOME_INVOICE_LINE_ID = itemNode.SelectSingleNode("..//INCOME_INVOICE_LINE_ID").InnerText;
-                            string TAXES = itemNode.SelectSingleNode("..//TAXES").InnerText;
-                            string NO_TAX_AMOUNT = itemNode.SelectSingleNode("..//NO_TAX_AMOUNT").InnerText;
-                            string TOTAL_TAX_PRICE = itemNode.SelectSingleNode("..//TOTAL_TAX_PRICE").InnerText;
+                            string INCOME_INVOICE_LINE_ID = itemNode.SelectSingleNode("INCOME_INVOICE_LINE_ID").InnerText;
+                            string TAXES = itemNode.SelectSingleNode("TAXES").InnerText;
+                            string NO_TAX_AMOUNT = itemNode.SelectSingleNode("NO_TAX_AMOUNT").InnerText;
+                            string TOTAL_TAX_PRICE = itemNode.SelectSingleNode("TOTAL_TAX_PRICE").InnerText;
 
                             strSql = @"UPDATE [@PELVIVIO_INV1] SET U_TaxAmount = {2},U_Amount= {3},U_AmountTotal = {4} Where DocEntry = {0} And LineId = {1}";
                             ddb.ExceuteNonQuery(string.Format(strSql, SqlNumber(INCOME_INVOICE_NUM), SqlNumber(INCOME_INVOICE_LINE_ID), SqlNumber(TAXES), SqlNumber(NO_TAX_AMOUNT), SqlNumber(TOTAL_TAX_PRICE)));

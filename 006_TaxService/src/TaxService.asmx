@@ -1,0 +1,1 @@
+<%@ WebService Language="C#" CodeBehind="TaxService.asmx.cs" Class="TaxService.TaxService" %>
