@@ -1,11 +1,13 @@
 // Stand-in for the report engine's ReportDocument (the engine is a renderer that can't be had here).
 // A report file is a plain XML definition written for this stand-in:
 //   <Report Title="..." Printer="saved printer"><Parameter Name="DocEntry"/>...<Query>SQL with @DocEntry</Query></Report>
+// The query runs on the database that the logon names (the SQL Server stand-in's file).
 // Printing writes the rendered text (header, parameter values, query rows) to a file named after the
 // printer, in the folder of appSetting PrinterOutputPath (default: the current folder).
 using System;
 using System.Collections.Generic;
 using System.Configuration;
+using System.Data.Common;
 using System.IO;
 using System.Text;
 using System.Xml;
@@ -68,6 +70,28 @@ namespace CrystalDecisions.CrystalReports.Engine
                     throw new InvalidOperationException("Missing parameter value: " + p.Name);
                 text.AppendLine(p.Name + " = " + val);
             }
+            XmlNode query = definition.SelectSingleNode("/Report/Query");
+            if (query != null)
+                using (DbConnection connection = new SqlServer.SqlServerConnection("Data Source=" + ((ConnectionInfo)DataSourceConnections[0]).Database))
+                {
+                    connection.Open();
+                    DbCommand command = connection.CreateCommand();
+                    command.CommandText = query.InnerText;
+                    foreach (KeyValuePair<string, object> val in values)
+                    {
+                        DbParameter parameter = command.CreateParameter();
+                        parameter.ParameterName = "@" + val.Key;
+                        parameter.Value = val.Value;
+                        command.Parameters.Add(parameter);
+                    }
+                    using (DbDataReader rows = command.ExecuteReader())
+                        while (rows.Read())
+                        {
+                            object[] row = new object[rows.FieldCount];
+                            rows.GetValues(row);
+                            text.AppendLine(string.Join("\t", row));
+                        }
+                }
             return text.ToString();
         }
     }

@@ -9,7 +9,7 @@ public class PrintClassTests
     static string Report()
     {
         string file = Path.GetTempFileName();
-        File.WriteAllText(file, "<Report Title=\"Delivery note\"><Parameter Name=\"DocEntry\"/></Report>");
+        File.WriteAllText(file, "<Report Title=\"Delivery note\"><Parameter Name=\"DocEntry\"/><Query>SELECT 'Entry', @DocEntry</Query></Report>");
         return file;
     }
 
@@ -39,6 +39,7 @@ public class PrintClassTests
         new PrintClass().CrystalReportPrint(OperateType.Perview, Report(), new[] { DocEntry("12") });
 
         Assert.Contains("DocEntry = 12", shown);
+        Assert.Contains("Entry\t12", shown);
     }
 
     [Fact]
