@@ -56,7 +56,7 @@ Public Class SBOTableIn
                             Else
                                 ' The lookup object is released and collected before a fresh
                                 ' one is taken for the add.
-                                System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserTableMD)
+                                If System.Runtime.InteropServices.Marshal.IsComObject(oUserTableMD) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserTableMD)
                                 oUserTableMD = Nothing
                                 GC.Collect()
                                 oUserTableMD = Company.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserTables)
@@ -66,7 +66,7 @@ Public Class SBOTableIn
                                 If oUserTableMD.Add() <> 0 Then
                                     Throw New Exception(Company.GetLastErrorDescription & " --Table:" & oUserTableMD.TableName)
                                 End If
-                                System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserTableMD)
+                                If System.Runtime.InteropServices.Marshal.IsComObject(oUserTableMD) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserTableMD)
                                 oUserTableMD = Nothing
                                 GC.Collect()
                             End If
@@ -81,13 +81,13 @@ Public Class SBOTableIn
                             ' fails and the field is added. A field that already exists is
                             ' skipped and never updated.
                             If oUserFieldsMD.GetByKey(sT, GetFieldID(sT, sF.Name, Company)) Then
-                                System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+                                If System.Runtime.InteropServices.Marshal.IsComObject(oUserFieldsMD) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
                                 oUserFieldsMD = Nothing
                                 GC.Collect()
                                 Continue For
                             End If
 
-                            System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+                            If System.Runtime.InteropServices.Marshal.IsComObject(oUserFieldsMD) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
                             oUserFieldsMD = Nothing
                             GC.Collect()
                             oUserFieldsMD = Company.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)

@@ -49,7 +49,7 @@ Public Class SBOObjectIn
                 Else
                     ' The lookup instance is released and a fresh one requested, so the new
                     ' definition is filled into an object not used for GetByKey.
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(UserObjectsMD)
+                    If System.Runtime.InteropServices.Marshal.IsComObject(UserObjectsMD) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(UserObjectsMD)
                     UserObjectsMD = Nothing
                     System.GC.Collect()
                     UserObjectsMD = [Company].GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserObjectsMD)
@@ -92,7 +92,7 @@ Public Class SBOObjectIn
                     End With
                 End If
                 ' Released on every pass, so at most one UserObjectsMD is held at a time.
-                System.Runtime.InteropServices.Marshal.ReleaseComObject(UserObjectsMD)
+                If System.Runtime.InteropServices.Marshal.IsComObject(UserObjectsMD) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(UserObjectsMD)
                 UserObjectsMD = Nothing
                 System.GC.Collect()
             Next

@@ -258,7 +258,7 @@ namespace SAPbouiCOM
 	[TypeIdentifier]
 	[DefaultMember("Items")]
 	[ComImport]
-	public interface IForm
+	public partial interface IForm
 	{
 		[DispId(0)]
 		Items Items
@@ -399,7 +399,7 @@ namespace SAPbouiCOM
 	[TypeIdentifier]
 	[DefaultMember("Specific")]
 	[ComImport]
-	public interface IItem
+	public partial interface IItem
 	{
 		/// <summary>
 		/// Returned as IDispatch; the caller casts it to the concrete control interface matching

@@ -1,0 +1,149 @@
+// Stand-in for the ERP client's UI API: the event arguments the client hands to the add-on. They are
+// interfaces because the add-on framework (004) wraps them in its own classes that implement them.
+using System.Collections;
+
+namespace SAPbouiCOM
+{
+    public interface ItemEvent
+    {
+        bool ActionSuccess { get; }
+        bool Action_Success { get; }
+        bool BeforeAction { get; }
+        bool Before_Action { get; }
+        int CharPressed { get; }
+        string ColUID { get; }
+        BoEventTypes EventType { get; }
+        int FormMode { get; }
+        int FormType { get; }
+        int FormTypeCount { get; }
+        string FormTypeEx { get; }
+        string FormUID { get; }
+        bool InnerEvent { get; }
+        bool ItemChanged { get; }
+        string ItemUID { get; }
+        BoModifiersEnum Modifiers { get; }
+        int PopUpIndicator { get; }
+        int Row { get; }
+    }
+
+    public interface IChooseFromListEvent
+    {
+        bool ActionSuccess { get; }
+        bool Action_Success { get; }
+        bool BeforeAction { get; }
+        bool Before_Action { get; }
+        int CharPressed { get; }
+        string ChooseFromListUID { get; }
+        string ColUID { get; }
+        BoEventTypes EventType { get; }
+        int FormMode { get; }
+        int FormType { get; }
+        int FormTypeCount { get; }
+        string FormTypeEx { get; }
+        string FormUID { get; }
+        bool InnerEvent { get; }
+        bool ItemChanged { get; }
+        string ItemUID { get; }
+        BoModifiersEnum Modifiers { get; }
+        int PopUpIndicator { get; }
+        int Row { get; }
+        DataTable SelectedObjects { get; }
+    }
+
+    public interface MenuEvent
+    {
+        bool BeforeAction { get; }
+        bool InnerEvent { get; }
+        string MenuUID { get; }
+    }
+
+    public interface BusinessObjectInfo
+    {
+        bool ActionSuccess { get; }
+        bool BeforeAction { get; }
+        BoEventTypes EventType { get; }
+        string FormTypeEx { get; }
+        string FormUID { get; }
+        string ObjectKey { get; }
+        string Type { get; }
+    }
+
+    public interface ContextMenuInfo
+    {
+        bool ActionSuccess { get; }
+        bool BeforeAction { get; }
+        string ColUID { get; }
+        BoEventTypes EventType { get; }
+        string FormUID { get; }
+        string ItemUID { get; }
+        void RemoveFromContent(object menuId);
+        int Row { get; }
+    }
+
+    public interface PrintEventInfo
+    {
+        bool ActionSuccess { get; }
+        bool BeforeAction { get; }
+        string ColUID { get; }
+        bool DraftDoc { get; }
+        BoEventTypes EventType { get; }
+        string FormUID { get; }
+        string ItemUID { get; }
+        void MarkAsPrinted();
+        int NumberOfCopies { get; }
+        bool Printed { get; }
+        BoPrintEventTypes PrintEventType { get; }
+        string ReportCode { get; }
+        string ReportTemplate { get; }
+        int Row { get; }
+        bool WithPrinterPreferences { get; }
+    }
+
+    public interface ReportDataInfo
+    {
+        bool ActionSuccess { get; }
+        bool BeforeAction { get; }
+        string ColUID { get; }
+        BoEventTypes EventType { get; }
+        string FormUID { get; }
+        int GetPageCount();
+        string GetReportData(int lPageNum = 0, int lNumOfPages = 1, bool bWithProperties = false);
+        int GetReportSize();
+        string ItemUID { get; }
+        void RegisterForReport(bool bWithProperties);
+        string ReportCode { get; }
+        string ReportTemplate { get; }
+        int Row { get; }
+    }
+
+    public interface ProgressBarEvent
+    {
+        bool ActionSuccess { get; }
+        bool BeforeAction { get; }
+        BoProgressBarEventTypes EventType { get; }
+    }
+
+    /// <summary>Event filters: declared for the framework, which builds them; the client keeps them.</summary>
+    public class EventFilters
+    {
+        private readonly ArrayList filters = new ArrayList();
+
+        public EventFilter Add(BoEventTypes EventType)
+        {
+            var f = new EventFilter(EventType);
+            filters.Add(f);
+            return f;
+        }
+    }
+
+    public class EventFilter
+    {
+        private readonly ArrayList formTypes = new ArrayList();
+
+        internal EventFilter(BoEventTypes eventType) { EventType = eventType; }
+
+        internal BoEventTypes EventType { get; private set; }
+
+        public void AddEx(string FormType) { formTypes.Add(FormType); }
+    }
+}
