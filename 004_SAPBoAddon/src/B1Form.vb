@@ -6,13 +6,13 @@ Public MustInherit Class B1Form
     Implements IB1Tree
 
     Public Event frm_AddonEvent(ByVal pVal As B1AddonBase.AddonEvent, ByRef BubbleEvent As Boolean)
-    Private Event frm_FormDataEvent(ByVal BusinessObjectInfo As B1AddonBase.B1BusinessObjectInfo, ByRef BubbleEvent As Boolean) Implements IB1FormEvents.B1FormDataEvent
-    Private Event frm_ItemEvent(ByVal pVal As B1AddonBase.B1ItemEvent, ByRef BubbleEvent As Boolean) Implements IB1FormEvents.B1ItemEvent
-    Private Event frm_MenuEvent(ByVal pVal As B1AddonBase.B1MenuEvent, ByRef BubbleEvent As Boolean) Implements IB1FormEvents.B1MenuEvent
-    Private Event frm_PrintEvent(ByVal pVal As B1AddonBase.B1PrintEventMsg, ByRef BubbleEvent As Boolean) Implements IB1FormEvents.B1PrintEvent
-    Private Event frm_ReportDataEvent(ByVal pVal As B1AddonBase.B1ReportDataInfo, ByRef BubbleEvent As Boolean) Implements IB1FormEvents.B1ReportDataEvent
-    Private Event frm_RightClickEvent(ByVal eventInfo As B1AddonBase.B1ContextMenuInfo, ByRef BubbleEvent As Boolean) Implements IB1FormEvents.B1RightClickEvent
-    Private Event frm_ChooseFormListEvent(ByVal pVal As B1AddonBase.B1ChooseFormList, ByRef BubbleEvent As Boolean) Implements IB1FormEvents.B1ChooseFormListEvent
+    Public Event frm_FormDataEvent(ByVal BusinessObjectInfo As B1AddonBase.B1BusinessObjectInfo, ByRef BubbleEvent As Boolean) Implements IB1FormEvents.B1FormDataEvent
+    Public Event frm_ItemEvent(ByVal pVal As B1AddonBase.B1ItemEvent, ByRef BubbleEvent As Boolean) Implements IB1FormEvents.B1ItemEvent
+    Public Event frm_MenuEvent(ByVal pVal As B1AddonBase.B1MenuEvent, ByRef BubbleEvent As Boolean) Implements IB1FormEvents.B1MenuEvent
+    Public Event frm_PrintEvent(ByVal pVal As B1AddonBase.B1PrintEventInfo, ByRef BubbleEvent As Boolean) Implements IB1FormEvents.B1PrintEvent
+    Public Event frm_ReportDataEvent(ByVal pVal As B1AddonBase.B1ReportDataInfo, ByRef BubbleEvent As Boolean) Implements IB1FormEvents.B1ReportDataEvent
+    Public Event frm_RightClickEvent(ByVal eventInfo As B1AddonBase.B1ContextMenuInfo, ByRef BubbleEvent As Boolean) Implements IB1FormEvents.B1RightClickEvent
+    Public Event frm_ChooseFormListEvent(ByVal pVal As B1AddonBase.B1ChooseFormList, ByRef BubbleEvent As Boolean) Implements IB1FormEvents.B1ChooseFormListEvent
     Public Event me_ChooseFormListEvent(ByVal pVal As B1AddonBase.B1ChooseFormList, ByRef BubbleEvent As Boolean)
 
 
@@ -180,7 +180,7 @@ Public MustInherit Class B1Form
         End Get
     End Property
 
-    Public ReadOnly Property CurrentFormEx() As B1Objects.IForm
+    Public ReadOnly Property CurrentFormEx() As SAPbouiCOM.IForm
         Get
             ' A new wrapper is built on every read, so two reads do not return the same
             ' object.

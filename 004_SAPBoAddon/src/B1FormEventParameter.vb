@@ -28,7 +28,7 @@ End Class
 ''' All properties start as Nothing, and nothing in this class checks them.
 ''' </summary>
 Public Class B1FormInitializePar
-    Inherits B1AddonBase.AddonEventParameter
+    Implements B1AddonBase.AddonEventParameter
 
     Public Sub New()
 

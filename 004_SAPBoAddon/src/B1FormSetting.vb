@@ -118,7 +118,7 @@ Public Class B1FormSetting
         Get
             ' The getter prepends B1Addon.FolderForm, so set only the file name; the value
             ' read back is the full path.
-            Return B1Addon.FolderForm & _FormFileName
+            Return B1Addon.b.FolderForm & _FormFileName
         End Get
         Set(value As String)
             _FormFileName = value
@@ -215,11 +215,11 @@ Public Class B1FormSetting
     Private Function LoadLanguagePackage() As SAPBoAddonUI.B1FormLanguagePackage
 
         '组合出指定语系的包文件夹名称
-        Dim languageFileName As String = B1Addon.SBOApp.Language.ToString
+        Dim languageFileName As String = B1Addon.b.SBOApp.Language.ToString
         ' LanguagePackageForm is joined directly to the language name, so it must end with a
         ' separator. For example, "Lang\" and FormType "F1" give "Lang\<language>\F1.xml". A
         ' missing folder or file only leaves the form untranslated.
-        Dim pacakgeDirectory As String = String.Format("{0}{1}\", B1Addon.LanguagePackageForm, languageFileName) '存放语系包的文件夹
+        Dim pacakgeDirectory As String = String.Format("{0}{1}\", B1Addon.b.LanguagePackageForm, languageFileName) '存放语系包的文件夹
         If IO.Directory.Exists(pacakgeDirectory) Then
             Dim packageFileName As String = String.Format("{0}{1}.xml", pacakgeDirectory, FormType)
             If IO.File.Exists(packageFileName) Then

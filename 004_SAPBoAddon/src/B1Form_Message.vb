@@ -86,7 +86,7 @@ Public Class B1Form_Message
         Dim Enabled As Boolean
         Dim oForm As SAPbouiCOM.Form
         Try
-            oForm = SBOApp.Form_LoadToSBOApplciation(formName, True)
+            oForm = B1Assistant.Form.LoadToSBOApplciation(B1Addon.b.FolderForm & formName, B1Addon.b.FolderIcon, True, -1)
             Enabled = oForm.Items.Item(keyItemUID).Enabled
             ' Find mode is set before the key is written so the value acts as the search
             ' criterion. The key item ends disabled even when it started enabled.
@@ -94,7 +94,7 @@ Public Class B1Form_Message
             If Not Enabled Then
                 oForm.Items.Item(keyItemUID).Enabled = True
             End If
-            SBOApp.Item_SetValue(oForm, keyItemUID, docKey)
+            B1Assistant.Item.SetValue(oForm, keyItemUID, docKey)
             oForm.Items.Item("1").Click()
             oForm.Items.Item(keyItemUID).Enabled = False
         Catch ex As Exception

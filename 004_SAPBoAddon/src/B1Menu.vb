@@ -97,7 +97,7 @@ Public MustInherit Class B1Menu : Implements IB1MenuEvent
             ' Events for UIDs that Menus accepts go to myMenuEvent. Every other menu event is
             ' re-raised as B1MenuEvent with the same BubbleEvent, so either handler can cancel
             ' it.
-            If Menus(pVal.MenuUID) Then
+            If Menus.Exists(pVal.MenuUID) Then
                 RaiseEvent myMenuEvent(pVal, BubbleEvent)
             Else
                 RaiseEvent B1MenuEvent(pVal, BubbleEvent)

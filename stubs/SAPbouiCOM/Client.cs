@@ -112,7 +112,7 @@ namespace SAPbouiCOM
         private SAPbobsCOM.Company diCompany;
 
         public string UserName { get { return ConfigurationManager.AppSettings["CompanyUser"] ?? "manager"; } }
-        public DateTime ServerDate { get { return DateTime.Today; } }
+        public string ServerDate { get { return DateTime.Today.ToString("yyyy.MM.dd"); } }
         public string ServerTime { get { return DateTime.Now.ToString("HH:mm"); } }
 
         /// <summary>The context with which a DI company (whose cookie this is) connects as the client's user.</summary>

@@ -12,7 +12,7 @@ Namespace B1Assistant
         ''' Returns the ActiveX item wrapper. The placeholder is hidden so the new control takes its
         ''' place on screen.
         ''' </summary>
-        Public Shared Function AddActiveX_Item(ByVal uidActiveX As String, ByVal ClassID As String, ByVal oform As Form, ByVal uidRectangle As String) As SAPbouiCOM.ActiveX
+        Public Shared Function AddActiveX_Item(ByVal uidActiveX As String, ByVal ClassID As String, ByVal oform As SAPbouiCOM.Form, ByVal uidRectangle As String) As SAPbouiCOM.ActiveX
             Try
                 Dim oitem As SAPbouiCOM.Item
                 Dim objActiveX As SAPbouiCOM.ActiveX
@@ -45,7 +45,7 @@ Namespace B1Assistant
         ''' Unlike AddActiveX_Item, this leaves the placeholder visible and returns the hosted COM
         ''' object rather than the item wrapper.
         ''' </summary>
-        Public Shared Function AddActiveX_Object(ByVal uidActiveX As String, ByVal ClassID As String, ByVal oform As Form, ByVal uidRectangle As String)
+        Public Shared Function AddActiveX_Object(ByVal uidActiveX As String, ByVal ClassID As String, ByVal oform As SAPbouiCOM.Form, ByVal uidRectangle As String)
             Try
                 Dim oitem As SAPbouiCOM.Item
                 Dim objActiveX As SAPbouiCOM.ActiveX

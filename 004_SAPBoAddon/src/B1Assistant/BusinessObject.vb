@@ -85,7 +85,7 @@ Namespace B1Assistant
         ''' </summary>
         Public Shared Function GetFormObjectKey(ByVal formUID As String, ByVal ObjectType As String, ByVal ObjectKey As String)
             Try
-                Dim frm As Form
+                Dim frm As SAPbouiCOM.Form
                 Dim oItem As SAPbouiCOM.Item
                 Dim Value As String
 

@@ -1,5 +1,7 @@
 Imports SAPbouiCOM
 Imports SAPbobsCOM
+Imports DataTable = System.Data.DataTable
+Imports DataColumn = System.Data.DataColumn
 Namespace B1Assistant
     Public Class MoveMatrixRowResult
         Public sLineId As Object = Nothing

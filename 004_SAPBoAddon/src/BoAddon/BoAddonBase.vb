@@ -190,8 +190,8 @@ Namespace BoAddon
 
         Private Function getFileName(ByVal filePath As String) As String
             Dim fileName As String = ""
-            If filePath Like "*:\*" Then
-                fileName = filePath.Substring(filePath.LastIndexOf("\") + 1, filePath.Length - filePath.LastIndexOf("\") - 1)
+            If filePath Like "*:\*" OrElse filePath Like "/*" Then
+                fileName = IO.Path.GetFileName(filePath.Replace("\", "/"))
             End If
 
             Return fileName

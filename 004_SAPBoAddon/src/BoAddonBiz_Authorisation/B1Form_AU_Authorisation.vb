@@ -14,7 +14,7 @@ Namespace BoAddonBiz_Authorisation
             Me.FormSetting.FormFileIsResource = True
         End Sub
 
-        Protected Overrides Sub FormEditModeChange(ByVal frmEditMode As B1Form.frmItemEditMode)
+        Protected Overrides Sub FormEditModeChange(ByVal frmEditMode As frmItemEditMode)
 
         End Sub
 
@@ -49,7 +49,7 @@ Namespace BoAddonBiz_Authorisation
         End Sub
 
 #Region "ADO_Events_HeandlerRegister_PlaceHere"
-        Private Sub adoB1Form_AU_Authorisation_frm_ItemEvent(ByVal pVal As B1AddonBase.B1ItemEvent, ByRef BubbleEvent As Boolean) Handles MyBase.ItemEvent
+        Private Sub adoB1Form_AU_Authorisation_frm_ItemEvent(ByVal pVal As B1AddonBase.B1ItemEvent, ByRef BubbleEvent As Boolean) Handles MyBase.frm_ItemEvent
             Try
                 If pVal.BeforeAction Then
                     '创建业务逻辑

@@ -19,7 +19,7 @@ Namespace BoAddonBiz_Authorisation
             Me.FormSetting.FormFileIsResource = True
         End Sub
 
-        Protected Overrides Sub FormEditModeChange(ByVal frmEditMode As B1Form.frmItemEditMode)
+        Protected Overrides Sub FormEditModeChange(ByVal frmEditMode As frmItemEditMode)
 
         End Sub
 
