@@ -9,6 +9,7 @@ End Enum
 
 Public Enum B1FormCallType
     ct_FormItemCall
+    ct_Fix
 End Enum
 
 ''' <summary>

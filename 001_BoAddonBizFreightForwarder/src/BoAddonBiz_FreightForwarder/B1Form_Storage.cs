@@ -155,7 +155,7 @@ namespace BoAddonBiz_FreightForwarder
             // The table comes from whichever item the data browser browses by, so the header table
             // is only known at run time.
             SAPbouiCOM.DBDataSource OperaDbDS = oForm.DataSources.DBDataSources.Item(oForm.Items.Item(oForm.DataBrowser.BrowseBy).Specific.DataBind.TableName);
-            Recordset oRec2 = SAPBoAddon.B1Addon.B1Addon.SBOCompany.GetBusinessObject(BoObjectTypes.BoRecordset);
+            Recordset oRec2 = SAPBoAddon.B1Addon.b.SBOCompany.GetBusinessObject(BoObjectTypes.BoRecordset);
             string strSql = string.Empty;
             string Type = OperaDbDS.GetValue("U_TransportType", OperaDbDS.Offset).Trim();
             string TransType = oForm.BusinessObject.Type;

@@ -8,6 +8,8 @@ using BoAddonBiz_FreightForwarder.BusinessBase;
 using System.Text.RegularExpressions;
 using System.Linq;
 using Form = SAPbouiCOM.Form;
+using DBDataSource = SAPbouiCOM.DBDataSource;
+using Matrix = SAPbouiCOM.Matrix;
 
 namespace BoAddonBiz_FreightForwarder
 {

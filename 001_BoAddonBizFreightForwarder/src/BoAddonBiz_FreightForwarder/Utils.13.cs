@@ -212,7 +212,7 @@ namespace BoAddonBiz_FreightForwarder
                 // With no company chosen, the choose-from-list is cancelled and no address
                 // conditions are set.
                 BubbleEvent = false;
-                SAPBoAddon.B1Addon.B1Addon.SBOApp.StatusBar.SetText("请先选择 公司..", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Error);
+                SAPBoAddon.B1Addon.b.SBOApp.StatusBar.SetText("请先选择 公司..", SAPbouiCOM.BoMessageTime.bmt_Short, SAPbouiCOM.BoStatusBarMessageType.smt_Error);
                 return;
             }
 

@@ -45,7 +45,7 @@ namespace BoAddonBiz_FreightForwarder
             {
                 return;
             }
-            Form Form_UDS = B1Addon.B1Addon.SBOApp.Forms.Item(UDSFormUID);
+            Form Form_UDS = B1Addon.b.SBOApp.Forms.Item(UDSFormUID);
             Grid Grid_Items = Form_UDS.Items.Item("Grid").Specific;
             string CardCode = string.Empty;
             string PackType = Form_OBNO.DataSources.UserDataSources.Item("PackType").ValueEx;
@@ -60,7 +60,7 @@ namespace BoAddonBiz_FreightForwarder
                 // Column 1 of the grid has to hold the UID of an open form, because it is passed
                 // straight to Forms.Item.
                 CardCode = Grid_Items.DataTable.GetValue(1, i);
-                Form Form_Item = B1Addon.B1Addon.SBOApp.Forms.Item(CardCode);
+                Form Form_Item = B1Addon.b.SBOApp.Forms.Item(CardCode);
                 EditText Etd_UDSType = Form_Item.Items.Item(UDSPackTypeName).Specific as EditText;
                 // The value goes into the field's bound database source at its current offset
                 // rather than into the edit text, so the row currently shown is the one that
@@ -108,7 +108,7 @@ namespace BoAddonBiz_FreightForwarder
             }
             else
             {
-                B1Addon.B1Addon.SBOApp.StatusBar.SetText("业务单未维护ATD日期", BoMessageTime.bmt_Medium, BoStatusBarMessageType.smt_Warning);
+                B1Addon.b.SBOApp.StatusBar.SetText("业务单未维护ATD日期", BoMessageTime.bmt_Medium, BoStatusBarMessageType.smt_Warning);
                 dt = DateTime.Now;
             }
             // The result is a full date-and-time string in the current culture, whereas the early
@@ -138,13 +138,13 @@ namespace BoAddonBiz_FreightForwarder
             if (Cfl_Assets.ObjectType == ObjectType)
             {
                 // 获取现有用户的对应的人员
-                IList<int> PersonIDs = GetPersons(B1Addon.B1Addon.SBOCompany.UserSignature);
+                IList<int> PersonIDs = GetPersons(B1Addon.b.SBOCompany.UserSignature);
                 // The first condition is created before the exemption check, but on the exempt
                 // path it is discarded because the list's own existing conditions are put back
                 // unchanged.
                 Cdns_OITM = new Conditions();
                 Cdn_OITM = Cdns_OITM.Add();
-                if (IsManager(B1Addon.B1Addon.SBOCompany.UserSignature) || IsFinanceUserID())
+                if (IsManager(B1Addon.b.SBOCompany.UserSignature) || IsFinanceUserID())
                 {
                     //如果UserSignature为负责人,则不需要增加过滤条件
                     Cdns_OITM = Cfl_Assets.GetConditions();
@@ -206,12 +206,12 @@ namespace BoAddonBiz_FreightForwarder
             {
                 // Managers skip the per-person check entirely; finance users get no exemption
                 // here, unlike in the choose-from-list filter.
-                if (IsManager(B1Addon.B1Addon.SBOCompany.UserSignature))
+                if (IsManager(B1Addon.b.SBOCompany.UserSignature))
                 {
                     BubbleEvent = true;
                     return;
                 }
-                IList<int> PersonIDs = GetPersons(B1Addon.B1Addon.SBOCompany.UserSignature);
+                IList<int> PersonIDs = GetPersons(B1Addon.b.SBOCompany.UserSignature);
                 string CurrentObjectKey = GetCurrentObjectKey(CurrentFormEx.UniqueID);
                 bool Result = IsNextBusinessObjectUserID(PersonIDs, ObjectType, CurrentObjectKey, pVal.MenuUID);
                 if (!Result)
@@ -237,8 +237,8 @@ namespace BoAddonBiz_FreightForwarder
         {
             // Department '1' is what counts as finance here; only the first matching row is looked
             // at.
-            string SQLString = @"SELECT top 1 * FROM OUSR Where Department = '1' And UserID = " + B1Addon.B1Addon.SBOCompany.UserSignature.ToString();
-            Recordset Rs_Manager = (Recordset)B1Addon.B1Addon.SBOCompany.GetBusinessObject(BoObjectTypes.BoRecordset);
+            string SQLString = @"SELECT top 1 * FROM OUSR Where Department = '1' And UserID = " + B1Addon.b.SBOCompany.UserSignature.ToString();
+            Recordset Rs_Manager = (Recordset)B1Addon.b.SBOCompany.GetBusinessObject(BoObjectTypes.BoRecordset);
             Rs_Manager.DoQuery(SQLString);
             if (Rs_Manager.RecordCount > 0)
             {
@@ -254,7 +254,7 @@ namespace BoAddonBiz_FreightForwarder
         internal static IList<int> GetFinanceID()
         {
             IList<int> FinanceIDs = new List<int>();
-            Recordset Rs_Manager = (Recordset)B1Addon.B1Addon.SBOCompany.GetBusinessObject(BoObjectTypes.BoRecordset);
+            Recordset Rs_Manager = (Recordset)B1Addon.b.SBOCompany.GetBusinessObject(BoObjectTypes.BoRecordset);
             string SQLString = @"
                             SELECT T2.UserID,T1.U_UserCode
                             FROM [@AVA_ODRP] T0
@@ -263,7 +263,7 @@ namespace BoAddonBiz_FreightForwarder
 	                            INNER JOIN OUSR T3 ON T0.U_UserCode = T3.User_Code
                             Where T3.UserID = {0}
                             ";
-            SQLString = string.Format(SQLString, B1Addon.B1Addon.SBOCompany.UserSignature);
+            SQLString = string.Format(SQLString, B1Addon.b.SBOCompany.UserSignature);
             Rs_Manager.DoQuery(SQLString);
             for (int i = 0; i < Rs_Manager.RecordCount; i++)
             {
@@ -284,7 +284,7 @@ namespace BoAddonBiz_FreightForwarder
             // Here "manager" means an OUSR row flagged SUPERUSER = 'Y'.
             string SQLString = @"SELECT * FROM OUSR Where UserID = {0} And SUPERUSER = 'Y'";
             SQLString = string.Format(SQLString, CurrentUserID.ToString());
-            Recordset Rs_Manager = (Recordset)B1Addon.B1Addon.SBOCompany.GetBusinessObject(BoObjectTypes.BoRecordset);
+            Recordset Rs_Manager = (Recordset)B1Addon.b.SBOCompany.GetBusinessObject(BoObjectTypes.BoRecordset);
             Rs_Manager.DoQuery(SQLString);
             if (Rs_Manager.RecordCount > 0)
             {
@@ -299,8 +299,8 @@ namespace BoAddonBiz_FreightForwarder
         internal static bool IsManager()
         {
             string SQLString = @"SELECT * FROM OUSR Where UserID = {0} And SUPERUSER = 'Y'";
-            SQLString = string.Format(SQLString, B1Addon.B1Addon.SBOCompany.UserSignature.ToString());
-            Recordset Rs_Manager = (Recordset)B1Addon.B1Addon.SBOCompany.GetBusinessObject(BoObjectTypes.BoRecordset);
+            SQLString = string.Format(SQLString, B1Addon.b.SBOCompany.UserSignature.ToString());
+            Recordset Rs_Manager = (Recordset)B1Addon.b.SBOCompany.GetBusinessObject(BoObjectTypes.BoRecordset);
             Rs_Manager.DoQuery(SQLString);
             if (Rs_Manager.RecordCount > 0)
             {
@@ -379,11 +379,11 @@ namespace BoAddonBiz_FreightForwarder
             if (Rs_Result.RecordCount <= 0)
             {
                 //如果没有符合条件的记录 则保留在当前单据
-                B1Addon.B1Addon.SBOApp.SetStatusBarMessage("您没有浏览其他数据的权限，请与管理员联系进行权限分配。。", BoMessageTime.bmt_Medium, true);
+                B1Addon.b.SBOApp.SetStatusBarMessage("您没有浏览其他数据的权限，请与管理员联系进行权限分配。。", BoMessageTime.bmt_Medium, true);
                 return;
             }
             DocEntry = Rs_Result.Fields.Item("DocEntry").Value.ToString();
-            Form curForm = B1Addon.B1Addon.SBOApp.Forms.Item(FormUID);
+            Form curForm = B1Addon.b.SBOApp.Forms.Item(FormUID);
             // The key field can only be typed into and searched in find mode, so the form is
             // switched before the value is written and button "1" is clicked.
             if (curForm.Mode != BoFormMode.fm_FIND_MODE)

@@ -15,7 +15,7 @@ namespace BoAddonBiz_FreightForwarder
         {
             string sql = string.Empty;
             string tableName = string.Empty;
-            var oRst = SAPBoAddon.B1Addon.B1Addon.SBOCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset);
+            var oRst = SAPBoAddon.B1Addon.b.SBOCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset);
             tableName = GetBusinessObjectTableName(ObjectType);
             switch (Command)
             {
@@ -109,7 +109,7 @@ namespace BoAddonBiz_FreightForwarder
         {
             string sql = string.Empty;
             string tableName = string.Empty;
-            var oRst = SAPBoAddon.B1Addon.B1Addon.SBOCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset);
+            var oRst = SAPBoAddon.B1Addon.b.SBOCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset);
             tableName = GetBusinessObjectTableName(ObjectType);
             switch (Command)
             {
@@ -158,7 +158,7 @@ namespace BoAddonBiz_FreightForwarder
         private static string GetBusinessObjectTableName(string ObjectType)
         {
             string sql = string.Empty;
-            var oRst = SAPBoAddon.B1Addon.B1Addon.SBOCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset);
+            var oRst = SAPBoAddon.B1Addon.b.SBOCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset);
             sql = @"SELECT '[@'+ TableName +']' TableName FROM OUDO Where Code = '"+ (ObjectType ?? string.Empty).Replace("'", "''") + "'";
             oRst.DoQuery(sql);
             return oRst.Fields.Item("TableName").Value;
@@ -179,7 +179,7 @@ namespace BoAddonBiz_FreightForwarder
 	                                    INNER JOIN OHTM T3 ON T2.teamID = T3.teamID
                                     Where T0.UserID = {0}
                                     ";
-            var oRst = SAPBoAddon.B1Addon.B1Addon.SBOCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset);
+            var oRst = SAPBoAddon.B1Addon.b.SBOCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset);
             sql = string.Format(sql, CurrentUserID);
             oRst.DoQuery(sql);
             if (oRst.RecordCount > 0)
@@ -275,7 +275,7 @@ namespace BoAddonBiz_FreightForwarder
         }
         internal static IList<int> GetPersons()
         {
-            return GetPersons(SAPBoAddon.B1Addon.B1Addon.SBOCompany.UserSignature);
+            return GetPersons(SAPBoAddon.B1Addon.b.SBOCompany.UserSignature);
         }
         /// <summary>
         /// Appends the description of every team under GroupID, recursing into each one. Each call
@@ -286,7 +286,7 @@ namespace BoAddonBiz_FreightForwarder
         {
             string sql = @"SELECT descriptio FROM OHTM T0 Where T0.U_FatherID = '{0}'";
             sql = string.Format(sql, (GroupID ?? string.Empty).Replace("'", "''"));
-            var oRst = SAPBoAddon.B1Addon.B1Addon.SBOCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset);
+            var oRst = SAPBoAddon.B1Addon.b.SBOCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset);
             oRst.DoQuery(sql);
             for(int i = 0; i < oRst.RecordCount; i++)
             {
@@ -301,7 +301,7 @@ namespace BoAddonBiz_FreightForwarder
         /// </summary>
         private static string GetCurrentObjectKey(string FormUID)
         {
-            var oForm = SAPBoAddon.B1Addon.B1Addon.SBOApp.Forms.Item(FormUID);
+            var oForm = SAPBoAddon.B1Addon.b.SBOApp.Forms.Item(FormUID);
             string DataBrowser = oForm.DataBrowser.BrowseBy;
             oForm.Items.Item(DataBrowser).Enabled = true;
             SAPbouiCOM.EditText txtDocEntry = oForm.Items.Item(DataBrowser).Specific;

@@ -2,9 +2,6 @@ using System;
 using System.Windows.Forms;
 using SAPbobsCOM;
 using SAPbouiCOM;
-using BoAddonBiz_FreightForwarder.ObjectsDLL;
-using BoAddonBiz_FreightForwarder.ObjectsDLL.ObjectParameters;
-using BoAddonBiz_FreightForwarder.FormManager;
 
 namespace BoAddonBiz_FreightForwarder
 {

@@ -3,7 +3,7 @@ using System;
 using System.Linq;
 using SAPbobsCOM;
 using SAPbouiCOM;
-using SAPBoAddon.B1Addon;
+using SAPBoAddon;
 using System.Data;
 
 namespace BoAddonBiz_FreightForwarder
@@ -311,7 +311,7 @@ namespace BoAddonBiz_FreightForwarder
                         sql = string.Empty;
                         // The current user's business types decide which transport modes they may
                         // use.
-                        userid = SAPBoAddon.B1Addon.B1Addon.SBOCompany.UserSignature;
+                        userid = SAPBoAddon.B1Addon.b.SBOCompany.UserSignature;
                         sql = @"SElECT T4.Code
                                                         FROM OUSR T0
 	                                                        INNER JOIN OHEM T1 ON T0.UserID = T1.UserID
@@ -442,7 +442,7 @@ namespace BoAddonBiz_FreightForwarder
                         break;
                     case "U_TransportType":
                         //添加运输方式过滤
-                        userid = SAPBoAddon.B1Addon.B1Addon.SBOCompany.UserSignature;
+                        userid = SAPBoAddon.B1Addon.b.SBOCompany.UserSignature;
                         string sql = @"SElECT T4.Code
                                                         FROM OUSR T0
 	                                                        INNER JOIN OHEM T1 ON T0.UserID = T1.UserID

@@ -13,7 +13,7 @@ namespace BoAddonBiz_FreightForwarder
     {
         public static void GetSalesPerson(DBDataSource dbds, string CardCode)
         {
-            SAPbobsCOM.Recordset rs = (SAPbobsCOM.Recordset)((SAPbobsCOM.ICompany)B1Addon.B1Addon.SBOCompany).GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset);
+            SAPbobsCOM.Recordset rs = (SAPbobsCOM.Recordset)((SAPbobsCOM.ICompany)B1Addon.b.SBOCompany).GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset);
             // Single quotes are doubled so a quote inside the card code stays within the SQL
             // string literal. A null card code is treated as empty.
             string safeCardCode = (CardCode ?? string.Empty).Replace("'", "''");

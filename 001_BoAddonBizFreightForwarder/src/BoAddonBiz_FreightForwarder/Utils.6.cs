@@ -67,7 +67,7 @@ namespace BoAddonBiz_FreightForwarder
             // Last day of that month, e.g. 2024-03-17 gives 2024-04-17 minus 17 days, which is
             // 2024-03-31.
             var e_year = year.AddMonths(1).AddDays(-1 * year.Day);
-            var boRecordset = SAPBoAddon.B1Addon.B1Addon.SBOCompany.GetBusinessObject(BoObjectTypes.BoRecordset) as BoSAP.Recordset;
+            var boRecordset = SAPBoAddon.B1Addon.b.SBOCompany.GetBusinessObject(BoObjectTypes.BoRecordset) as BoSAP.Recordset;
             // Single quotes are doubled because the code is put straight into the SQL text.
             var safeCurrency = currency.Replace("'", "''");
             var query = string.Format("select Rate from ORTT where Currency = '{0}' and RateDate between '{1}' and '{2}' ", safeCurrency, s_year.ToString("yyyy-MM-dd"), e_year.ToString("yyyy-MM-dd"));
@@ -76,7 +76,7 @@ namespace BoAddonBiz_FreightForwarder
             if (boRecordset.RecordCount > 0)
                 value = Convert.ToDecimal(boRecordset.Fields.Item("Rate").Value);
             else
-                if (SAPBoAddon.B1Addon.B1Addon.SBOApp.MessageBox("系统中未维护ATD日期的币种汇率，请选择？", 1, "当前汇率", "默认为1", "") == 1)
+                if (SAPBoAddon.B1Addon.b.SBOApp.MessageBox("系统中未维护ATD日期的币种汇率，请选择？", 1, "当前汇率", "默认为1", "") == 1)
                 {
                     query = string.Format("select RateDate, Rate from ORTT where Currency = '{0}' and RateDate =Convert(Date,GetDate())", safeCurrency);
                     boRecordset.DoQuery(query);

@@ -6,8 +6,6 @@ using SAPbouiCOM;
 using SAPbobsCOM;
 using SAPBoAddon;
 using SAPBoAddon.B1AddonBase;
-using SAPBoAddon.B1Addon;
-using SAPBoAddon.SQLAddon;
 
 namespace BoAddonBiz_FreightForwarder
 {
@@ -33,7 +31,7 @@ namespace BoAddonBiz_FreightForwarder
             string CardName = Convert.ToString(pVal.SelectedObjects.GetValue("CardName", 0)).Trim();
 
             //	 获取联系人
-            dynamic oBP = GetDefaultContractPerson(B1Addon.SBOCompany, CardCode);
+            dynamic oBP = GetDefaultContractPerson(B1Addon.b.SBOCompany, CardCode);
 
             //先設定格式行數
             o_all_items.Offset = 0;

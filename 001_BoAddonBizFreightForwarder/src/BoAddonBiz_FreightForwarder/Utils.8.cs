@@ -214,17 +214,17 @@ namespace BoAddonBiz_FreightForwarder
             return rs.Rows.Count;
         }
 
-        public static object GetCurrentUser()
+        public static dynamic GetCurrentUser()
         {
             //获取当前用户
-            Recordset oRS = SAPBoAddon.B1Addon.B1Addon.SBOCompany.GetBusinessObject(BoObjectTypes.BoRecordset);
+            Recordset oRS = SAPBoAddon.B1Addon.b.SBOCompany.GetBusinessObject(BoObjectTypes.BoRecordset);
             string USER_NAME = string.Empty, USER_CODE = string.Empty;
             string ver = @"SELECT T0.empID, T0.firstName+T0.lastName AS Name,T0.jobTitle  
 FROM [OHEM] T0 INNER JOIN [OUSR] T1 ON ISNULL(T0.userId,0)=T1.USERID 
 WHERE T1.USERID={0} ";
             // Users are joined to employees through OHEM.userId, with null treated as 0. Only the
             // first matching employee row is read.
-            oRS.DoQuery(string.Format(ver, SAPBoAddon.B1Addon.B1Addon.SBOCompany.UserSignature));
+            oRS.DoQuery(string.Format(ver, SAPBoAddon.B1Addon.b.SBOCompany.UserSignature));
 
             //获取审核人信息 方法：
             //1、查出登陆人的USERID，根据USERID搜索OHEM用户绑定表，查出对应的用户信息；
@@ -245,7 +245,7 @@ WHERE T1.USERID={0} ";
             }
             // "-1" marks a user with no linked employee record. Name then stays empty.
             USER_CODE = string.IsNullOrEmpty(USER_CODE) ? "-1" : USER_CODE;
-            return new { Code = USER_CODE, Name = USER_NAME };
+            return new { empID = USER_CODE, Operator = USER_NAME };
         }
         
     }

@@ -1,4 +1,4 @@
-using SAPBoAddon.B1Addon;
+using SAPBoAddon;
 using SAPbobsCOM;
 using SAPbouiCOM;
 using System;
@@ -14,7 +14,7 @@ namespace BoAddonBiz_FreightForwarder
         /// </summary>
         public static void SelectShowEmpId(DBDataSource dbds,string empName,bool service=true)
         {
-            Recordset rs = B1Addon.SBOCompany.GetBusinessObject(BoObjectTypes.BoRecordset);
+            Recordset rs = B1Addon.b.SBOCompany.GetBusinessObject(BoObjectTypes.BoRecordset);
             // The name is matched against either jobTitle or firstName+lastName. If several
             // employees match, only the first row's empID is used.
             string sql = @"SELECT empID FROM OHEM WHERE  jobTitle=N'{0}' Or (firstName+lastName) = '{0}'";
@@ -45,7 +45,7 @@ namespace BoAddonBiz_FreightForwarder
         /// </summary>
         public static string GetDemptment(int empID)
         {
-            Recordset rs = B1Addon.SBOCompany.GetBusinessObject(BoObjectTypes.BoRecordset);
+            Recordset rs = B1Addon.b.SBOCompany.GetBusinessObject(BoObjectTypes.BoRecordset);
             string sql = @"SELECT T1.Name
                                                 FROM OHEM T0
 	                                                INNER JOIN OUDP T1 ON T0.dept = T1.Code 
@@ -63,7 +63,7 @@ namespace BoAddonBiz_FreightForwarder
         /// </summary>
         public static string GetClientService(int empID)
         {
-            Recordset rs = B1Addon.SBOCompany.GetBusinessObject(BoObjectTypes.BoRecordset);
+            Recordset rs = B1Addon.b.SBOCompany.GetBusinessObject(BoObjectTypes.BoRecordset);
             string sql = @"
                                     SELECT T0.firstName+T0.lastName Name,T0.jobTitle
                                     FROM OHEM T0
@@ -93,7 +93,7 @@ namespace BoAddonBiz_FreightForwarder
         public static void SelectClientName(ChooseFromList cfl)
         {
             Conditions conds = new Conditions();
-            Recordset rs = B1Addon.SBOCompany.GetBusinessObject(BoObjectTypes.BoRecordset);
+            Recordset rs = B1Addon.b.SBOCompany.GetBusinessObject(BoObjectTypes.BoRecordset);
             rs.DoQuery(string.Format(@"select posID from OHPS where name = '客服'"));
             // If no '客服' position exists, no conditions are set and the list stays unfiltered.
             if (rs.RecordCount > 0)
@@ -114,7 +114,7 @@ namespace BoAddonBiz_FreightForwarder
             string param_Dept = string.Empty;
             string param_Post = string.Empty;
             string depatName = dbds.GetValue("U_Groups", dbds.Offset).Trim();
-            Recordset rs = (Recordset)B1Addon.SBOCompany.GetBusinessObject(BoObjectTypes.BoRecordset);
+            Recordset rs = (Recordset)B1Addon.b.SBOCompany.GetBusinessObject(BoObjectTypes.BoRecordset);
             string sql = "SELECT TOP 1 Code FROM OUDP  WHERE Name='{0}'";
             sql = string.Format(sql, (depatName ?? string.Empty).Replace("'", "''"));
             rs.DoQuery(sql);
@@ -123,7 +123,7 @@ namespace BoAddonBiz_FreightForwarder
                 param_Dept = Convert.ToString(rs.Fields.Item("Code").Value).Trim().ToString();
             }
             string sql2 = @"SELECT TOP 1  posID FROM OHPS WHERE name='客服'";
-            Recordset rs2 = (Recordset)B1Addon.SBOCompany.GetBusinessObject(BoObjectTypes.BoRecordset);
+            Recordset rs2 = (Recordset)B1Addon.b.SBOCompany.GetBusinessObject(BoObjectTypes.BoRecordset);
             rs2.DoQuery(sql2);
             if (rs2.RecordCount > 0)
             {

@@ -406,7 +406,7 @@ namespace SAPbouiCOM
 		/// Type.
 		/// </summary>
 		[DispId(0)]
-		object Specific
+		dynamic Specific
 		{
 			[return: MarshalAs(UnmanagedType.IDispatch)]
 			get;

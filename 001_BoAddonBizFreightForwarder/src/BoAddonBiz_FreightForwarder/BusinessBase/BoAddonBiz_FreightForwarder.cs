@@ -2,11 +2,9 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using System.Data.SqlClient;
-using SAPBoAddon.B1SqlServerHelper;
-using SAPBoAddon.B1Addon;
+using SAPBoAddon;
 using SAPbobsCOM;
 using SAPbouiCOM;
-using SAPBoAddon.B1DesignPattern;
 using System.Resources;
 
 namespace BoAddonBiz_FreightForwarder.BusinessBase
@@ -75,7 +73,7 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
         {
             string TransportType = string.Empty;
             string Sqlstr = string.Empty;
-            SAPbobsCOM.Recordset oRecordset = (SAPbobsCOM.Recordset)B1Addon.SBOCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset);
+            SAPbobsCOM.Recordset oRecordset = (SAPbobsCOM.Recordset)B1Addon.b.SBOCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset);
             // The data source is found through the table bound to the form's BrowseBy item, so the
             // form must have one set and bound to a database field.
             SAPbouiCOM.DBDataSource Item_Dt = oForm.DataSources.DBDataSources.Item(((dynamic)oForm.Items.Item(oForm.DataBrowser.BrowseBy).Specific).DataBind.TableName);
@@ -141,10 +139,10 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
 
             // A transaction is opened only when none is active; when the caller already has one,
             // the commit or rollback in this method still ends it.
-            if (!B1Addon.SBOCompany.InTransaction) B1Addon.SBOCompany.StartTransaction();
+            if (!B1Addon.b.SBOCompany.InTransaction) B1Addon.b.SBOCompany.StartTransaction();
             try
             {
-                oRecordset = (SAPbobsCOM.Recordset)B1Addon.SBOCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset);
+                oRecordset = (SAPbobsCOM.Recordset)B1Addon.b.SBOCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset);
                 // UPDLOCK holds the numbering header row until the transaction ends, so concurrent
                 // callers for the same object code read the current key one at a time.
                 oRecordset.DoQuery("SELECT Code,U_IsAutoKey,U_Length,U_CurrentKey FROM [@PELVIVIO_FF_ONNM] With(UPDLOCK) Where U_ObjectCode = '" + EscapeSql(FormType) + "'");
@@ -301,14 +299,14 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
             {
                 // After a rollback InTransaction is false, so finally does not try to commit as
                 // well.
-                if (B1Addon.SBOCompany.InTransaction) B1Addon.SBOCompany.EndTransaction(BoWfTransOpt.wf_RollBack);
+                if (B1Addon.b.SBOCompany.InTransaction) B1Addon.b.SBOCompany.EndTransaction(BoWfTransOpt.wf_RollBack);
                 // Rethrowing with throw ex resets the stack trace to this point.
                 throw ex;
             }
             finally
             {
                 // Reached on every normal return, including the early empty returns.
-                if (B1Addon.SBOCompany.InTransaction) B1Addon.SBOCompany.EndTransaction(BoWfTransOpt.wf_Commit);
+                if (B1Addon.b.SBOCompany.InTransaction) B1Addon.b.SBOCompany.EndTransaction(BoWfTransOpt.wf_Commit);
             }
         }
     }

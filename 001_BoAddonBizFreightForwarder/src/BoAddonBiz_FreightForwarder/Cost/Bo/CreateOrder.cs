@@ -41,7 +41,7 @@ namespace BoAddonBiz_FreightForwarder.Cost.Bo
                     }
                     // A fresh document object is taken for each line, because add, delete and Fix
                     // release it when they finish.
-                    Order = SBOCompany.GetBusinessObject((line.OrderType == OrderType.Sales) ? BoObjectTypes.oOrders : BoObjectTypes.oPurchaseOrders);
+                    Order = SBOCompany.GetBusinessObject((line.OrderType == OrderType.SalesOrder) ? BoObjectTypes.oOrders : BoObjectTypes.oPurchaseOrders);
 
                     switch (line.Status)
                     {                      
@@ -86,7 +86,7 @@ namespace BoAddonBiz_FreightForwarder.Cost.Bo
         private void add(OrderLine line)
         {
             string SqlOrder = string.Empty;
-            if ((line.OrderType == OrderType.Sales))
+            if ((line.OrderType == OrderType.SalesOrder))
             {
                 SqlOrder = @"
                         SELECT T0.DocEntry
@@ -153,7 +153,7 @@ namespace BoAddonBiz_FreightForwarder.Cost.Bo
                     // on the order type, and the system error follows it.
                     if (SBOCompany.GetLastErrorCode() == -5002)
                     {
-                        if ((line.OrderType == OrderType.Sales))
+                        if ((line.OrderType == OrderType.SalesOrder))
                         {
                             err = "“" + line.CardName + "” 在业务伙伴 客户 中没有添加，请添加业务伙伴后再执行此操作。\r\n";
                         }

@@ -1,6 +1,5 @@
 using System;
 using System.Xml.Serialization;
-using DbHelp.Biz;
 using System.ComponentModel;
 
 namespace BoAddonBiz_FreightForwarder.Cost.Bo

@@ -220,7 +220,7 @@ namespace BoAddonBiz_FreightForwarder.Cost.OpenInvoice
                 dds.SetValue("U_TaxpayerCardNo", dds.Offset, pVal.SelectedDataTable.GetValue("CardNo", 0));
                 // The handler unsubscribes itself after one selection, so a later list form is not
                 // also written into this invoice.
-                SAPBoAddon.B1Addon.B1Addon.B1FormList.B1ListFormEvent -= new B1FormList.B1FormList.B1ListFormEventEventHandler(B1FormList_B1ListFormEvent_Invoice);
+                SAPBoAddon.B1Addon.b.B1FormList.B1ListFormEvent -= new B1FormList.B1FormList.B1ListFormEventEventHandler(B1FormList_B1ListFormEvent_Invoice);
                 // Filling the title fields by code does not change the form mode, so OK mode is
                 // switched to Update to let the changes be saved.
                 if (base.CurrentForm.Mode != BoFormMode.fm_ADD_MODE && base.CurrentForm.Mode != BoFormMode.fm_UPDATE_MODE)
@@ -242,7 +242,7 @@ namespace BoAddonBiz_FreightForwarder.Cost.OpenInvoice
                 dds.SetValue("U_DeliverBank", dds.Offset, pVal.SelectedDataTable.GetValue("BankNo", 0));
                 // Same one-shot unsubscribe as the title picker; the form mode is not changed
                 // here.
-                SAPBoAddon.B1Addon.B1Addon.B1FormList.B1ListFormEvent -= new B1FormList.B1FormList.B1ListFormEventEventHandler(B1FormList_B1ListFormEvent_Deliver);
+                SAPBoAddon.B1Addon.b.B1FormList.B1ListFormEvent -= new B1FormList.B1FormList.B1ListFormEventEventHandler(B1FormList_B1ListFormEvent_Deliver);
             }
         }
 

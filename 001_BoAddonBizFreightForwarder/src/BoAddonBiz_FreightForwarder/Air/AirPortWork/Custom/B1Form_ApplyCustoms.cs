@@ -97,7 +97,7 @@ namespace BoAddonBiz_FreightForwarder.Air.AirPortWork.Custom
         {
             System.String strNumberType = System.String.Empty;
             SAPbouiCOM.DBDataSource BaseDBDataSource;
-            SAPbobsCOM.Recordset objRs = (SAPbobsCOM.Recordset)SAPBoAddon.B1Addon.B1Addon.SBOCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset);
+            SAPbobsCOM.Recordset objRs = (SAPbobsCOM.Recordset)SAPBoAddon.B1Addon.b.SBOCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset);
             // The target data source is the table bound to the form's BrowseBy item, so the serial
             // number lands in the header table.
             BaseDBDataSource = oForm.DataSources.DBDataSources.Item(oForm.Items.Item(oForm.DataBrowser.BrowseBy).Specific.DataBind.TableName);

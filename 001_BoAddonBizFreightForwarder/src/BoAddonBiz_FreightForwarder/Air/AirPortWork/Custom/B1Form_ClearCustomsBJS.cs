@@ -48,7 +48,7 @@ namespace BoAddonBiz_FreightForwarder.Air.AirPortWork.Custom
         {
             string serialNumber = string.Empty;
             // get SerialNumber from process.
-            SAPbobsCOM.Recordset rs = SAPBoAddon.B1Addon.B1Addon.SBOCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset);
+            SAPbobsCOM.Recordset rs = SAPBoAddon.B1Addon.b.SBOCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset);
 
             // The data source is the table bound to the form's browse-by item, so this works for
             // any form that has one.

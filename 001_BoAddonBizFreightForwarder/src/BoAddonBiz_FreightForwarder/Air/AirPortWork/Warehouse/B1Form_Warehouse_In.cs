@@ -120,7 +120,7 @@ namespace BoAddonBiz_FreightForwarder.Air.AirPortWork.Warehouse
             string strDocNo = string.Empty;
             //單據數據源
             DBDataSource dbds;
-            Recordset rs = SAPBoAddon.B1Addon.B1Addon.SBOCompany.GetBusinessObject(BoObjectTypes.BoRecordset);
+            Recordset rs = SAPBoAddon.B1Addon.b.SBOCompany.GetBusinessObject(BoObjectTypes.BoRecordset);
             string PortId = "";
             string strSql = string.Empty;
 
@@ -400,7 +400,7 @@ namespace BoAddonBiz_FreightForwarder.Air.AirPortWork.Warehouse
                 }
                 set
                 {
-                    SAPbobsCOM.Recordset recordset = SAPBoAddon.B1Addon.B1Addon.SBOCompany.GetBusinessObject(BoObjectTypes.BoRecordset);
+                    SAPbobsCOM.Recordset recordset = SAPBoAddon.B1Addon.b.SBOCompany.GetBusinessObject(BoObjectTypes.BoRecordset);
                     // Setting CardCode runs a query to look up the customer's U_Sale as the
                     // cashier; set it before calling New so lines pick up that cashier.
                     recordset.DoQuery("SELECT U_Sale FROM OCRD Where CardCode = '" + (value ?? string.Empty).Replace("'", "''") + "'");
