@@ -11,7 +11,7 @@ namespace BoAddonBiz_FreightForwarder
 {
     internal partial class Utils
     {
-        private static SAPbobsCOM.Recordset oRst;
+        private static SAPbobsCOM.Recordset oRst = SAPBoAddon.B1Addon.b.SBOCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset);
 
         /// <summary>
         /// Previous

@@ -1,4 +1,5 @@
 using SAPBoAddon;
+using B1Assistant = SAPBoAddon.B1Assistant;
 using SAPBoAddon.B1AddonBase;
 using SAPbobsCOM;
 using SAPbouiCOM;
@@ -197,7 +198,7 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
         {
             switch (frmEditMode)
             {
-                case frmItemEditMode.Adding:
+                case frmItemEditMode.fe_AddMode:
 
                     // 清理业务单据
                     CurrentForm.Freeze(true);
@@ -1312,7 +1313,7 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
                 Dsm.SetValue("U_SerialNum", Dsm.Offset, (dynamic)rset.Fields.Item("U_SerialNum").Value);
             }
 
-            Marshal.FinalReleaseComObject(rset);
+            if (Marshal.IsComObject((object)rset)) Marshal.FinalReleaseComObject(rset);
         }
 
         /// <summary>

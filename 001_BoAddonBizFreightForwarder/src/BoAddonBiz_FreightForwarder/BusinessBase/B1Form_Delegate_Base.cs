@@ -6,6 +6,8 @@ using System.Xml;
 using SAPbouiCOM;
 using SAPbobsCOM;
 using SAPBoAddon;
+using B1Assistant = SAPBoAddon.B1Assistant;
+using B1AddonBase = SAPBoAddon.B1AddonBase;
 
 namespace BoAddonBiz_FreightForwarder.BusinessBase
 {
@@ -158,7 +160,7 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
         {
             switch (frmEditMode)
             {
-                case frmItemEditMode.frmItemEditMode_query:
+                case frmItemEditMode.fe_AddMode:
                     DBDataSource dbDS_ODLG = CurrentForm.DataSources.DBDataSources.Item(this.PELVIVIO_ODLG);
                     // 新增操作模式下绑定Addon操作员信息
                     string Operator = Utils.GetCurrentUser().Operator;

@@ -5,6 +5,7 @@ using System.Xml;
 using SAPbouiCOM;
 using SAPbobsCOM;
 using SAPBoAddon;
+using B1AddonBase = SAPBoAddon.B1AddonBase;
 using SAPBoAddon.B1FormList;
 
 namespace BoAddonBiz_FreightForwarder.BusinessBase
@@ -217,7 +218,7 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
         {
             switch (frmEditMode)
             {
-                case frmItemEditMode.OnBeforeFormAdd:
+                case frmItemEditMode.fe_AddMode:
                     // A new quote gets one empty port line before it is added, so the child
                     // matrices have a parent to attach to.
                     SAPBoAddon.B1Assistant.Matrix.AutoAddNewLine(CurrentForm, "mtx_4", "col_f", PELVIVIO_QOT4, -1, "Lineid", "VisOrder", true, null);
@@ -235,7 +236,7 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
                     ComboBox_SelectDefault();
                     SAPBoAddon.B1Assistant.Item.SetEnabled(CurrentForm, new string[] { "7" }, true);
                     break;
-                case frmItemEditMode.OnBeforeFormOK:
+                case frmItemEditMode.fe_BrowseMode:
                     // These matrices show only the children of the selected parent row. They are
                     // emptied after save so that no rows from a stale selection stay on screen.
                     string[] matrix_array = new string[] { "mtx_1", "mtx_2", "mtx_5", "mtx_6" };
@@ -581,10 +582,10 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
             Recordset rst = (Recordset)SBOCompany.GetBusinessObject(BoObjectTypes.BoRecordset);
             Utils.ComboBox_Cargo_Initial(rst, CurrentForm, Cargo_ComboBoxUID_Field);
             Utils.ComboBox_InitialItem(rst, CurrentForm.Items.Item("321"), "Code", "Name", "@PELVIVIO_FF_BAMD");
-            Utils.InitialMatrixComboBox(typeof(Utils), SBOCompany, (Matrix)CurrentForm.Items.Item("mtx_1").Specific, "cargo_cty", "Code", "Name", "@PELVIVIO_FF_CATY");
-            Utils.InitialMatrixComboBox(typeof(Utils), SBOCompany, (Matrix)CurrentForm.Items.Item("mtx_5").Specific, "cargo_cty", "Code", "Name", "@PELVIVIO_FF_CATY");
-            Utils.InitialMatrixComboBox(typeof(Utils), SBOCompany, (Matrix)CurrentForm.Items.Item("mtx_6").Specific, "col_17", "DocCurrCod", "CurrName", "OCRN");
-            Utils.InitialMatrixComboBox(typeof(Utils), SBOCompany, (Matrix)CurrentForm.Items.Item("mtx_2").Specific, "col_17", "DocCurrCod", "CurrName", "OCRN");
+            Utils.InitialMatrixComboBox(SBOCompany, (Matrix)CurrentForm.Items.Item("mtx_1").Specific, "cargo_cty", "Code", "Name", "@PELVIVIO_FF_CATY");
+            Utils.InitialMatrixComboBox(SBOCompany, (Matrix)CurrentForm.Items.Item("mtx_5").Specific, "cargo_cty", "Code", "Name", "@PELVIVIO_FF_CATY");
+            Utils.InitialMatrixComboBox(SBOCompany, (Matrix)CurrentForm.Items.Item("mtx_6").Specific, "col_17", "DocCurrCod", "CurrName", "OCRN");
+            Utils.InitialMatrixComboBox(SBOCompany, (Matrix)CurrentForm.Items.Item("mtx_2").Specific, "col_17", "DocCurrCod", "CurrName", "OCRN");
             //根据不同类型显示不同的选择列表
             string type = string.Empty;
 
@@ -593,7 +594,7 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
             if (CurrentForm.TypeEx.Contains("_FF_"))
             {
                 type = "Air";
-                Utils.InitialMatrixComboBox(typeof(Utils), SBOCompany, (Matrix)CurrentForm.Items.Item("mtx_4").Specific, "col_23", "Code", "Name", "@PELVIVIO_FF_OASC");
+                Utils.InitialMatrixComboBox(SBOCompany, (Matrix)CurrentForm.Items.Item("mtx_4").Specific, "col_23", "Code", "Name", "@PELVIVIO_FF_OASC");
             }
 
             if (CurrentForm.TypeEx.Contains("_SE_"))
@@ -607,7 +608,7 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
             }
             // When a type is known, transport modes of that type and modes with no type are both
             // listed.
-            Utils.InitialMatrixComboBox(typeof(Utils), SBOCompany, (Matrix)CurrentForm.Items.Item("mtx_4").Specific, "col_9", "Code", "Name", "@PELVIVIO_FF_OMOT", null, null,
+            Utils.InitialMatrixComboBox(SBOCompany, (Matrix)CurrentForm.Items.Item("mtx_4").Specific, "col_9", "Code", "Name", "@PELVIVIO_FF_OMOT", null, null,
                 string.IsNullOrEmpty(type) ? null : string.Format("U_Type='{0}' or U_Type IS NULL", type));
             //航线类型
             Utils.InitialItemComboBox(SBOCompany, CurrentForm.Items.Item("326"), "Code", "Name", "@PELVIVIO_FF_DTYP", "CAST(Code AS INT)");

@@ -15,23 +15,23 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
 
         #region abstract Property
 
-        protected abstract string AVA_OSOD { get; }
+        protected abstract string PELVIVIO_OSOD { get; }
 
-        protected abstract string AVA_SOD1 { get; }
+        protected abstract string PELVIVIO_SOD1 { get; }
 
-        protected abstract string AVA_SOD2 { get; }
+        protected abstract string PELVIVIO_SOD2 { get; }
 
-        protected abstract string AVA_SOD3 { get; }
+        protected abstract string PELVIVIO_SOD3 { get; }
 
-        protected abstract string AVA_SOD4 { get; }
+        protected abstract string PELVIVIO_SOD4 { get; }
 
-        protected abstract string AVA_SOD5 { get; }
+        protected abstract string PELVIVIO_SOD5 { get; }
 
-        protected abstract string AVA_OQOT { get; }
+        protected abstract string PELVIVIO_OQOT { get; }
 
-        protected abstract string AVA_QOT3 { get; }
+        protected abstract string PELVIVIO_QOT3 { get; }
 
-        protected abstract string AVA_QOT4 { get; }
+        protected abstract string PELVIVIO_QOT4 { get; }
 
         protected abstract string TargetObject { get; }
 
@@ -55,7 +55,7 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
                     // Collects every combo box (item type 113) bound to the cargo line table,
                     // keyed by item UID with the bound field alias as value; built once from the
                     // form XML and cached.
-                    XmlNodeList nodeList = doc.ChildNodes[1].SelectNodes(string.Format("//item[@type='113']/specific/databind[@table='{0}']", AVA_SOD1));
+                    XmlNodeList nodeList = doc.ChildNodes[1].SelectNodes(string.Format("//item[@type='113']/specific/databind[@table='{0}']", PELVIVIO_SOD1));
                     foreach (XmlNode node in nodeList)
                     {
                         string uid = node.ParentNode.ParentNode.Attributes["uid"].Value;
@@ -79,7 +79,7 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
                     XmlDocument doc = new XmlDocument();
                     doc.LoadXml(CurrentForm.GetAsXML());
                     // Same as the cargo map, but for combo boxes bound to the order header table.
-                    XmlNodeList nodeList = doc.ChildNodes[1].SelectNodes(string.Format("//item[@type='113']/specific/databind[@table='{0}']", AVA_OSOD));
+                    XmlNodeList nodeList = doc.ChildNodes[1].SelectNodes(string.Format("//item[@type='113']/specific/databind[@table='{0}']", PELVIVIO_OSOD));
                     foreach (XmlNode node in nodeList)
                     {
                         string uid = node.ParentNode.ParentNode.Attributes["uid"].Value;
@@ -105,7 +105,7 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
         #region 保存前检查数据合法性
         protected override bool BeforeSaveCheckFormData()
         {
-            return Utils.CheckBusinessPartner(SBOApp, CurrentForm, AVA_OSOD, "U_CardName");
+            return Utils.CheckBusinessPartner(SBOApp, CurrentForm, PELVIVIO_OSOD, "U_CardName");
         }
         #endregion
 
@@ -114,9 +114,9 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
         {
             switch (frmEditMode)
             {
-                case frmItemEditMode.EditAdd:
+                case frmItemEditMode.fe_AddMode:
                     {
-                        DBDataSource saledatasource = CurrentForm.DataSources.DBDataSources.Item(AVA_OSOD);
+                        DBDataSource saledatasource = CurrentForm.DataSources.DBDataSources.Item(PELVIVIO_OSOD);
                         string CurrentOperator = null;
                         CurrentOperator = Utils.GetCurrentUser().Operator;
                         saledatasource.SetValue("U_Operator", saledatasource.Offset, CurrentOperator);
@@ -135,9 +135,9 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
 
             // Line counters are refreshed in every mode, because the row counts change when the
             // form moves between records.
-            Utils.ShowDBDSNum(CurrentForm, AVA_SOD1, 0, "CargoLine", "CargoTal");
-            Utils.ShowDBDSNum(CurrentForm, AVA_SOD2, 0, "ComLine", "ComTal");
-            Utils.ShowDBDSNum(CurrentForm, AVA_SOD5, 0, "FileLine", "FileTal");
+            Utils.ShowDBDSNum(CurrentForm, PELVIVIO_SOD1, 0, "CargoLine", "CargoTal");
+            Utils.ShowDBDSNum(CurrentForm, PELVIVIO_SOD2, 0, "ComLine", "ComTal");
+            Utils.ShowDBDSNum(CurrentForm, PELVIVIO_SOD5, 0, "FileLine", "FileTal");
         }
         #endregion
 
@@ -222,8 +222,8 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
                     case "1287":
                         {
                             //复制时清空报价单号
-                            CurrentForm.DataSources.DBDataSources.Item(AVA_OSOD).SetValue("U_PriceSheetNo", 0, "");
-                            CurrentForm.DataSources.DBDataSources.Item(AVA_SOD5).Clear();
+                            CurrentForm.DataSources.DBDataSources.Item(PELVIVIO_OSOD).SetValue("U_PriceSheetNo", 0, "");
+                            CurrentForm.DataSources.DBDataSources.Item(PELVIVIO_SOD5).Clear();
                             break;
                         }
                 }
@@ -235,10 +235,10 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
         private void CopyFrom(SAPBoAddon.B1AddonBase.B1ChooseFormList pVal)
         {
             var escDocEntry = ((SAPbouiCOM.DataTable)pVal.SelectedObjects).GetValue("DocEntry", 0).ToString();
-            DBDataSource osod = CurrentForm.DataSources.DBDataSources.Item(AVA_OSOD);
-            DBDataSource sod1 = CurrentForm.DataSources.DBDataSources.Item(AVA_SOD1);
-            DBDataSource oqot = CurrentForm.DataSources.DBDataSources.Item(AVA_OQOT);
-            DBDataSource qot3 = CurrentForm.DataSources.DBDataSources.Item(AVA_QOT3);
+            DBDataSource osod = CurrentForm.DataSources.DBDataSources.Item(PELVIVIO_OSOD);
+            DBDataSource sod1 = CurrentForm.DataSources.DBDataSources.Item(PELVIVIO_SOD1);
+            DBDataSource oqot = CurrentForm.DataSources.DBDataSources.Item(PELVIVIO_OQOT);
+            DBDataSource qot3 = CurrentForm.DataSources.DBDataSources.Item(PELVIVIO_QOT3);
 
             SAPbouiCOM.Conditions conditions = new SAPbouiCOM.Conditions();
             SAPbouiCOM.Condition condition = conditions.Add();
@@ -249,7 +249,7 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
             qot3.Query(conditions);
             // The order's DocEntry is read before the copy and put back through hardMapping, so
             // copying header fields never overwrites the order's own key with the quotation's.
-            string orderEntry = CurrentForm.DataSources.DBDataSources.Item(AVA_OSOD).GetValue("DocEntry", 0).Trim();
+            string orderEntry = CurrentForm.DataSources.DBDataSources.Item(PELVIVIO_OSOD).GetValue("DocEntry", 0).Trim();
             Dictionary<string, object> hardMapping = new Dictionary<string, object>();
             hardMapping.Add("DocEntry", orderEntry);
             hardMapping.Add("DocNum", orderEntry);
@@ -284,7 +284,7 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
             Utils.CopyDBDS(qot3, sod1, MatrixhardMapping, null, null, false);
             //初始化单位
             InitialUnit();
-            Utils.MaterialSum(CurrentForm, AVA_OSOD, AVA_SOD1, SumMapping);
+            Utils.MaterialSum(CurrentForm, PELVIVIO_OSOD, PELVIVIO_SOD1, SumMapping);
             SerialNumber.GetInstance().GetSerialNumberByProc(CurrentForm);
         }
         #endregion
@@ -293,7 +293,7 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
         {
             string NoUnitName = string.Empty;
             string WeightUnitName = string.Empty;//重量单位
-            DBDataSource SalseOrder = CurrentForm.DataSources.DBDataSources.Item(AVA_OSOD);
+            DBDataSource SalseOrder = CurrentForm.DataSources.DBDataSources.Item(PELVIVIO_OSOD);
             // Only units whose combo box is actually on the form are defaulted, because the loop
             // runs over the bound combo boxes.
             foreach (KeyValuePair<string, string> child in Cargo_ComboBoxUID_Field)
@@ -303,7 +303,7 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
                     //数量单位
                     case "U_QuantityUnit":
                         {
-                            NoUnitName = Utils.ComboBox_SelectDefault("Code", "Name", "@AVA_FF_OPRI", string.Empty, "U_Type = 'Number'");
+                            NoUnitName = Utils.ComboBox_SelectDefault("Code", "Name", "@PELVIVIO_FF_OPRI", string.Empty, "U_Type = 'Number'");
                             SalseOrder.SetValue(child.Value, SalseOrder.Offset, NoUnitName);
                             break;
                         }
@@ -317,7 +317,7 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
                             // is queried once and reused for the second field.
                             if (string.IsNullOrEmpty(WeightUnitName))
                             {
-                                WeightUnitName = Utils.ComboBox_SelectDefault("Code", "Name", "@AVA_FF_OPRI", string.Empty, "U_Type = 'Weight'");
+                                WeightUnitName = Utils.ComboBox_SelectDefault("Code", "Name", "@PELVIVIO_FF_OPRI", string.Empty, "U_Type = 'Weight'");
                             }
                             NoUnitName = WeightUnitName;
                             SalseOrder.SetValue(child.Value, SalseOrder.Offset, NoUnitName);
@@ -327,7 +327,7 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
                     //体积单位
                     case "U_VolumeUnit":
                         {
-                            NoUnitName = Utils.ComboBox_SelectDefault("Code", "Name", "@AVA_FF_OPRI", string.Empty, "U_Type = 'Volume'");
+                            NoUnitName = Utils.ComboBox_SelectDefault("Code", "Name", "@PELVIVIO_FF_OPRI", string.Empty, "U_Type = 'Volume'");
                             SalseOrder.SetValue(child.Value, SalseOrder.Offset, NoUnitName);
                             break;
                         }
@@ -356,7 +356,7 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
             rs.DoQuery(sbo);
             #endregion
 
-            DBDataSource tmpDBDS = CurrentForm.DataSources.DBDataSources.Item(AVA_OSOD);
+            DBDataSource tmpDBDS = CurrentForm.DataSources.DBDataSources.Item(PELVIVIO_OSOD);
             // The order takes the next object key as its DocEntry before the quotation is copied,
             // because the copied lines and the selection list are tied to this entry.
             tmpDBDS.SetValue("DocEntry", 0, rs.Fields.Item("AutoKey").Value.ToString());
@@ -375,21 +375,21 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
             // U_Status and U_SerialNum are skipped so the new order keeps its own status and gets
             // its own serial number; the mapping carries the quotation entry, its serial number
             // and salesperson into the order's base entry, quote number and business man fields.
-            Utils.CopyDBDS(frm.DataSources.DBDataSources.Item(AVA_OQOT), tmpDBDS, null, escFieldMapping, mapping, true);
+            Utils.CopyDBDS(frm.DataSources.DBDataSources.Item(PELVIVIO_OQOT), tmpDBDS, null, escFieldMapping, mapping, true);
             Dictionary<string, string> MutableMapping = new Dictionary<string, string>();
 
             // The mapping is empty, so cargo lines copy only fields that share a name between the
             // quotation and order line tables.
-            Utils.CopyDBDS(frm.DataSources.DBDataSources.Item(AVA_QOT3), CurrentForm.DataSources.DBDataSources.Item(AVA_SOD1), null, null, MutableMapping, false);
+            Utils.CopyDBDS(frm.DataSources.DBDataSources.Item(PELVIVIO_QOT3), CurrentForm.DataSources.DBDataSources.Item(PELVIVIO_SOD1), null, null, MutableMapping, false);
 
             // Units are set after the copy so they override whatever units came from the
             // quotation; totals are then summed from the copied lines.
             InitialUnit();
-            Utils.MaterialSum(CurrentForm, AVA_OSOD, AVA_SOD1, SumMapping);
+            Utils.MaterialSum(CurrentForm, PELVIVIO_OSOD, PELVIVIO_SOD1, SumMapping);
             // The cargo value currency is set after InitialUnit, otherwise InitialUnit would
             // replace it with the default currency.
-            tmpDBDS.SetValue("U_CargoValueUnit", tmpDBDS.Offset, frm.DataSources.DBDataSources.Item(AVA_QOT3).GetValue("U_Currency", 0).Trim());
-            tmpDBDS.SetValue("U_TransportType", 0, frm.DataSources.DBDataSources.Item(AVA_QOT4).GetValue("U_TransportMode", 0).Trim());
+            tmpDBDS.SetValue("U_CargoValueUnit", tmpDBDS.Offset, frm.DataSources.DBDataSources.Item(PELVIVIO_QOT3).GetValue("U_Currency", 0).Trim());
+            tmpDBDS.SetValue("U_TransportType", 0, frm.DataSources.DBDataSources.Item(PELVIVIO_QOT4).GetValue("U_TransportMode", 0).Trim());
             // Fields that are disabled for a new order are disabled again here, since the copy
             // fills them while the form is still in add mode.
             SAPBoAddon.B1Assistant.Item.SetEnabled(CurrentForm, FormSetting.FormModeSetting.itmNewModeDisable, false);
@@ -407,8 +407,8 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
             {
                 String strkeys = "选择:1;:0;订单号:1;客户编码:1;客户名称:1";//控制显示那些字段
 
-                SAPbouiCOM.Form DeliverDepartmentfrm = SAPBoAddon.B1Assistant.Form.LoadToSBOApplciation(System.Windows.Forms.Application.StartupPath + "\\Form\\AVA_FF_SalesOrderListForm.srf", "", true, -1);
-                string orderEntry = oForm.DataSources.DBDataSources.Item(AVA_OSOD).GetValue("DocEntry", 0);
+                SAPbouiCOM.Form DeliverDepartmentfrm = SAPBoAddon.B1Assistant.Form.LoadToSBOApplciation(System.Windows.Forms.Application.StartupPath + "\\Form\\PELVIVIO_FF_SalesOrderListForm.srf", "", true, -1);
+                string orderEntry = oForm.DataSources.DBDataSources.Item(PELVIVIO_OSOD).GetValue("DocEntry", 0);
                 // The list form is frozen while it is filled and unfrozen only when the grid is
                 // ready.
                 DeliverDepartmentfrm.Freeze(true);
@@ -420,7 +420,7 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
                 DeliverDepartmentfrm.Items.Item("Grid").Enabled = true;
                 SAPbouiCOM.DataTable kf = DeliverDepartmentfrm.DataSources.DataTables.Add("dt");
                 // Both arguments have quotes doubled because they are placed in the SQL text.
-                string str = string.Format("EXEC [AVA_SP_FilterSalesOrder] '{0}','{1}'", (orderEntry ?? string.Empty).Replace("'", "''"), AVA_OSOD.Replace("'", "''"));
+                string str = string.Format("EXEC [PELVIVIO_SP_FilterSalesOrder] '{0}','{1}'", (orderEntry ?? string.Empty).Replace("'", "''"), PELVIVIO_OSOD.Replace("'", "''"));
                 kf.ExecuteQuery(str);
                 oGrid.DataTable = kf;
                 string[] keys = strkeys.Split(';');
@@ -475,7 +475,7 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
         private void GetSlpName()
         {
             DBDataSource item = null;
-            item = CurrentForm.DataSources.DBDataSources.Item(AVA_OSOD);
+            item = CurrentForm.DataSources.DBDataSources.Item(PELVIVIO_OSOD);
             Recordset temRec = SBOCompany.GetBusinessObject(BoObjectTypes.BoRecordset);
             // The salesperson comes from the job title of the employee linked to the current user;
             // if no employee matches, U_SlpCode is left as it is.
@@ -499,7 +499,7 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
             Utils.ComboBox_Main_Initial(oRecordset, CurrentForm, SalesOrder_ComboBoxUID_Field);
             // Document types are ordered by their code as a number, so for example 10 sorts after
             // 9.
-            Utils.InitialItemComboBox(SBOCompany, CurrentForm.Items.Item("324"), "Code", "Name", "@AVA_FF_DTYP", "CAST(Code AS INT)", null, null, true, true, true);
+            Utils.InitialItemComboBox(SBOCompany, CurrentForm.Items.Item("324"), "Code", "Name", "@PELVIVIO_FF_DTYP", "CAST(Code AS INT)", null, null, true, true, true);
         }
         private void ComboBox_SelectDefault()
         {
@@ -508,8 +508,8 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
             CurrentForm.Freeze(true);
             try
             {
-                Utils.ComboBox_Main_SelectDefault(CurrentForm, AVA_OSOD, SalesOrder_ComboBoxUID_Field);
-                Utils.ComboBox_Cargo_SelectDefault(CurrentForm, Cargo_ComboBoxUID_Field, AVA_SOD1);
+                Utils.ComboBox_Main_SelectDefault(CurrentForm, PELVIVIO_OSOD, SalesOrder_ComboBoxUID_Field);
+                Utils.ComboBox_Cargo_SelectDefault(CurrentForm, Cargo_ComboBoxUID_Field, PELVIVIO_SOD1);
                 CurrentForm.Refresh();
             }
             catch (Exception ex)
