@@ -1,8 +1,9 @@
 // Stand-in for the ERP client (the host of the add-on), in-process: the connection to it (SboGuiApi),
-// its one Application, the client's Company (login context for the DI API, the shared DI company),
-// the status bar and the message box. Status-bar texts and message boxes are written to standard
-// output; a message box answers its default button. The client is logged on as the user named by
-// appSetting CompanyUser (the ERP's default user "manager" when none is set).
+// its one Application (forms, menus, the events it raises), the client's Company (login context for
+// the DI API, the shared DI company), the status bar and the message box. Status-bar texts and message
+// boxes are written to standard output; a message box answers its default button. Once the add-on has
+// its Application, the user's gestures are read from standard input (Commands.cs). The client is
+// logged on as the user named by appSetting CompanyUser (the ERP's default user "manager" when none is set).
 using System;
 using System.Configuration;
 
@@ -22,6 +23,7 @@ namespace SAPbouiCOM
         public Application GetApplication(int Index = -1)
         {
             if (connectionString == null) throw new InvalidOperationException("Not connected to the client: call Connect first.");
+            Commands.Start();
             return Application.Instance;
         }
     }
@@ -49,7 +51,8 @@ namespace SAPbouiCOM
             Company = new Company();
             StatusBar = new StatusBar(this);
             Forms = new Forms();
-            Menus = new Menus();
+            Menus = new Menus(null);
+            ClientActions.ClientMenus(Menus);
             Language = BoLanguages.ln_Chinese;
         }
 
@@ -88,6 +91,49 @@ namespace SAPbouiCOM
             if (handler != null) handler(text, type);
         }
 
+        /// <summary>Raises an item event; false when a handler answered BubbleEvent False.</summary>
+        internal bool RaiseItemEvent(ClientEvent e)
+        {
+            bool bubble = true;
+            var handler = ItemEvent;
+            ItemEvent pVal = e;
+            if (handler != null) handler(e.FormUID, ref pVal, ref bubble);
+            return bubble;
+        }
+
+        internal bool RaiseMenuEvent(ClientEvent e)
+        {
+            bool bubble = true;
+            var handler = MenuEvent;
+            MenuEvent pVal = e;
+            if (handler != null) handler(ref pVal, ref bubble);
+            return bubble;
+        }
+
+        internal bool RaiseFormDataEvent(ClientEvent e)
+        {
+            bool bubble = true;
+            var handler = FormDataEvent;
+            BusinessObjectInfo pVal = e;
+            if (handler != null) handler(ref pVal, ref bubble);
+            return bubble;
+        }
+
+        internal bool RaiseRightClickEvent(ClientEvent e)
+        {
+            bool bubble = true;
+            var handler = RightClickEvent;
+            ContextMenuInfo pVal = e;
+            if (handler != null) handler(ref pVal, ref bubble);
+            return bubble;
+        }
+
+        internal void RaiseAppEvent(BoAppEventTypes type)
+        {
+            var handler = AppEvent;
+            if (handler != null) handler(type);
+        }
+
         public dynamic CreateObject(BoCreatableObjectType Type)
         {
             switch (Type)
@@ -98,12 +144,26 @@ namespace SAPbouiCOM
             throw new NotSupportedException("Object type " + Type + " is not offered by the client stand-in.");
         }
 
-        public void ActivateMenuItem(string MenuUID) { Menus.Item(MenuUID).Activate(); }
+        public void ActivateMenuItem(string MenuUID) { ClientActions.ActivateMenu(MenuUID); }
 
-        /// <summary>Forms from XML come with the client's forms (a later part of the stand-in).</summary>
-        public void LoadBatchActions(ref string XmlStr) { throw new NotSupportedException("Loading forms is not offered by the client stand-in yet."); }
+        private string batchResult = "<Result><errors/></Result>";
 
-        public string GetLastBatchResults() { return "<Result><errors/></Result>"; }
+        /// <summary>Loads the forms of form XML (see FormXml.cs); a failure is thrown and kept for GetLastBatchResults.</summary>
+        public void LoadBatchActions(ref string XmlStr)
+        {
+            try
+            {
+                FormXml.Load(XmlStr);
+                batchResult = "<Result><errors/></Result>";
+            }
+            catch (Exception ex)
+            {
+                batchResult = "<Result><errors><error code=\"-1\" descr=\"" + System.Security.SecurityElement.Escape(ex.Message) + "\"/></errors></Result>";
+                throw;
+            }
+        }
+
+        public string GetLastBatchResults() { return batchResult; }
     }
 
     /// <summary>The client's company: the logged-on user, the server's clock, the DI login context.</summary>

@@ -1,18 +1,74 @@
-// Stand-in for the ERP client's UI API: a form's data sources (database, user, data tables) and the
-// matrix and grid items that show them. Declared with plain working bodies (values kept in memory);
-// querying the company database into them comes with a later part of the stand-in.
+// Stand-in for the ERP client's UI API: a form's data sources and the matrix and grid items that show
+// them. A DBDataSource holds rows of one table of the company database (Query reads them through the
+// client's DI company, stubs/SAPbobsCOM), values as the client gives them: text, numbers in invariant
+// form, dates as yyyyMMdd. A DataTable holds the typed rows of a query or of columns added to it. A
+// matrix keeps its own cells; LoadFromDataSource/FlushToDataSource and GetLineData/SetLineData copy
+// them from and to the data sources its columns are bound to.
 using System;
 using System.Collections;
 using System.Collections.Generic;
+using System.Globalization;
 using System.Linq;
 
 namespace SAPbouiCOM
 {
+    /// <summary>The company database as the client reaches it: its own DI company.</summary>
+    internal static class Db
+    {
+        internal static SAPbobsCOM.Company Company { get { return Application.Instance.Company.GetDICompany(); } }
+        internal static System.Data.DataTable Query(string sql, params object[] args) { return Company.Query(sql, args); }
+        internal static int Execute(string sql, params object[] args) { return Company.Execute(sql, args); }
+        internal static string Quote(string table) { return "[" + table.Replace("]", "]]") + "]"; }
+
+        /// <summary>A database value as a data source shows it.</summary>
+        internal static string Text(object v)
+        {
+            if (v == null || v is DBNull) return string.Empty;
+            if (v is DateTime) return ((DateTime)v).ToString("yyyyMMdd", CultureInfo.InvariantCulture);
+            if (v is byte[]) return System.Text.Encoding.UTF8.GetString((byte[])v);
+            return Convert.ToString(v, CultureInfo.InvariantCulture);
+        }
+
+        /// <summary>A data source's text as a value of a field's type; empty as NULL.</summary>
+        internal static object Value(string s, BoFieldsType type)
+        {
+            s = (s ?? string.Empty).Trim();
+            if (s.Length == 0) return DBNull.Value;
+            switch (type)
+            {
+                case BoFieldsType.ft_Date:
+                    DateTime d;
+                    if (DateTime.TryParseExact(s, "yyyyMMdd", CultureInfo.InvariantCulture, DateTimeStyles.None, out d)) return d;
+                    return DateTime.Parse(s, CultureInfo.InvariantCulture);
+                case BoFieldsType.ft_Integer:
+                case BoFieldsType.ft_ShortNumber:
+                    return Convert.ToInt64(Convert.ToDouble(s, CultureInfo.InvariantCulture));
+                case BoFieldsType.ft_Float:
+                case BoFieldsType.ft_Quantity:
+                case BoFieldsType.ft_Price:
+                case BoFieldsType.ft_Rate:
+                case BoFieldsType.ft_Measure:
+                case BoFieldsType.ft_Sum:
+                case BoFieldsType.ft_Percent:
+                    return Convert.ToDouble(s, CultureInfo.InvariantCulture);
+            }
+            return s;
+        }
+
+        internal static BoFieldsType TypeOf(Type t)
+        {
+            if (t == typeof(int) || t == typeof(long) || t == typeof(short) || t == typeof(byte)) return BoFieldsType.ft_Integer;
+            if (t == typeof(double) || t == typeof(decimal) || t == typeof(float)) return BoFieldsType.ft_Float;
+            if (t == typeof(DateTime)) return BoFieldsType.ft_Date;
+            return BoFieldsType.ft_AlphaNumeric;
+        }
+    }
+
     public class DataSource
     {
-        public DataSource()
+        internal DataSource(Form form)
         {
-            DBDataSources = new DBDataSources();
+            DBDataSources = new DBDataSources(form);
             UserDataSources = new UserDataSources();
             DataTables = new DataTables();
         }
@@ -24,10 +80,22 @@ namespace SAPbouiCOM
 
     public class DBDataSources : IEnumerable
     {
+        private readonly Form form;
         internal readonly Keyed<DBDataSource> Entries = new Keyed<DBDataSource>();
+
+        internal DBDataSources(Form form) { this.form = form; }
+
         public int Count { get { return Entries.Count; } }
         public DBDataSource Item(object Index) { return Entries.Find(Index); }
         public IEnumerator GetEnumerator() { return Entries.GetEnumerator(); }
+
+        /// <summary>A data source over a table of the company database, with one empty record.</summary>
+        public DBDataSource Add(string TableName)
+        {
+            var ds = Entries.Put(TableName, new DBDataSource(TableName));
+            ds.InsertRecord(0);
+            return ds;
+        }
     }
 
     /// <summary>Rows of one table, a value a field (by name or position) and row.</summary>
@@ -35,10 +103,12 @@ namespace SAPbouiCOM
     {
         private readonly List<string[]> rows = new List<string[]>();
 
-        public DBDataSource(string tableName, IEnumerable<Field> fields)
+        internal DBDataSource(string tableName)
         {
             TableName = tableName;
-            Fields = new Fields(fields.ToList());
+            var schema = Db.Query("SELECT * FROM " + Db.Quote(tableName) + " WHERE 1 = 0");
+            Fields = new Fields(schema.Columns.Cast<System.Data.DataColumn>()
+                .Select(c => new Field(c.ColumnName, Db.TypeOf(c.DataType), c.MaxLength > 0 ? c.MaxLength : 254)).ToList());
         }
 
         public string TableName { get; private set; }
@@ -46,12 +116,31 @@ namespace SAPbouiCOM
         public int Offset { get; set; }
         public int Size { get { return rows.Count; } }
 
-        public void Query(Conditions Conds = null) { throw new NotSupportedException("Querying data sources is not offered by the client stand-in yet."); }
+        /// <summary>Reads the rows that meet the conditions (all rows without), in the order of their lines or keys.</summary>
+        public void Query(Conditions Conds = null)
+        {
+            var args = new List<object>();
+            string where = Conds == null ? string.Empty : Conds.Where(args);
+            string order = new[] { "LineId", "DocEntry", "Code" }.FirstOrDefault(f => Fields.Has(f));
+            var table = Db.Query("SELECT * FROM " + Db.Quote(TableName) + (where.Length > 0 ? " WHERE " + where : string.Empty)
+                + (order != null ? " ORDER BY " + order : string.Empty), args.ToArray());
+            rows.Clear();
+            foreach (System.Data.DataRow r in table.Rows)
+                rows.Add(Enumerable.Range(0, Fields.Count).Select(i => table.Columns.Contains(Fields.Item(i).Name) ? Db.Text(r[Fields.Item(i).Name]) : string.Empty).ToArray());
+            Offset = 0;
+        }
+
         public void Clear() { rows.Clear(); Offset = 0; }
-        public void RemoveRecord(int RecordNumber) { rows.RemoveAt(RecordNumber); }
-        public void InsertRecord(int Position) { rows.Insert(Math.Min(Math.Max(Position, 0), rows.Count), new string[Fields.Count].Select(v => string.Empty).ToArray()); }
-        public void SetValue(object Index, int RecordNumber, string newVal) { rows[RecordNumber][Fields.IndexOf(Index)] = newVal ?? string.Empty; }
-        public string GetValue(object Index, int RecordNumber) { return rows[RecordNumber][Fields.IndexOf(Index)]; }
+        public void RemoveRecord(int RecordNumber) { rows.RemoveAt(RecordNumber); if (Offset >= rows.Count) Offset = Math.Max(rows.Count - 1, 0); }
+        public void InsertRecord(int Position) { rows.Insert(Math.Min(Math.Max(Position, 0), rows.Count), Enumerable.Repeat(string.Empty, Fields.Count).ToArray()); }
+        public void SetValue(object Index, int RecordNumber, string newVal) { Row(RecordNumber)[Fields.IndexOf(Index)] = newVal ?? string.Empty; }
+        public string GetValue(object Index, int RecordNumber) { return Row(RecordNumber)[Fields.IndexOf(Index)]; }
+
+        private string[] Row(int record)
+        {
+            if (record < 0 || record >= rows.Count) throw new ArgumentOutOfRangeException("RecordNumber", "Record " + record + " of " + TableName + " is out of range (size " + rows.Count + ").");
+            return rows[record];
+        }
     }
 
     public class Fields : IFields
@@ -63,6 +152,7 @@ namespace SAPbouiCOM
         public int Count { get { return list.Count; } }
         public Field Item(object Index) { return list[IndexOf(Index)]; }
         public IEnumerator GetEnumerator() { return list.GetEnumerator(); }
+        internal bool Has(string name) { return list.Any(f => string.Equals(f.Name, name, StringComparison.OrdinalIgnoreCase)); }
 
         internal int IndexOf(object Index)
         {
@@ -96,16 +186,18 @@ namespace SAPbouiCOM
 
         public UserDataSource Add(string UID, BoDataType DataType, int Length = 10)
         {
-            return Entries.Put(UID, new UserDataSource { UID = UID, DataType = DataType, Length = Length, Value = string.Empty });
+            return Entries.Put(UID, new UserDataSource { UID = UID, DataType = DataType, Length = Length });
         }
     }
 
     public class UserDataSource
     {
+        private string value = string.Empty;
+
         public string UID { get; internal set; }
         public BoDataType DataType { get; internal set; }
         internal int Length { get; set; }
-        public string Value { get; set; }
+        public string Value { get { return value; } set { this.value = value ?? string.Empty; } }
         public string ValueEx { get { return Value; } set { Value = value; } }
     }
 
@@ -139,7 +231,20 @@ namespace SAPbouiCOM
         public dynamic GetValue(object Column, int rowIndex) { return Columns.Item(Column).Cells.Item(rowIndex).Value; }
         public void SetValue(object Column, int rowIndex, object Value) { Columns.Item(Column).Cells.Item(rowIndex).Value = Value; }
 
-        public void ExecuteQuery(string QueryStr) { throw new NotSupportedException("Queries into data tables are not offered by the client stand-in yet."); }
+        /// <summary>Runs the query on the company database: its columns and rows replace the table's.</summary>
+        public void ExecuteQuery(string QueryStr)
+        {
+            var result = Db.Query(QueryStr);
+            Clear();
+            foreach (System.Data.DataColumn c in result.Columns)
+                Columns.Add(c.ColumnName, Db.TypeOf(c.DataType), c.MaxLength > 0 ? c.MaxLength : 254);
+            foreach (System.Data.DataRow r in result.Rows)
+            {
+                Rows.Add();
+                for (int i = 0; i < result.Columns.Count; i++)
+                    SetValue(i, Rows.Count - 1, SAPbobsCOM.Field.Plain(r[i], result.Columns[i].DataType));
+            }
+        }
 
         public string SerializeAsXML(BoDataTableXmlSelect XmlSelect)
         {
@@ -148,7 +253,7 @@ namespace SAPbouiCOM
             {
                 sb.Append("<Row><Cells>");
                 foreach (DataColumn c in Columns.List)
-                    sb.Append("<Cell><ColumnUid>" + c.Name + "</ColumnUid><Value>" + System.Security.SecurityElement.Escape(Convert.ToString(c.Cells.Item(r).Value)) + "</Value></Cell>");
+                    sb.Append("<Cell><ColumnUid>" + c.Name + "</ColumnUid><Value>" + System.Security.SecurityElement.Escape(Convert.ToString(c.Cells.Item(r).Value, CultureInfo.InvariantCulture)) + "</Value></Cell>");
                 sb.Append("</Cells></Row>");
             }
             return sb.Append("</Rows></DataTable>").ToString();
@@ -188,6 +293,7 @@ namespace SAPbouiCOM
 
         public DataColumn Add(string UID, BoFieldsType ColFieldType, int DataSize = 254)
         {
+            if (List.Any(x => x.Name == UID)) throw new ArgumentException("Column '" + UID + "' already exists.");
             var c = new DataColumn(UID, ColFieldType, DataSize);
             for (int r = 0; r < table.Rows.Count; r++) c.Cells.Values.Add(null);
             List.Add(c);
@@ -215,7 +321,12 @@ namespace SAPbouiCOM
     {
         internal readonly List<object> Values = new List<object>();
 
-        public DataCell Item(object Index) { return new DataCell(this, Convert.ToInt32(Index)); }
+        public DataCell Item(object Index)
+        {
+            int row = Convert.ToInt32(Index);
+            if (row < 0 || row >= Values.Count) throw new ArgumentOutOfRangeException("Index", "Row " + row + " is out of range.");
+            return new DataCell(this, row);
+        }
     }
 
     public class DataCell
@@ -235,11 +346,11 @@ namespace SAPbouiCOM
     public class DataRows : IDataRows
     {
         private readonly DataTable table;
+        private int count;
 
         internal DataRows(DataTable table) { this.table = table; }
 
         public int Count { get { return table.Columns.List.Count == 0 ? count : table.Columns.List[0].Cells.Values.Count; } }
-        private int count;
         public int Offset { get; set; }
 
         public void Add(int Count = 1)
@@ -258,28 +369,46 @@ namespace SAPbouiCOM
         {
             foreach (var c in table.Columns.List) c.Cells.Values.Clear();
             count = 0;
+            Offset = 0;
         }
     }
 
-    /// <summary>A matrix: columns of cells, rows of values bound to data sources.</summary>
+    /// <summary>A matrix: columns of cells, rows 1-based, each row its own values a column.</summary>
     public class Matrix : IMatrix
     {
         private readonly List<int> selected = new List<int>();
+        internal readonly List<Dictionary<string, string>> Rows = new List<Dictionary<string, string>>();
+        private CellPosition focus = new CellPosition();
 
-        public Matrix()
+        internal Matrix(Item item)
         {
-            Columns = new Columns();
+            Item = item;
+            Columns = new Columns(this);
             CommonSetting = new CommonSetting();
         }
 
+        internal Item Item { get; private set; }
+        internal Form Form { get { return Item.Form; } }
         public Columns Columns { get; private set; }
-        public int RowCount { get; private set; }
-        public int VisualRowCount { get { return RowCount; } }
+        public int RowCount { get { return Rows.Count; } }
+        public int VisualRowCount { get { return Rows.Count; } }
         public CommonSetting CommonSetting { get; private set; }
 
-        public void AddRow(int RowCount = 1, int Position = -1) { this.RowCount += RowCount; }
-        public void DeleteRow(int RowNum) { if (RowCount > 0) RowCount--; selected.Remove(RowNum); }
-        public void Clear() { RowCount = 0; selected.Clear(); }
+        /// <summary>Adds empty rows after row Position (at the end when Position is -1 or past the last row).</summary>
+        public void AddRow(int RowCount = 1, int Position = -1)
+        {
+            int at = Position < 0 || Position > Rows.Count ? Rows.Count : Position;
+            for (int i = 0; i < RowCount; i++) Rows.Insert(at, new Dictionary<string, string>());
+        }
+
+        public void DeleteRow(int RowNum)
+        {
+            Rows.RemoveAt(RowIndex(RowNum));
+            selected.Remove(RowNum);
+            for (int i = 0; i < selected.Count; i++) if (selected[i] > RowNum) selected[i]--;
+        }
+
+        public void Clear() { Rows.Clear(); selected.Clear(); }
         public void AutoResizeColumns() { }
 
         public void SelectRow(int RowNum, bool Select, bool MultiSelect)
@@ -298,16 +427,76 @@ namespace SAPbouiCOM
             return -1;
         }
 
-        public void GetLineData(int RowNum) { }
-        public void SetLineData(int RowNum) { }
-        public void LoadFromDataSource() { }
-        public void LoadFromDataSourceEx(bool bRebuildMatrix = false) { }
-        public void FlushToDataSource() { }
+        /// <summary>Copies a row's cells into its data sources: DB-bound columns at each source's Offset, user-bound ones to the source.</summary>
+        public void GetLineData(int RowNum)
+        {
+            RowIndex(RowNum);
+            foreach (Column c in Columns)
+            {
+                if (!c.Bound) continue;
+                if (c.DataBind.TableName == "") Form.DataSources.UserDataSources.Item(c.DataBind.Alias).Value = c.Cell(RowNum);
+                else { var ds = c.Source; ds.SetValue(c.DataBind.Alias, ds.Offset, c.Cell(RowNum)); }
+            }
+        }
+
+        /// <summary>Copies the data sources' values (DB sources at their Offset) into a row's cells.</summary>
+        public void SetLineData(int RowNum)
+        {
+            RowIndex(RowNum);
+            foreach (Column c in Columns)
+            {
+                if (!c.Bound) continue;
+                c.SetCell(RowNum, c.DataBind.TableName == "" ? Form.DataSources.UserDataSources.Item(c.DataBind.Alias).Value : c.Source.GetValue(c.DataBind.Alias, c.Source.Offset));
+            }
+        }
+
+        /// <summary>Shows the records of the DB data source the columns are bound to, one row a record.</summary>
+        public void LoadFromDataSource()
+        {
+            var ds = Source;
+            if (ds == null) return;
+            while (Rows.Count > ds.Size) Rows.RemoveAt(Rows.Count - 1);
+            while (Rows.Count < ds.Size) Rows.Add(new Dictionary<string, string>());
+            selected.RemoveAll(r => r > Rows.Count);
+            for (int r = 1; r <= Rows.Count; r++)
+                foreach (Column c in Columns)
+                    if (c.Bound) c.SetCell(r, c.DataBind.TableName == "" ? Form.DataSources.UserDataSources.Item(c.DataBind.Alias).Value : c.Source.GetValue(c.DataBind.Alias, r - 1));
+        }
+
+        public void LoadFromDataSourceEx(bool bRebuildMatrix = false) { LoadFromDataSource(); }
+
+        /// <summary>Writes the rows back into the DB data source: one record a row, the records after the last row dropped.</summary>
+        public void FlushToDataSource()
+        {
+            var ds = Source;
+            if (ds == null) return;
+            while (ds.Size > Rows.Count) ds.RemoveRecord(ds.Size - 1);
+            while (ds.Size < Rows.Count) ds.InsertRecord(ds.Size);
+            for (int r = 1; r <= Rows.Count; r++)
+                foreach (Column c in Columns)
+                    if (c.Bound && c.Source == ds) ds.SetValue(c.DataBind.Alias, r - 1, c.Cell(r));
+        }
+
+        /// <summary>The DB data source the matrix shows: that of its first DB-bound column.</summary>
+        internal DBDataSource Source
+        {
+            get
+            {
+                var c = Columns.Cast<Column>().FirstOrDefault(x => x.Bound && x.DataBind.TableName != "");
+                return c == null ? null : c.Source;
+            }
+        }
+
         public dynamic GetCellSpecific(object vClumnIndex, int lRowIndex) { return Columns.Item(vClumnIndex).Cells.Item(lRowIndex).Specific; }
-        public void SetCellWithoutValidation(int RowNum, string strColUID, string Value) { Columns.Item(strColUID).Cells.Item(RowNum).Specific.Value = Value; }
+        public void SetCellWithoutValidation(int RowNum, string strColUID, string Value) { Columns.Item(strColUID).SetCell(RowNum, Value); }
         public CellPosition GetCellFocus() { return focus; }
         public void SetCellFocus(int rowIndex, int ColumnIndex) { focus = new CellPosition { rowIndex = rowIndex, ColumnIndex = ColumnIndex }; }
-        private CellPosition focus = new CellPosition();
+
+        internal int RowIndex(int row)
+        {
+            if (row < 1 || row > Rows.Count) throw new ArgumentOutOfRangeException("RowNum", "Row " + row + " is out of range (" + Rows.Count + " rows).");
+            return row - 1;
+        }
     }
 
     public class CellPosition
@@ -324,69 +513,126 @@ namespace SAPbouiCOM
 
     public class Columns : IEnumerable
     {
+        private readonly Matrix matrix;
         internal readonly Keyed<Column> Entries = new Keyed<Column>();
+
+        internal Columns(Matrix matrix) { this.matrix = matrix; }
+
         public int Count { get { return Entries.Count; } }
         public Column Item(object Index) { return Entries.Find(Index); }
         public IEnumerator GetEnumerator() { return Entries.GetEnumerator(); }
+        internal Column Add(string uid, BoFormItemTypes type) { return Entries.Put(uid, new Column(matrix, uid, type)); }
     }
 
     public class Column
     {
-        public Column(string uid, BoFormItemTypes type)
+        private readonly Matrix matrix;
+
+        internal Column(Matrix matrix, string uid, BoFormItemTypes type)
         {
+            this.matrix = matrix;
             UniqueID = uid;
             Type = type;
+            Title = ChooseFromListUID = ChooseFromListAlias = string.Empty;
             Visible = Editable = true;
             DataBind = new DataBind();
             ValidValues = new ValidValues();
-            Cells = new Cells(type);
+            Cells = new Cells(this);
+            ValOn = "Y";
+            ValOff = "N";
+            if (type == BoFormItemTypes.it_LINKED_BUTTON) ExtendedObject = new LinkedButton();
         }
 
+        internal Matrix Matrix { get { return matrix; } }
         public string UniqueID { get; private set; }
         public BoFormItemTypes Type { get; private set; }
         public string Title { get; set; }
         public bool Visible { get; set; }
         public bool Editable { get; set; }
         public string ChooseFromListAlias { get; set; }
+        internal string ChooseFromListUID { get; set; }
+        internal string ValOn { get; set; }
+        internal string ValOff { get; set; }
         public DataBind DataBind { get; private set; }
         public ValidValues ValidValues { get; private set; }
         public Cells Cells { get; private set; }
         public dynamic ExtendedObject { get; set; }
+
+        internal bool Bound { get { return DataBind.DataBound && DataBind.Alias != ""; } }
+        internal DBDataSource Source { get { return DataBind.TableName == "" ? null : matrix.Form.DataSources.DBDataSources.Item(DataBind.TableName); } }
+
+        internal string Cell(int row)
+        {
+            string v;
+            return matrix.Rows[matrix.RowIndex(row)].TryGetValue(UniqueID, out v) ? v : string.Empty;
+        }
+
+        internal void SetCell(int row, string value) { matrix.Rows[matrix.RowIndex(row)][UniqueID] = value ?? string.Empty; }
     }
 
     public class Cells
     {
-        private readonly BoFormItemTypes type;
-        private readonly Dictionary<int, Cell> cells = new Dictionary<int, Cell>();
+        private readonly Column column;
 
-        internal Cells(BoFormItemTypes type) { this.type = type; }
+        internal Cells(Column column) { this.column = column; }
 
-        public Cell Item(object Index)
-        {
-            int row = Convert.ToInt32(Index);
-            Cell c;
-            if (!cells.TryGetValue(row, out c)) cells[row] = c = new Cell(new Item(string.Empty, type).Specific);
-            return c;
-        }
+        public Cell Item(object Index) { return new Cell(column, Convert.ToInt32(Index)); }
     }
 
     public class Cell
     {
-        internal Cell(object specific) { Specific = specific; }
+        private readonly Column column;
+        private readonly int row;
 
-        public dynamic Specific { get; private set; }
-        public void Click(BoCellClickType ClickType = BoCellClickType.ct_Regular, int Modifiers = 0) { }
-    }
-
-    public class Grid
-    {
-        public Grid()
+        internal Cell(Column column, int row)
         {
-            Columns = new GridColumns();
-            Rows = new GridRows();
+            this.column = column;
+            this.row = row;
+            column.Matrix.RowIndex(row);
         }
 
-        public DataTable DataTable { get; set; }
+        /// <summary>The cell's control, of its column's type, keeping its value in the matrix row.</summary>
+        public dynamic Specific
+        {
+            get
+            {
+                var slot = new Slot(null, column.DataBind) { Getter = () => column.Cell(row), Setter = v => column.SetCell(row, v) };
+                dynamic s = Item.NewSpecific(column.Type, slot, null, column.ValidValues);
+                var v2 = s as ValueSpecific;
+                if (v2 != null) { v2.ValOn = column.ValOn; v2.ValOff = column.ValOff; }
+                var e = s as EditText;
+                if (e != null) { e.ChooseFromListUID = column.ChooseFromListUID; e.ChooseFromListAlias = column.ChooseFromListAlias; }
+                return s;
+            }
+        }
+
+        /// <summary>Clicks the cell as the user does (et_CLICK on the matrix, this column and row).</summary>
+        public void Click(BoCellClickType ClickType = BoCellClickType.ct_Regular, int Modifiers = 0)
+        {
+            ClientActions.ClickItem(column.Matrix.Form, column.Matrix.Item, column.UniqueID, row, Modifiers);
+        }
+    }
+
+    /// <summary>A grid: shows its DataTable, a column a data table column, rows 0-based.</summary>
+    public class Grid
+    {
+        private DataTable dataTable;
+
+        internal Grid(Item item)
+        {
+            Item = item;
+            Columns = new GridColumns(this);
+            Rows = new GridRows(this);
+        }
+
+        internal Item Item { get; private set; }
+
+        public DataTable DataTable
+        {
+            get { return dataTable; }
+            set { dataTable = value; Rows.SelectedRows.Clear(); }
+        }
+
         public GridColumns Columns { get; private set; }
         public GridRows Rows { get; private set; }
         public int CollapseLevel { get; set; }
@@ -397,14 +643,36 @@ namespace SAPbouiCOM
 
     public class GridColumns
     {
-        internal readonly Keyed<GridColumn> Entries = new Keyed<GridColumn>();
-        public int Count { get { return Entries.Count; } }
-        public GridColumn Item(object Index) { return Entries.Find(Index); }
+        private readonly Grid grid;
+        private readonly Dictionary<string, GridColumn> columns = new Dictionary<string, GridColumn>();
+
+        internal GridColumns(Grid grid) { this.grid = grid; }
+
+        public int Count { get { return grid.DataTable == null ? 0 : grid.DataTable.Columns.Count; } }
+
+        /// <summary>The column of a data table column (by name or position), or the row header column "RowsHeader".</summary>
+        public GridColumn Item(object Index)
+        {
+            string name = Index is string ? (string)Index : grid.DataTable.Columns.Item(Index).Name;
+            if (name != "RowsHeader" && (grid.DataTable == null || !grid.DataTable.Columns.List.Any(c => c.Name == name)))
+                throw new ArgumentException("Grid column '" + Index + "' not found.");
+            GridColumn c2;
+            if (!columns.TryGetValue(name, out c2)) columns[name] = c2 = new ComboBoxColumn(grid) { UniqueID = name };
+            return c2;
+        }
     }
 
     public class GridColumn
     {
-        public GridColumn() { TitleObject = new ColumnTitle(); Visible = Editable = true; }
+        private readonly Grid grid;
+
+        internal GridColumn(Grid grid)
+        {
+            this.grid = grid;
+            TitleObject = new ColumnTitle();
+            Visible = Editable = true;
+            Type = BoGridColumnType.gct_EditText;
+        }
 
         public string UniqueID { get; internal set; }
         public BoGridColumnType Type { get; set; }
@@ -412,12 +680,19 @@ namespace SAPbouiCOM
         public bool Visible { get; set; }
         public bool Editable { get; set; }
         public ColumnTitle TitleObject { get; private set; }
-        public void Click(int Row = -1, bool DoubleClick = false, int Modifiers = 0) { }
+
+        /// <summary>Clicks a cell of the column as the user does (et_CLICK or et_DOUBLE_CLICK on the grid).</summary>
+        public void Click(int Row = -1, bool DoubleClick = false, int Modifiers = 0)
+        {
+            if (DoubleClick) ClientActions.DoubleClickItem(grid.Item.Form, grid.Item, UniqueID, Row);
+            else ClientActions.ClickItem(grid.Item.Form, grid.Item, UniqueID, Row, Modifiers);
+        }
     }
 
+    /// <summary>Every grid column can show its cells as a combo box (Type gct_ComboBox).</summary>
     public class ComboBoxColumn : GridColumn
     {
-        public ComboBoxColumn() { ValidValues = new ValidValues(); }
+        internal ComboBoxColumn(Grid grid) : base(grid) { ValidValues = new ValidValues(); }
 
         public BoComboDisplayType DisplayType { get; set; }
         public ValidValues ValidValues { get; private set; }
@@ -432,9 +707,15 @@ namespace SAPbouiCOM
 
     public class GridRows
     {
-        public GridRows() { SelectedRows = new SelectedRows(); }
+        private readonly Grid grid;
 
-        public int Count { get; internal set; }
+        internal GridRows(Grid grid)
+        {
+            this.grid = grid;
+            SelectedRows = new SelectedRows();
+        }
+
+        public int Count { get { return grid.DataTable == null ? 0 : grid.DataTable.Rows.Count; } }
         public SelectedRows SelectedRows { get; private set; }
         public bool IsSelected(int RowIndex) { return SelectedRows.Rows.Contains(RowIndex); }
     }

@@ -12,6 +12,7 @@ namespace SAPbouiCOM
     public enum BoEventTypes
     {
         et_ITEM_PRESSED = 1,
+        et_COMBO_SELECT = 5,
         et_VALIDATE = 10,
         et_CLICK = 6,
         et_DOUBLE_CLICK = 7,
@@ -24,6 +25,7 @@ namespace SAPbouiCOM
         et_FORM_DATA_ADD = 52,
         et_FORM_DATA_UPDATE = 53,
         et_FORM_DATA_LOAD = 55,
+        et_RIGHT_CLICK = 66,
     }
 
     public enum BoFormBorderStyle { }

@@ -1,5 +1,6 @@
 // Stand-in for the ERP client's UI API: the event arguments the client hands to the add-on. They are
-// interfaces because the add-on framework (004) wraps them in its own classes that implement them.
+// interfaces because the add-on framework (004) wraps them in its own classes that implement them; the
+// client raises them as one ClientEvent (at the end of this file).
 using System.Collections;
 
 namespace SAPbouiCOM
@@ -145,5 +146,46 @@ namespace SAPbouiCOM
         internal BoEventTypes EventType { get; private set; }
 
         public void AddEx(string FormType) { formTypes.Add(FormType); }
+    }
+
+    /// <summary>
+    /// What the client raises: an item event (also a choose-from-list event), a menu event, a form data
+    /// event or a right-click, by the members each kind has.
+    /// </summary>
+    internal sealed class ClientEvent : ItemEvent, IChooseFromListEvent, MenuEvent, BusinessObjectInfo, ContextMenuInfo
+    {
+        public bool ActionSuccess { get; set; }
+        public bool Action_Success { get { return ActionSuccess; } }
+        public bool BeforeAction { get; set; }
+        public bool Before_Action { get { return BeforeAction; } }
+        public int CharPressed { get; set; }
+        public string ChooseFromListUID { get; set; }
+        public string ColUID { get; set; }
+        public BoEventTypes EventType { get; set; }
+        public int FormMode { get; set; }
+        public int FormType { get { int t; return int.TryParse(FormTypeEx, out t) ? t : 0; } }
+        public int FormTypeCount { get; set; }
+        public string FormTypeEx { get; set; }
+        public string FormUID { get; set; }
+        public bool InnerEvent { get; set; }
+        public bool ItemChanged { get; set; }
+        public string ItemUID { get; set; }
+        public BoModifiersEnum Modifiers { get; set; }
+        public int PopUpIndicator { get; set; }
+        public int Row { get; set; }
+        public DataTable SelectedObjects { get; set; }
+        public string MenuUID { get; set; }
+        public string ObjectKey { get; set; }
+        public string Type { get; set; }
+        public void RemoveFromContent(object menuId) { }
+
+        /// <summary>The same event as its after-event.</summary>
+        internal ClientEvent After(bool success)
+        {
+            var e = (ClientEvent)MemberwiseClone();
+            e.BeforeAction = false;
+            e.ActionSuccess = success;
+            return e;
+        }
     }
 }

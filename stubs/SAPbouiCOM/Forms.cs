@@ -1,6 +1,8 @@
-// Stand-in for the ERP client's UI API: forms and their items. Declared with plain working bodies
-// (properties that keep their values, collections); loading forms from XML, raising events and the
-// client's own form behaviour come with a later part of the stand-in.
+// Stand-in for the ERP client's UI API: forms, their items and the items' specifics (edit texts, combo
+// boxes, check boxes, option buttons, buttons, folders, static texts, linked buttons), menus and choose-
+// from-lists. A bound specific shows and keeps its value in its data source (a DBDataSource field at the
+// source's Offset, a UserDataSource, or a DataTable cell at Rows.Offset), as the client does. Forms come
+// from form XML (FormXml.cs); what the client does on a user's gesture is in ClientActions.cs.
 using System;
 using System.Collections;
 using System.Collections.Generic;
@@ -81,8 +83,11 @@ namespace SAPbouiCOM
             return List[Convert.ToInt32(Index)].Value;
         }
 
+        internal bool Has(string key) { return List.Any(e => e.Key == key); }
+
         internal T Put(string key, T value)
         {
+            if (Has(key)) throw new ArgumentException("'" + key + "' already exists.");
             List.Add(new KeyValuePair<string, T>(key, value));
             return value;
         }
@@ -93,37 +98,60 @@ namespace SAPbouiCOM
     public class Forms : IForms
     {
         internal readonly Keyed<Form> Entries = new Keyed<Form>();
+        private Form active;
         public int Count { get { return Entries.Count; } }
         public IEnumerator GetEnumerator() { return Entries.GetEnumerator(); }
         public Form Item(object Index) { return Entries.Find(Index); }
-        public Form ActiveForm { get; set; }
+
+        /// <summary>The form the user works in: the last one selected or opened that is still open.</summary>
+        public Form ActiveForm
+        {
+            get
+            {
+                if (active != null && Entries.List.Any(e => e.Value == active)) return active;
+                return Entries.List.Where(e => e.Value.Visible).Select(e => e.Value).LastOrDefault();
+            }
+            set { active = value; }
+        }
     }
 
     public class Form : IForm
     {
+        private bool visible;
+        private BoFormMode mode = BoFormMode.fm_OK_MODE;
+
         public Form()
         {
-            Items = new Items();
-            DataSources = new DataSource();
+            Items = new Items(this);
+            DataSources = new DataSource(this);
             BusinessObject = new BusinessObject();
             DataBrowser = new DataBrowser();
             ChooseFromLists = new ChooseFromListCollection();
             Settings = new FormSettings();
-            Menu = new Menus();
+            Menu = new Menus(null);
+            Title = string.Empty;
+            TypeEx = string.Empty;
+            ActiveItem = string.Empty;
         }
+
+        /// <summary>The form's XML as loaded (the form element), given back by GetAsXML.</summary>
+        internal System.Xml.XmlElement Xml { get; set; }
 
         public Items Items { get; private set; }
         public DataSource DataSources { get; private set; }
         public string Title { get; set; }
-        public bool Visible { get; set; }
-        public BoFormMode Mode { get; set; }
+        /// <summary>Switching a UDO form into find or add mode empties it, as the client does.</summary>
+        public BoFormMode Mode
+        {
+            get { return mode; }
+            set
+            {
+                if (value != mode && (value == BoFormMode.fm_FIND_MODE || value == BoFormMode.fm_ADD_MODE)) ClientActions.ClearData(this);
+                mode = value;
+            }
+        }
         public int PaneLevel { get; set; }
-        public void Select() { Application.Instance.Forms.ActiveForm = this; }
-        public void Close() { Application.Instance.Forms.Entries.List.RemoveAll(e => e.Value == this); }
-        public void Refresh() { }
-        public string GetAsXML() { return "<Application><forms><action type=\"add\"><form uid=\"" + UniqueID + "\" FormType=\"" + TypeEx + "\" title=\"" + System.Security.SecurityElement.Escape(Title) + "\"/></action></forms></Application>"; }
         public string UniqueID { get; set; }
-        public void Freeze(bool newVal) { }
         public string TypeEx { get; set; }
         public BusinessObject BusinessObject { get; private set; }
         public DataBrowser DataBrowser { get; private set; }
@@ -131,6 +159,25 @@ namespace SAPbouiCOM
         public FormSettings Settings { get; private set; }
         public bool IsSystem { get; set; }
         public string ActiveItem { get; set; }
+
+        public bool Visible
+        {
+            get { return visible; }
+            set
+            {
+                visible = value;
+                if (value) Select();
+            }
+        }
+
+        public void Select() { Application.Instance.Forms.ActiveForm = this; }
+
+        /// <summary>Closes the form as the client does: et_FORM_CLOSE and et_FORM_UNLOAD, before and after.</summary>
+        public void Close() { ClientActions.CloseForm(this); }
+
+        public void Refresh() { }
+        public string GetAsXML() { return FormXml.Write(this); }
+        public void Freeze(bool newVal) { }
         public bool AutoManaged { get; set; }
         public BoFormBorderStyle BorderStyle { get; set; }
         public int ClientHeight { get; set; }
@@ -153,46 +200,61 @@ namespace SAPbouiCOM
         public string ReportType { get; set; }
         public void Update() { }
         public int Width { get; set; }
+
+        /// <summary>A value the user or the add-on changed in an item: an OK-mode form goes to update mode.</summary>
+        internal void Changed(Item item)
+        {
+            if (Mode == BoFormMode.fm_OK_MODE && (item == null || item.AffectsFormMode)) Mode = BoFormMode.fm_UPDATE_MODE;
+        }
     }
 
     public class Items : IItems
     {
+        private readonly Form form;
         internal readonly Keyed<Item> Entries = new Keyed<Item>();
+
+        internal Items(Form form) { this.form = form; }
+
         public int Count { get { return Entries.Count; } }
         public IEnumerator GetEnumerator() { return Entries.GetEnumerator(); }
-        public Item Add(string UID, BoFormItemTypes Type) { return Entries.Put(UID, new Item(UID, Type)); }
+        public Item Add(string UID, BoFormItemTypes Type) { return Entries.Put(UID, new Item(form, UID, Type)); }
         public Item Item(object Index) { return Entries.Find(Index); }
     }
 
     public class Item : IItem
     {
-        public Item(string uid, BoFormItemTypes type)
+        internal Item(Form form, string uid, BoFormItemTypes type)
         {
+            Form = form;
             UniqueID = uid;
             Type = type;
-            Visible = Enabled = true;
-            Specific = NewSpecific(type);
+            Visible = Enabled = AffectsFormMode = true;
+            Specific = NewSpecific(type, new Slot(form, null), this, null);
         }
 
-        private static object NewSpecific(BoFormItemTypes type)
+        internal Form Form { get; private set; }
+
+        /// <summary>The specific of an item or of a matrix cell of this type, keeping its value in slot.</summary>
+        internal static object NewSpecific(BoFormItemTypes type, Slot slot, Item item, ValidValues validValues)
         {
             switch (type)
             {
                 case BoFormItemTypes.it_EDIT:
-                case BoFormItemTypes.it_EXTEDIT: return new EditText();
-                case BoFormItemTypes.it_COMBO_BOX: return new ComboBox();
-                case BoFormItemTypes.it_CHECK_BOX: return new CheckBox();
+                case BoFormItemTypes.it_EXTEDIT: return new EditText(slot, item);
+                case BoFormItemTypes.it_COMBO_BOX: return new ComboBox(slot, item, validValues);
+                case BoFormItemTypes.it_CHECK_BOX: return new CheckBox(slot, item);
+                case BoFormItemTypes.it_OPTION_BUTTON: return new OptionBtn(slot, item);
                 case BoFormItemTypes.it_STATIC: return new StaticText();
-                case BoFormItemTypes.it_FOLDER: return new Folder();
-                case BoFormItemTypes.it_OPTION_BUTTON: return new OptionBtn();
-                case BoFormItemTypes.it_LINKED_BUTTON: return new LinkedButton();
-                case BoFormItemTypes.it_PICTURE: return new PictureBox();
-                case BoFormItemTypes.it_PANE_COMBO_BOX: return new PaneComboBox();
+                case BoFormItemTypes.it_BUTTON: return new Button();
+                case BoFormItemTypes.it_FOLDER: return new Folder(slot, item);
+                case BoFormItemTypes.it_LINKED_BUTTON: return item == null ? (object)new EditText(slot, null) : new LinkedButton();
+                case BoFormItemTypes.it_PICTURE: return new PictureBox(slot);
+                case BoFormItemTypes.it_PANE_COMBO_BOX: return new PaneComboBox(slot);
                 case BoFormItemTypes.it_ACTIVE_X: return new ActiveX();
-                case BoFormItemTypes.it_MATRIX: return new Matrix();
-                case BoFormItemTypes.it_GRID: return new Grid();
+                case BoFormItemTypes.it_MATRIX: return new Matrix(item);
+                case BoFormItemTypes.it_GRID: return new Grid(item);
             }
-            return new object();
+            return new EditText(slot, item);
         }
 
         public dynamic Specific { get; private set; }
@@ -207,7 +269,10 @@ namespace SAPbouiCOM
         public BoFormItemTypes Type { get; private set; }
         public string UniqueID { get; private set; }
         public string LinkTo { get; set; }
-        public void Click(BoCellClickType ClickType = BoCellClickType.ct_Regular) { }
+
+        /// <summary>Clicks the item as the user does (see ClientActions.ClickItem): a button is pressed.</summary>
+        public void Click(BoCellClickType ClickType = BoCellClickType.ct_Regular) { ClientActions.ClickItem(Form, this, null, -1, 0); }
+
         public int BackColor { get; set; }
         public bool AffectsFormMode { get; set; }
         public string Description { get; set; }
@@ -222,8 +287,67 @@ namespace SAPbouiCOM
         public void Update() { }
     }
 
+    /// <summary>
+    /// Where a specific keeps its value: the data source its DataBind names on its form, or (unbound, or a
+    /// matrix cell) a getter and setter of its own.
+    /// </summary>
+    internal sealed class Slot
+    {
+        private readonly Form form;
+        private string own = string.Empty;
+        internal DataBind Bind;
+        internal Func<string> Getter;
+        internal Action<string> Setter;
+
+        internal Slot(Form form, DataBind bind)
+        {
+            this.form = form;
+            Bind = bind;
+        }
+
+        internal string Value
+        {
+            get
+            {
+                if (Getter != null) return Getter();
+                if (!Bound) return own;
+                var ds = form.DataSources;
+                if (Bind.TableName == "") return ds.UserDataSources.Item(Bind.Alias).Value;
+                if (ds.DBDataSources.Entries.Has(Bind.TableName))
+                {
+                    var db = ds.DBDataSources.Item(Bind.TableName);
+                    return db.Size == 0 ? string.Empty : db.GetValue(Bind.Alias, db.Offset);
+                }
+                var dt = ds.DataTables.Item(Bind.TableName);
+                return dt.Rows.Count == 0 ? string.Empty : Convert.ToString(dt.GetValue(Bind.Alias, dt.Rows.Offset));
+            }
+            set
+            {
+                value = value ?? string.Empty;
+                if (Setter != null) { Setter(value); return; }
+                if (!Bound) { own = value; return; }
+                var ds = form.DataSources;
+                if (Bind.TableName == "") { ds.UserDataSources.Item(Bind.Alias).Value = value; return; }
+                if (ds.DBDataSources.Entries.Has(Bind.TableName))
+                {
+                    var db = ds.DBDataSources.Item(Bind.TableName);
+                    if (db.Size == 0) db.InsertRecord(0);
+                    db.SetValue(Bind.Alias, db.Offset, value);
+                    return;
+                }
+                var dt = ds.DataTables.Item(Bind.TableName);
+                if (dt.Rows.Count == 0) dt.Rows.Add();
+                dt.SetValue(Bind.Alias, dt.Rows.Offset, value);
+            }
+        }
+
+        private bool Bound { get { return form != null && Bind != null && Bind.DataBound && !string.IsNullOrEmpty(Bind.Alias); } }
+    }
+
     public class DataBind
     {
+        public DataBind() { TableName = Alias = string.Empty; }
+
         public string TableName { get; private set; }
         public string Alias { get; private set; }
         public bool DataBound { get; private set; }
@@ -231,8 +355,8 @@ namespace SAPbouiCOM
         public void SetBound(bool Bound, string TableName = "", string Alias = "")
         {
             DataBound = Bound;
-            this.TableName = TableName;
-            this.Alias = Alias;
+            this.TableName = TableName ?? string.Empty;
+            this.Alias = Alias ?? string.Empty;
         }
 
         public void Bind(string UID, string ColumnUID)
@@ -241,38 +365,95 @@ namespace SAPbouiCOM
         }
     }
 
-    public class EditText
+    /// <summary>What every value-holding specific shares: its slot, its item, its binding.</summary>
+    public abstract class ValueSpecific
     {
-        public EditText() { DataBind = new DataBind(); Value = string.Empty; }
+        internal readonly Slot Slot;
+        internal readonly Item Owner;
 
-        public string Value { get; set; }
-        public string String { get { return Value; } set { Value = value; } }
-        public bool Active { get; set; }
-        public string ChooseFromListAlias { get; set; }
-        public BoPickerType PickerType { get; set; }
-        public DataBind DataBind { get; private set; }
+        internal ValueSpecific(Slot slot, Item owner)
+        {
+            Slot = slot;
+            Owner = owner;
+            if (slot.Bind == null) slot.Bind = new DataBind();
+            ValOn = "Y";
+            ValOff = "N";
+        }
+
+        public DataBind DataBind { get { return Slot.Bind; } }
+        internal string ValOn { get; set; }
+        internal string ValOff { get; set; }
+
+        /// <summary>Sets the value as the user or the add-on does: an OK-mode form goes to update mode.</summary>
+        internal void Put(string value)
+        {
+            if (Slot.Value == (value ?? string.Empty)) return;
+            Slot.Value = value;
+            if (Owner != null) Owner.Form.Changed(Owner);
+        }
     }
 
-    public class ComboBox : IComboBox
+    public class EditText : ValueSpecific
     {
-        public ComboBox() { DataBind = new DataBind(); ValidValues = new ValidValues(); }
+        internal EditText(Slot slot, Item owner) : base(slot, owner) { ChooseFromListUID = ChooseFromListAlias = string.Empty; }
+
+        public string Value { get { return Slot.Value; } set { Put(value); } }
+        public string String { get { return Value; } set { Value = value; } }
+        public bool Active { get; set; }
+        public string ChooseFromListUID { get; set; }
+        public string ChooseFromListAlias { get; set; }
+        public BoPickerType PickerType { get; set; }
+    }
+
+    public class ComboBox : ValueSpecific, IComboBox
+    {
+        internal ComboBox(Slot slot, Item owner, ValidValues validValues) : base(slot, owner) { ValidValues = validValues ?? new ValidValues(); }
 
         public ValidValues ValidValues { get; private set; }
-        public ValidValue Selected { get; private set; }
-        public DataBind DataBind { get; private set; }
+        public ValidValue Selected { get { return ValidValues.Cast<ValidValue>().FirstOrDefault(v => v.Value == Slot.Value.TrimEnd()); } }
         public bool Active { get; set; }
-        public string Value { get { return Selected == null ? string.Empty : Selected.Value; } }
+        public string Value { get { return Slot.Value; } }
 
-        public void Select(object Index, BoSearchKey SearchKey = BoSearchKey.psk_ByValue) { Selected = ValidValues.Find(Index, SearchKey); }
+        public void Select(object Index, BoSearchKey SearchKey = BoSearchKey.psk_ByValue) { Put(ValidValues.Find(Index, SearchKey).Value); }
         public void SelectExclusive(object Index, BoSearchKey SearchKey = BoSearchKey.psk_ByValue) { Select(Index, SearchKey); }
     }
 
-    public class CheckBox
+    public class CheckBox : ValueSpecific
     {
-        public CheckBox() { DataBind = new DataBind(); }
+        internal CheckBox(Slot slot, Item owner) : base(slot, owner) { }
 
-        public bool Checked { get; set; }
-        public DataBind DataBind { get; private set; }
+        public string Caption { get; set; }
+        public bool Checked { get { return Slot.Value.TrimEnd() == ValOn; } set { Put(value ? ValOn : ValOff); } }
+    }
+
+    public class OptionBtn : ValueSpecific
+    {
+        internal OptionBtn(Slot slot, Item owner) : base(slot, owner) { }
+
+        public string Caption { get; set; }
+        internal string GroupWith { get; set; }
+
+        /// <summary>Selected when its data source holds its own value; buttons of a group share one user data source.</summary>
+        public bool Selected
+        {
+            get { return Slot.Value.TrimEnd() == ValOn; }
+            set { if (value) Put(ValOn); else if (Selected) Put(ValOff); }
+        }
+    }
+
+    public class Folder : ValueSpecific
+    {
+        internal Folder(Slot slot, Item owner) : base(slot, owner) { }
+
+        public string Caption { get; set; }
+        internal int Pane { get; set; }
+
+        /// <summary>Selects the folder: its form shows the folder's pane.</summary>
+        public void Select()
+        {
+            Slot.Value = ValOn;
+            if (Owner != null && Pane > 0) Owner.Form.PaneLevel = Pane;
+        }
     }
 
     public class StaticText
@@ -280,31 +461,21 @@ namespace SAPbouiCOM
         public string Caption { get; set; }
     }
 
-    public class Folder
+    public class Button
     {
+        public string Caption { get; set; }
     }
 
-    public class OptionBtn
+    public class PaneComboBox : ValueSpecific
     {
-        public OptionBtn() { DataBind = new DataBind(); }
-
-        public bool Selected { get; set; }
-        public DataBind DataBind { get; private set; }
+        internal PaneComboBox(Slot slot) : base(slot, null) { }
     }
 
-    public class PaneComboBox
+    public class PictureBox : ValueSpecific, IPictureBox
     {
-        public PaneComboBox() { DataBind = new DataBind(); }
+        internal PictureBox(Slot slot) : base(slot, null) { }
 
-        public DataBind DataBind { get; private set; }
-    }
-
-    public class PictureBox : IPictureBox
-    {
-        public PictureBox() { DataBind = new DataBind(); }
-
-        public string Picture { get; set; }
-        public DataBind DataBind { get; private set; }
+        public string Picture { get { return Slot.Value; } set { Slot.Value = value; } }
     }
 
     public class LinkedButton
@@ -326,12 +497,15 @@ namespace SAPbouiCOM
 
         public ValidValue Add(string Value, string Description)
         {
-            var v = new ValidValue { Value = Value, Description = Description };
-            list.Add(v);
-            return v;
+            if (list.Any(v => v.Value == Value)) throw new ArgumentException("Valid value '" + Value + "' already exists.");
+            var vv = new ValidValue { Value = Value, Description = Description };
+            list.Add(vv);
+            return vv;
         }
 
         public void Remove(object Index, BoSearchKey SearchKey = BoSearchKey.psk_ByValue) { list.Remove(Find(Index, SearchKey)); }
+
+        public ValidValue Item(object Index) { return Find(Index, Index is string ? BoSearchKey.psk_ByValue : BoSearchKey.psk_Index); }
 
         internal ValidValue Find(object Index, BoSearchKey key)
         {
@@ -352,12 +526,16 @@ namespace SAPbouiCOM
 
     public class BusinessObject
     {
+        public BusinessObject() { Key = Type = string.Empty; }
+
         public string Key { get; set; }
         public string Type { get; set; }
     }
 
     public class DataBrowser
     {
+        public DataBrowser() { BrowseBy = string.Empty; }
+
         public string BrowseBy { get; set; }
     }
 
@@ -380,6 +558,7 @@ namespace SAPbouiCOM
 
         public string UniqueID { get; set; }
         public string ObjectType { get; set; }
+        internal bool MultiSelection { get; set; }
         public Conditions GetConditions() { return conditions; }
         public void SetConditions(Conditions Conditions) { conditions = Conditions ?? new Conditions(); }
     }
@@ -398,10 +577,28 @@ namespace SAPbouiCOM
         }
 
         public Condition Item(object Index) { return list[Convert.ToInt32(Index)]; }
+
+        /// <summary>The conditions as SQL over a table's columns, values as parameters @p&lt;first&gt;...; "" when none.</summary>
+        internal string Where(List<object> args)
+        {
+            var sb = new System.Text.StringBuilder();
+            for (int i = 0; i < list.Count; i++)
+            {
+                var c = list[i];
+                if (i > 0) sb.Append(list[i - 1].Relationship == BoConditionRelationship.cr_OR ? " OR " : " AND ");
+                sb.Append(new string('(', c.BracketOpenNum));
+                sb.Append("[" + c.Alias.Replace("]", "]]") + "] = @p" + args.Count);
+                args.Add(c.CondVal ?? string.Empty);
+                sb.Append(new string(')', c.BracketCloseNum));
+            }
+            return sb.ToString();
+        }
     }
 
     public class Condition
     {
+        public Condition() { Alias = CondVal = string.Empty; Operation = BoConditionOperation.co_EQUAL; }
+
         public string Alias { get; set; }
         public BoConditionOperation Operation { get; set; }
         public string CondVal { get; set; }
@@ -410,44 +607,90 @@ namespace SAPbouiCOM
         public int BracketCloseNum { get; set; }
     }
 
+    /// <summary>
+    /// Menus: the client's menu bar (Application.Menus) and each menu's sub-menus. A menu is found by its
+    /// UID at any depth; the client's own menus are made by ClientActions.ClientMenus.
+    /// </summary>
     public class Menus
     {
-        private readonly Keyed<MenuItem> entries = new Keyed<MenuItem>();
-        private List<KeyValuePair<string, MenuItem>> List { get { return entries.List; } }
-        public int Count { get { return entries.Count; } }
-        public MenuItem Item(object Index) { return entries.Find(Index); }
-        public bool Exists(string UID) { return List.Any(e => e.Key == UID); }
+        private readonly MenuItem owner;
+        internal readonly List<MenuItem> List = new List<MenuItem>();
 
-        public MenuItem AddEx(MenuCreationParams oCreationPackage)
+        internal Menus(MenuItem owner) { this.owner = owner; }
+
+        /// <summary>Every menu of the client by its UID, at any depth.</summary>
+        private static readonly Dictionary<string, MenuItem> All = new Dictionary<string, MenuItem>();
+
+        public int Count { get { return List.Count; } }
+
+        public MenuItem Item(object Index)
         {
-            var m = new MenuItem { UID = oCreationPackage.UniqueID, String = oCreationPackage.String, Type = oCreationPackage.Type };
-            int at = oCreationPackage.Position < 0 || oCreationPackage.Position > List.Count ? List.Count : oCreationPackage.Position;
-            List.Insert(at, new KeyValuePair<string, MenuItem>(m.UID, m));
+            if (!(Index is string)) return List[Convert.ToInt32(Index)];
+            MenuItem m;
+            if (!All.TryGetValue((string)Index, out m)) throw new ArgumentException("Menu '" + Index + "' not found.");
             return m;
         }
 
-        public void RemoveEx(string UID) { List.RemoveAll(e => e.Key == UID); }
+        public bool Exists(string UID) { return UID != null && All.ContainsKey(UID); }
+
+        public MenuItem AddEx(MenuCreationParams oCreationPackage)
+        {
+            string uid = oCreationPackage.UniqueID;
+            if (string.IsNullOrEmpty(uid) || All.ContainsKey(uid)) throw new ArgumentException("Menu '" + uid + "' already exists or has no unique ID.");
+            var m = new MenuItem(uid, oCreationPackage.String, oCreationPackage.Type, owner) { Enabled = oCreationPackage.Enabled };
+            int at = oCreationPackage.Position < 0 || oCreationPackage.Position > List.Count ? List.Count : oCreationPackage.Position;
+            List.Insert(at, m);
+            All[uid] = m;
+            return m;
+        }
+
+        public void RemoveEx(string UID)
+        {
+            MenuItem m;
+            if (!All.TryGetValue(UID, out m)) throw new ArgumentException("Menu '" + UID + "' not found.");
+            foreach (var sub in m.SubMenus.List.ToList()) m.SubMenus.RemoveEx(sub.UID);
+            (m.Parent == null ? Application.Instance.Menus : m.Parent.SubMenus).List.Remove(m);
+            All.Remove(UID);
+        }
 
         public string GetAsXML()
         {
-            return "<Application><Menus><action type=\"add\">" + string.Concat(List.Select(e => "<Menu UniqueID=\"" + e.Key + "\" String=\"" + System.Security.SecurityElement.Escape(e.Value.String) + "\" Type=\"" + (int)e.Value.Type + "\"/>")) + "</action></Menus></Application>";
+            return "<Application><Menus><action type=\"add\">" + Xml(List) + "</action></Menus></Application>";
+        }
+
+        private static string Xml(List<MenuItem> items)
+        {
+            return string.Concat(items.Select(m => "<Menu UniqueID=\"" + System.Security.SecurityElement.Escape(m.UID) + "\" String=\"" + System.Security.SecurityElement.Escape(m.String) + "\" Type=\"" + (int)m.Type + "\""
+                + (m.SubMenus.Count == 0 ? "/>" : "><Menus><action type=\"add\">" + Xml(m.SubMenus.List) + "</action></Menus></Menu>")));
         }
     }
 
     public class MenuItem
     {
-        public MenuItem() { SubMenus = new Menus(); }
+        internal MenuItem(string uid, string caption, BoMenuType type, MenuItem parent)
+        {
+            UID = uid;
+            String = caption ?? string.Empty;
+            Type = type;
+            Parent = parent;
+            Enabled = true;
+            SubMenus = new Menus(this);
+        }
 
-        internal string UID { get; set; }
-        internal BoMenuType Type { get; set; }
+        internal string UID { get; private set; }
+        internal BoMenuType Type { get; private set; }
+        internal MenuItem Parent { get; private set; }
         public string String { get; set; }
+        public bool Enabled { get; set; }
         public Menus SubMenus { get; private set; }
-        public void Activate() { }
+
+        /// <summary>Chooses the menu as the user does: MenuEvent before and after, the client's own action between.</summary>
+        public void Activate() { ClientActions.ActivateMenu(UID); }
     }
 
     public class MenuCreationParams
     {
-        public MenuCreationParams() { Position = -1; Enabled = true; }
+        public MenuCreationParams() { Position = -1; Enabled = true; Type = BoMenuType.mt_STRING; }
 
         public BoMenuType Type { get; set; }
         public string UniqueID { get; set; }
