@@ -6,7 +6,7 @@ Public Class B1Menu_SetPassword : Inherits B1Menu
     End Sub
 
     Protected Overrides Sub AddMenuItems()
-
+        Me.Menus.AddMenu("PELVIVIO_DbSetPassword", "账套密码设置", SAPbouiCOM.BoMenuType.mt_STRING, "43525", -1, "")
     End Sub
 
     Private Sub B1Menu_SetPassword_myMenuEvent(ByVal pVal As B1AddonBase.B1MenuEvent, ByRef BubbleEvent As Boolean) Handles Me.myMenuEvent
