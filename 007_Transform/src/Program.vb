@@ -2,6 +2,7 @@
 ''' Transform's start: logs on through the running client, then runs the job the command line names.
 '''   tables &lt;file.xml&gt;                 import a table structure (user tables and fields)
 '''   objects &lt;file.xml&gt;                import an object structure (user-defined objects)
+'''   procedures &lt;file.sql&gt;             run a T-SQL file's batches (separated by GO lines)
 '''   generate &lt;object code&gt; &lt;namespace&gt;  write the object's business-object code (TEMP folder)
 ''' Returns 0 on success.
 ''' </summary>
@@ -31,11 +32,18 @@ Module Program
                 objectIn.InSBO(logon.Company, os)
                 Console.WriteLine(objectIn.LastErrorMessage)
                 Return objectIn.LastErrorCode
+            Case "procedures"
+                Dim rs As SAPbobsCOM.Recordset = logon.Company.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
+                For Each batch As String In Text.RegularExpressions.Regex.Split(IO.File.ReadAllText(args(1)), "^\s*GO\s*$", Text.RegularExpressions.RegexOptions.Multiline Or Text.RegularExpressions.RegexOptions.IgnoreCase)
+                    If batch.Trim() <> "" Then rs.DoQuery(batch)
+                Next
+                Console.WriteLine("OK")
+                Return 0
             Case "generate"
                 Console.WriteLine(New BusinessObjectGenerator(args(1), logon.Company, args(2)).GO())
                 Return 0
         End Select
-        Console.WriteLine("Usage: Transform tables|objects <file.xml> | generate <object code> <namespace>")
+        Console.WriteLine("Usage: Transform tables|objects <file.xml> | procedures <file.sql> | generate <object code> <namespace>")
         Return 2
     End Function
 End Module

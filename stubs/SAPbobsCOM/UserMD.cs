@@ -36,7 +36,7 @@ namespace SAPbobsCOM
         {
             try
             {
-                if (string.IsNullOrEmpty(TableName) || TableName.Length > 19 || TableName.Contains("]") || TableName.Contains("@"))
+                if (string.IsNullOrEmpty(TableName) || TableName.Length > 30 || TableName.Contains("]") || TableName.Contains("@"))
                     return company.SetError(-1, "Invalid table name '" + TableName + "'.");
                 if (company.Query("SELECT TableName FROM OUTB WHERE TableName = @p0", TableName).Rows.Count > 0)
                     return company.SetError(-10, "Table '" + TableName + "' already exists.");
