@@ -137,7 +137,7 @@ namespace SAPbouiCOM
         private static bool SystemMenu(string uid)
         {
             var f = App.Forms.ActiveForm;
-            if (f == null) return true;
+            if (f == null || f.TypeEx == "169") return true;
             switch (uid)
             {
                 case "1281": return Clear(f, BoFormMode.fm_FIND_MODE);

@@ -152,7 +152,7 @@ namespace SAPbouiCOM
         private static Form Active()
         {
             var f = Application.Instance.Forms.ActiveForm;
-            if (f == null) throw new InvalidOperationException("No form is open.");
+            if (f == null || f.TypeEx == "169") throw new InvalidOperationException("No form is open.");
             return f;
         }
 

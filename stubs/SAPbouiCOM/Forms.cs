@@ -103,13 +103,17 @@ namespace SAPbouiCOM
         public IEnumerator GetEnumerator() { return Entries.GetEnumerator(); }
         public Form Item(object Index) { return Entries.Find(Index); }
 
-        /// <summary>The form the user works in: the last one selected or opened that is still open.</summary>
+        private Form mainMenu;
+
+        /// <summary>The form the user works in: the last one selected or opened that is still open, else the
+        /// client's main menu window (system form 169).</summary>
         public Form ActiveForm
         {
             get
             {
                 if (active != null && Entries.List.Any(e => e.Value == active)) return active;
-                return Entries.List.Where(e => e.Value.Visible).Select(e => e.Value).LastOrDefault();
+                return Entries.List.Where(e => e.Value.Visible).Select(e => e.Value).LastOrDefault()
+                    ?? (mainMenu ?? (mainMenu = new Form { UniqueID = "169", TypeEx = "169", Title = "Main Menu", IsSystem = true }));
             }
             set { active = value; }
         }
