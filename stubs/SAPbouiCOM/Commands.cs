@@ -63,12 +63,30 @@ namespace SAPbouiCOM
                 string line;
                 while ((line = input.ReadLine()) != null)
                 {
-                    string l = line;
-                    ui.BeginInvoke(new Action(() => Run(l)));
+                    lines.Enqueue(line);
+                    ui.BeginInvoke(new Action(Pump));
                 }
-                ui.BeginInvoke(new Action(ShutDown));
+                lines.Enqueue(null);
+                ui.BeginInvoke(new Action(Pump));
             }) { IsBackground = true, Name = "client input" };
             reader.Start();
+        }
+
+        private static readonly System.Collections.Concurrent.ConcurrentQueue<string> lines = new System.Collections.Concurrent.ConcurrentQueue<string>();
+        private static bool pumping;
+
+        /// <summary>Runs the queued lines in their order, one at a time, even when a command pumps messages.</summary>
+        private static void Pump()
+        {
+            if (pumping) return;
+            pumping = true;
+            string line;
+            while (lines.TryDequeue(out line))
+            {
+                if (line == null) ShutDown();
+                else Run(line);
+            }
+            pumping = false;
         }
 
         private static bool down;
