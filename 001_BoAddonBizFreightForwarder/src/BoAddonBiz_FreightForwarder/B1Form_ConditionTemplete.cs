@@ -5,7 +5,6 @@ using SAPbobsCOM;
 using SAPbouiCOM;
 using SAPBoAddon;
 using SAPBoAddon.B1AddonBase;
-using SAPBoAddon.Utility;
 
 using BoAddonBiz_FreightForwarder.BusinessBase;
 
@@ -90,7 +89,7 @@ namespace BoAddonBiz_FreightForwarder
         {
             switch (frmEditMode)
             {
-                case SAPBoAddon.frmItemEditMode.FormCreate:
+                case SAPBoAddon.frmItemEditMode.fe_AddMode:
 
                     var dbds = CurrentForm.DataSources.DBDataSources.Item("@PELVIVIO_FF_OFCT");
                     // The date is stored as eight digits, year then month then day, taken from the

@@ -9,6 +9,7 @@ using System.ServiceModel.Dispatcher;
 using SAPbouiCOM;
 using SAPBoAddon;
 using SAPBoAddon.B1Assistant;
+using B1AddonBase = SAPBoAddon.B1AddonBase;
 using BoAddonBiz_FreightForwarder.Cost;
 
 namespace BoAddonBiz_FreightForwarder

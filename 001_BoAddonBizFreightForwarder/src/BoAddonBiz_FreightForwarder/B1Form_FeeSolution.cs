@@ -3,6 +3,7 @@ using SAPbouiCOM;
 using SAPbobsCOM;
 using SAPBoAddon;
 using SAPBoAddon.B1AddonBase;
+using B1Assistant = SAPBoAddon.B1Assistant;
 using BoAddonBiz_FreightForwarder.BusinessBase;
 
 namespace BoAddonBiz_FreightForwarder
@@ -43,12 +44,12 @@ namespace BoAddonBiz_FreightForwarder
                 // Only Add mode does anything here. The header gets today's date as eight digits,
                 // year first, and the fee-item matrix gets its first line, because the settings
                 // below turn automatic new lines off.
-                case frmItemEditMode.FormAdd:
+                case frmItemEditMode.fe_AddMode:
                     DBDataSource m_dbds = CurrentForm.DataSources.DBDataSources.Item("@PELVIVIO_FF_OFEE");
                     //设置修改日期
                     m_dbds.SetValue("U_DocDate", m_dbds.Offset, System.DateTime.Now.ToString("yyyyMMdd"));
                     //添加一行数据供操作
-                    B1Assistant.Matrix.AutoAddNewLine(CurrentForm, "mtx_1", "col_f", "@PELVIVIO_FF_FEE1");
+                    B1Assistant.Matrix.AutoAddNewLine(CurrentForm, "mtx_1", "col_f", "@PELVIVIO_FF_FEE1", -1);
                     break;
             }
         }
@@ -109,7 +110,7 @@ namespace BoAddonBiz_FreightForwarder
             {
                 if (pVal.ItemUID == "mtx_1" && pVal.MenuUID == "1292")
                 {
-                    B1Assistant.Matrix.AutoAddNewLine(CurrentForm, "mtx_1", "col_f", "@PELVIVIO_FF_FEE1");
+                    B1Assistant.Matrix.AutoAddNewLine(CurrentForm, "mtx_1", "col_f", "@PELVIVIO_FF_FEE1", -1);
                 }
                 if (pVal.ItemUID == "mtx_1" && pVal.MenuUID == "1293")
                 {

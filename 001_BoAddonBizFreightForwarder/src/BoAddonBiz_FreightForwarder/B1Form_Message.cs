@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using SAPbouiCOM;
 using SAPbobsCOM;
 using SAPBoAddon;
+using B1Assistant = SAPBoAddon.B1Assistant;
 using System.Linq;
 
 namespace BoAddonBiz_FreightForwarder

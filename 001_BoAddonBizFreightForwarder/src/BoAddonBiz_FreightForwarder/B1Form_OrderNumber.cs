@@ -35,8 +35,8 @@ namespace BoAddonBiz_FreightForwarder
             ds.Clear();
             // Rows with no saved settings get a generated DocEntry above the largest numeric Code
             // already in the table, e.g. max Code 12 and three unsaved objects give 13, 14 and 15.
-            // On an empty settings table MAX is NULL, so those rows get a NULL DocEntry.
-            rs.DoQuery(@"SELECT ISNULL(T1.DocEntry,(ROW_NUMBER() over( order by t1.docentry desc))+(SELECT MAX(Cast(Code as int)) FROM [@PELVIVIO_FF_ONNM])) DocEntry,
+            // On an empty settings table MAX counts as 0, so those rows get 1, 2, 3...
+            rs.DoQuery(@"SELECT ISNULL(T1.DocEntry,(ROW_NUMBER() over( order by t1.docentry desc))+(SELECT ISNULL(MAX(Cast(Code as int)),0) FROM [@PELVIVIO_FF_ONNM])) DocEntry,
 	                        Case When ISNULL(U_ObjectCode,'') = '' then T0.Code else U_ObjectCode End U_ObjectCode,
 	                        Case When ISNULL(U_ObjectName,'') = '' then T0.Name else U_ObjectName End U_ObjectName,U_IsAutokey,U_Length
                         FROM OUDO T0
@@ -61,11 +61,11 @@ namespace BoAddonBiz_FreightForwarder
             for (int i = 0; i < rs.RecordCount; i++)
             {
                 ds.InsertRecord(i);
-                ds.SetValue("DocEntry", i, rs.Fields.Item("DocEntry").Value);
-                ds.SetValue("U_ObjectCode", i, rs.Fields.Item("U_ObjectCode").Value);
-                ds.SetValue("U_ObjectName", i, rs.Fields.Item("U_ObjectName").Value);
-                ds.SetValue("U_IsAutokey", i, rs.Fields.Item("U_IsAutokey").Value);
-                ds.SetValue("U_Length", i, rs.Fields.Item("U_Length").Value);
+                ds.SetValue("DocEntry", i, rs.Fields.Item("DocEntry").Value.ToString());
+                ds.SetValue("U_ObjectCode", i, rs.Fields.Item("U_ObjectCode").Value.ToString());
+                ds.SetValue("U_ObjectName", i, rs.Fields.Item("U_ObjectName").Value.ToString());
+                ds.SetValue("U_IsAutokey", i, rs.Fields.Item("U_IsAutokey").Value.ToString());
+                ds.SetValue("U_Length", i, rs.Fields.Item("U_Length").Value.ToString());
                 rs.MoveNext();
             }
             oMtx.LoadFromDataSourceEx(false);
@@ -186,13 +186,13 @@ namespace BoAddonBiz_FreightForwarder
             {
 
                 DsLine.InsertRecord(i);
-                DsLine.SetValue("LineId", i, Rs.Fields.Item("LineId").Value);
-                DsLine.SetValue("U_StartsWith", i, Rs.Fields.Item("U_StartsWith").Value);
-                DsLine.SetValue("U_EndsWith", i, Rs.Fields.Item("U_EndsWith").Value);
-                DsLine.SetValue("U_CharType", i, Rs.Fields.Item("U_CharType").Value);
-                DsLine.SetValue("U_AlterType", i, Rs.Fields.Item("U_AlterType").Value);
-                DsLine.SetValue("U_Reset", i, Rs.Fields.Item("U_Reset").Value);
-                DsLine.SetValue("U_Chars", i, Rs.Fields.Item("U_Chars").Value);
+                DsLine.SetValue("LineId", i, Rs.Fields.Item("LineId").Value.ToString());
+                DsLine.SetValue("U_StartsWith", i, Rs.Fields.Item("U_StartsWith").Value.ToString());
+                DsLine.SetValue("U_EndsWith", i, Rs.Fields.Item("U_EndsWith").Value.ToString());
+                DsLine.SetValue("U_CharType", i, Rs.Fields.Item("U_CharType").Value.ToString());
+                DsLine.SetValue("U_AlterType", i, Rs.Fields.Item("U_AlterType").Value.ToString());
+                DsLine.SetValue("U_Reset", i, Rs.Fields.Item("U_Reset").Value.ToString());
+                DsLine.SetValue("U_Chars", i, Rs.Fields.Item("U_Chars").Value.ToString());
                 Rs.MoveNext();
             }
             Mtx.LoadFromDataSourceEx(false);

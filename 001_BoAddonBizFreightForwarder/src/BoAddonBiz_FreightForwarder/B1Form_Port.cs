@@ -34,8 +34,8 @@ namespace BoAddonBiz_FreightForwarder
         protected override void FormInfoSetting(B1FormSetting FormSetting)
         {
 
-            FormSetting.FormType = "AVA_FF_Port";
-            FormSetting.FormFileName = "AVA_FF_Port" + "Form.srf";
+            FormSetting.FormType = "PELVIVIO_FF_Port";
+            FormSetting.FormFileName = "PELVIVIO_FF_Port" + "Form.srf";
             // Item "26" stays editable in find mode so records can be searched by it.
             FormSetting.FormModeSetting.itmFindModeEnable = new string[] { "26" };
 
@@ -58,7 +58,7 @@ namespace BoAddonBiz_FreightForwarder
             switch (pVal.ChooseFromListUID)
             {
                 case "CFL_OCRY":
-                    oDataSource = (CurrentForm.DataSources.DBDataSources.Item("@AVA_FF_PORT"));
+                    oDataSource = (CurrentForm.DataSources.DBDataSources.Item("@PELVIVIO_FF_PORT"));
                     // Only the first selected country (index 0) is copied; the other selected rows
                     // are dropped.
                     oDataSource.SetValue("U_CountryCode", oDataSource.Offset, pVal.SelectedObjects.GetValue("Code", 0).ToString());
@@ -72,9 +72,9 @@ namespace BoAddonBiz_FreightForwarder
         {
             SAPbobsCOM.Recordset oRecordset =
                 (SAPbobsCOM.Recordset)SBOCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset);
-            // MAX(DocEntry) is read, not MAX(Code); ISNULL gives 1 on an empty table, so the first
-            // code becomes 2, not 1.
-            oRecordset.DoQuery("select ISNULL(MAX(DocEntry),1) as NextCode FROM [@AVA_FF_PORT]");
+            // MAX(DocEntry) is read, not MAX(Code); ISNULL gives 0 on an empty table, so the first
+            // code is 1 and each code is the DocEntry the new port gets.
+            oRecordset.DoQuery("select ISNULL(MAX(DocEntry),0) as NextCode FROM [@PELVIVIO_FF_PORT]");
             var NextCode = 1;
             if (oRecordset.RecordCount > 0)
             {
@@ -83,7 +83,7 @@ namespace BoAddonBiz_FreightForwarder
                 NextCode = Convert.ToInt32(oRecordset.Fields.Item("NextCode").Value) + 1;
             }
             // Writes to row 0 regardless of the data source's current offset.
-            CurrentForm.DataSources.DBDataSources.Item("@AVA_FF_PORT").SetValue("Code", 0, NextCode.ToString());
+            CurrentForm.DataSources.DBDataSources.Item("@PELVIVIO_FF_PORT").SetValue("Code", 0, NextCode.ToString());
         }
     }
 }

@@ -1,4 +1,3 @@
-using BoAddonBiz_FreightForwarder.Business;
 using BoAddonBiz_FreightForwarder.BusinessBase;
 using SAPbouiCOM;
 

@@ -27,6 +27,7 @@ namespace BoAddonBiz_FreightForwarder
             Item(B1MenuTypes.ado_PELVIVIO_FF_Port, "国家地区码头", B1MenuTypes.ado_PELVIVIO_MasterData_Main);
             Item(B1MenuTypes.ado_PELVIVIO_FF_Storage, "仓库", B1MenuTypes.ado_PELVIVIO_MasterData_Main);
             Item(B1MenuTypes.ado_PELVIVIO_FF_OrderNumber, "订单编号", B1MenuTypes.ado_PELVIVIO_MasterData_Main);
+            Item(B1FormTypes.ado_PELVIVIO_FF_CustomsCargo, "保关口岸", B1MenuTypes.ado_PELVIVIO_MasterData_Main);
             Item(B1MenuTypes.ado_PELVIVIO_FF_ApprovalStages, "审批阶段", B1MenuTypes.ado_PELVIVIO_MasterData_Main);
             Item(B1MenuTypes.ado_PELVIVIO_FF_ApprovalTemplates, "审批模版", B1MenuTypes.ado_PELVIVIO_MasterData_Main);
             Popup(B1MenuTypes.ado_PELVIVIO_FF_FEEScenario_Main, "费用方案", Top);

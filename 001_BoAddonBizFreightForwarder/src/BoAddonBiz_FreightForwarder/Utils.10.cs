@@ -34,12 +34,12 @@ namespace BoAddonBiz_FreightForwarder
                 string VolumeUnit = datasource.GetValue("U_VolumeUnit", Offset).Trim();
                 string SizeUnit = datasource.GetValue("U_SizeUnit", Offset).Trim();
                 SAPbobsCOM.Recordset rs = (SAPbobsCOM.Recordset)company.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset);
-                rs.DoQuery(string.Format("select U_Rate from [@AVA_FF_OPRI] where Code = '{0}'", VolumeUnit.Replace("'", "''")));
+                rs.DoQuery(string.Format("select U_Rate from [@PELVIVIO_FF_OPRI] where Code = '{0}'", VolumeUnit.Replace("'", "''")));
                 if (rs.RecordCount == 1)
                 {
                     double.TryParse(rs.Fields.Item("U_Rate").Value.ToString(), out VL);
                 }
-                rs.DoQuery(string.Format("select U_Rate from [@AVA_FF_OPRI] where Code = '{0}'", SizeUnit.Replace("'", "''")));
+                rs.DoQuery(string.Format("select U_Rate from [@PELVIVIO_FF_OPRI] where Code = '{0}'", SizeUnit.Replace("'", "''")));
                 if (rs.RecordCount == 1)
                 {
                     double.TryParse(rs.Fields.Item("U_Rate").Value.ToString(), out SL);
@@ -97,7 +97,7 @@ namespace BoAddonBiz_FreightForwarder
                         datasource.SetValue("U_Volume", Offset, (Volume / BcRate).ToString());
                         {
                             string GrossWeightUnit = datasource.GetValue("U_GrossWeightUnit", Offset).Trim();
-                            rs.DoQuery(string.Format("select U_Rate from [@AVA_FF_OPRI] where Code = '{0}'", GrossWeightUnit.Replace("'", "''")));
+                            rs.DoQuery(string.Format("select U_Rate from [@PELVIVIO_FF_OPRI] where Code = '{0}'", GrossWeightUnit.Replace("'", "''")));
                             // The default rate of 1 is kept when the unit code has no row.
                             double GrossWeight4g = 1;
                             if (rs.RecordCount == 1)
@@ -106,7 +106,7 @@ namespace BoAddonBiz_FreightForwarder
                             }
                             {
                                 string SingleWeightUnit = datasource.GetValue("U_SingleWeightUnit", Offset).Trim();
-                                rs.DoQuery(string.Format("select U_Rate from [@AVA_FF_OPRI] where Code = '{0}'", SingleWeightUnit.Replace("'", "''")));
+                                rs.DoQuery(string.Format("select U_Rate from [@PELVIVIO_FF_OPRI] where Code = '{0}'", SingleWeightUnit.Replace("'", "''")));
                                 double SingleWeight4g = 1;
                                 if (rs.RecordCount == 1)
                                 {

@@ -328,11 +328,11 @@ namespace BoAddonBiz_FreightForwarder
 
 
 
-            // A unit not found in @AVA_FF_OPRI keeps the rate 1, treating the value as already in
+            // A unit not found in @PELVIVIO_FF_OPRI keeps the rate 1, treating the value as already in
             // the target unit.
             double grossWeightRat = 1;//毛重单位换算比率
             double volumeRat = 1;//体积单位换算比率
-            oRst.DoQuery(string.Format("select U_Rate from [@AVA_FF_OPRI] where Code = '{0}'", EscapeSqlValue(grossWeightUnit)));
+            oRst.DoQuery(string.Format("select U_Rate from [@PELVIVIO_FF_OPRI] where Code = '{0}'", EscapeSqlValue(grossWeightUnit)));
             if (oRst.RecordCount > 0)
             {
                 // If U_Rate cannot be parsed, TryParse sets the rate to 0, which makes the
@@ -340,7 +340,7 @@ namespace BoAddonBiz_FreightForwarder
                 double.TryParse(oRst.Fields.Item("U_Rate").Value.ToString(), out grossWeightRat);//获取毛重单位比率
             }
 
-            oRst.DoQuery(string.Format("select U_Rate from [@AVA_FF_OPRI] where Code = '{0}'", EscapeSqlValue(volumeUnit)));
+            oRst.DoQuery(string.Format("select U_Rate from [@PELVIVIO_FF_OPRI] where Code = '{0}'", EscapeSqlValue(volumeUnit)));
             if (oRst.RecordCount > 0)
             {
                 double.TryParse(oRst.Fields.Item("U_Rate").Value.ToString(), out volumeRat);//获取体积单位比率
@@ -374,7 +374,7 @@ namespace BoAddonBiz_FreightForwarder
             string grossWeightUnit = cargo.GetValue("U_GrossWeightUnit", 0).Trim();//毛重单位
 
             double grossWeightRat = 1;//毛重单位换算比率：换算成 1(MT)
-            oRst.DoQuery(string.Format("select U_Rate from [@AVA_FF_OPRI] where Code = '{0}'", EscapeSqlValue(grossWeightUnit)));
+            oRst.DoQuery(string.Format("select U_Rate from [@PELVIVIO_FF_OPRI] where Code = '{0}'", EscapeSqlValue(grossWeightUnit)));
             if (oRst.RecordCount > 0)
             {
                 double.TryParse(oRst.Fields.Item("U_Rate").Value.ToString(), out grossWeightRat);//获取毛重单位比率

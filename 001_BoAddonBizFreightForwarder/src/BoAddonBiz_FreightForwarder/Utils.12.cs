@@ -19,7 +19,7 @@ namespace BoAddonBiz_FreightForwarder
         {
             // 获取BNO单据的UI
             Form oForm = SBOApp.Forms.Item(BNOFromUID);
-            DBDataSource BNOMatrixDBDS = oForm.DataSources.DBDataSources.Item("@AVA_SE_OBNO");
+            DBDataSource BNOMatrixDBDS = oForm.DataSources.DBDataSources.Item("@PELVIVIO_SE_OBNO");
             string BoxDescTemp = string.Empty;
             string CargoDescTemp = string.Empty;
 
@@ -30,7 +30,7 @@ namespace BoAddonBiz_FreightForwarder
             string pckDescTemp = string.Empty;
 
             // LCL FCL 等
-            string packageType = string.IsNullOrEmpty(containerType) ? oForm.DataSources.DBDataSources.Item("@AVA_SE_OBNO").GetValue("U_ContainerType", 0).ToString().Trim() : containerType;
+            string packageType = string.IsNullOrEmpty(containerType) ? oForm.DataSources.DBDataSources.Item("@PELVIVIO_SE_OBNO").GetValue("U_ContainerType", 0).ToString().Trim() : containerType;
 
             // 遍历 BNO 表 统计货物总数
             for (int i = 0; i < BNOMatrixDBDS.Size; i++)
@@ -65,7 +65,7 @@ namespace BoAddonBiz_FreightForwarder
                         if (!string.IsNullOrEmpty(pckFormUID) && GetForm(SBOApp, pckFormUID) != null)
                         {
                             Form pckFormTemp = SBOApp.Forms.Item(pckFormUID);
-                            DBDataSource pckMatrix1DBDS = pckFormTemp.DataSources.DBDataSources.Item("@AVA_SE_PCK1");
+                            DBDataSource pckMatrix1DBDS = pckFormTemp.DataSources.DBDataSources.Item("@PELVIVIO_SE_PCK1");
                             // 遍历集装箱
                             for (int i = 0; i < pckMatrix1DBDS.Size; i++)
                             {
@@ -81,7 +81,7 @@ namespace BoAddonBiz_FreightForwarder
                             // A DocEntry that does not parse leaves pckDocEntry at 0, and the
                             // query then matches no document.
                             int.TryParse(pck, out pckDocEntry);
-                            string sqlPCK = string.Format(@"select SUM(U_Quantity) as [SumQuantity] from [@AVA_SE_PCK1] where DocEntry = {0}", pckDocEntry);
+                            string sqlPCK = string.Format(@"select SUM(U_Quantity) as [SumQuantity] from [@PELVIVIO_SE_PCK1] where DocEntry = {0}", pckDocEntry);
                             oRst.DoQuery(sqlPCK);
                             // The SUM query always returns one row, even when no lines match; SUM
                             // is then NULL, the parse fails and nothing is added.
@@ -100,7 +100,7 @@ namespace BoAddonBiz_FreightForwarder
             // FCL 遍历当前单据的集装箱明细表 统计集装箱类型
             else if (packageType == "1" || packageType == "FCL")
             {
-                DBDataSource bnoMatrix6DBDS = oForm.DataSources.DBDataSources.Item("@AVA_SE_BNO6");
+                DBDataSource bnoMatrix6DBDS = oForm.DataSources.DBDataSources.Item("@PELVIVIO_SE_BNO6");
                 // Counts containers per box type, in order of first appearance; e.g. rows 20GP,
                 // 40HQ, 20GP give "20GP×2 40HQ×1".
                 var dicTemp = new Dictionary<string, int>();
@@ -140,9 +140,9 @@ namespace BoAddonBiz_FreightForwarder
             if (cargoTotalQuantity > 0)
             {
                 // 获取数量单位
-                string QuantityUnit = oForm.DataSources.DBDataSources.Item("@AVA_SE_BNO1").GetValue("U_QuantityUnit", 0).ToString().Trim();
+                string QuantityUnit = oForm.DataSources.DBDataSources.Item("@PELVIVIO_SE_BNO1").GetValue("U_QuantityUnit", 0).ToString().Trim();
                 // Quotes are doubled so the unit code cannot break the SQL string literal.
-                oRst.DoQuery(string.Format("select Name from [@AVA_FF_OPRI] where Code = '{0}'", QuantityUnit.Replace("'", "''")));
+                oRst.DoQuery(string.Format("select Name from [@PELVIVIO_FF_OPRI] where Code = '{0}'", QuantityUnit.Replace("'", "''")));
                 // If the unit code has no match, CargoDescTemp stays empty even when pieces were
                 // counted.
                 if (oRst.RecordCount == 1)
@@ -163,13 +163,13 @@ namespace BoAddonBiz_FreightForwarder
             // 设置值
             if (BNOMatrixDBDS.GetValue("U_IsDBL", BNOMatrixDBDS.Offset).Trim() == "Y")
             {
-                oForm.DataSources.DBDataSources.Item("@AVA_SE_BNO3").SetValue("U_BoxQty", 0, pckDescTemp);
-                oForm.DataSources.DBDataSources.Item("@AVA_SE_BNO3").SetValue("U_BoxQtyTotalDesc", 0, BoxDescTemp);
+                oForm.DataSources.DBDataSources.Item("@PELVIVIO_SE_BNO3").SetValue("U_BoxQty", 0, pckDescTemp);
+                oForm.DataSources.DBDataSources.Item("@PELVIVIO_SE_BNO3").SetValue("U_BoxQtyTotalDesc", 0, BoxDescTemp);
             }
-            oForm.DataSources.DBDataSources.Item("@AVA_SE_BNO3").SetValue("U_CargoQtyTotalDesc", 0, CargoDescTemp);
-            oForm.DataSources.DBDataSources.Item("@AVA_SE_BNO4").SetValue("U_BoxQty", 0, pckDescTemp);
-            oForm.DataSources.DBDataSources.Item("@AVA_SE_BNO4").SetValue("U_BoxQtyTotalDesc", 0, BoxDescTemp);
-            oForm.DataSources.DBDataSources.Item("@AVA_SE_BNO4").SetValue("U_CargoQtyTotalDesc", 0, CargoDescTemp);
+            oForm.DataSources.DBDataSources.Item("@PELVIVIO_SE_BNO3").SetValue("U_CargoQtyTotalDesc", 0, CargoDescTemp);
+            oForm.DataSources.DBDataSources.Item("@PELVIVIO_SE_BNO4").SetValue("U_BoxQty", 0, pckDescTemp);
+            oForm.DataSources.DBDataSources.Item("@PELVIVIO_SE_BNO4").SetValue("U_BoxQtyTotalDesc", 0, BoxDescTemp);
+            oForm.DataSources.DBDataSources.Item("@PELVIVIO_SE_BNO4").SetValue("U_CargoQtyTotalDesc", 0, CargoDescTemp);
         }
 
         /// <summary>
@@ -198,7 +198,7 @@ namespace BoAddonBiz_FreightForwarder
                     {
                         int pckDocEntry;
                         int.TryParse(DocEntry, out pckDocEntry);
-                        string sqlPCK6 = string.Format(@"select U_BoxNumber,U_SealNumber from [@AVA_SE_PCK1] where DocEntry = {0}", pckDocEntry);
+                        string sqlPCK6 = string.Format(@"select U_BoxNumber,U_SealNumber from [@PELVIVIO_SE_PCK1] where DocEntry = {0}", pckDocEntry);
                         oRst.DoQuery(sqlPCK6);
                         for (int iRecord = 0; iRecord < oRst.RecordCount; iRecord++)
                         {
@@ -211,7 +211,7 @@ namespace BoAddonBiz_FreightForwarder
                     else
                     {
                         Form formPCK = SBOApp.Forms.Item(formUID);
-                        DBDataSource m = formPCK.DataSources.DBDataSources.Item("@AVA_SE_PCK1");
+                        DBDataSource m = formPCK.DataSources.DBDataSources.Item("@PELVIVIO_SE_PCK1");
                         for (int y = 0; y < m.Size; y++)
                         {
                             if (!string.IsNullOrWhiteSpace(m.GetValue("U_BoxNumber", y).ToString().Trim()))
@@ -222,8 +222,8 @@ namespace BoAddonBiz_FreightForwarder
             }
             // Each pair is shown as "box\seal" on its own line; with no linked documents both
             // fields are cleared.
-            oForm.DataSources.DBDataSources.Item("@AVA_SE_BNO3").SetValue("U_BoxCode", 0, string.Join("\r\n", sb));
-            oForm.DataSources.DBDataSources.Item("@AVA_SE_BNO4").SetValue("U_BoxCode", 0, string.Join("\r\n", sb));
+            oForm.DataSources.DBDataSources.Item("@PELVIVIO_SE_BNO3").SetValue("U_BoxCode", 0, string.Join("\r\n", sb));
+            oForm.DataSources.DBDataSources.Item("@PELVIVIO_SE_BNO4").SetValue("U_BoxCode", 0, string.Join("\r\n", sb));
             // Puts the form in update mode so the changed remarks are saved; add mode is kept so a
             // new document is not switched away from adding.
             if (oForm.Mode != BoFormMode.fm_ADD_MODE && oForm.Mode != BoFormMode.fm_UPDATE_MODE)

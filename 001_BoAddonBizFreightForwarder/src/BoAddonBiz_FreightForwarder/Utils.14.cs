@@ -80,10 +80,10 @@ namespace BoAddonBiz_FreightForwarder
         internal static string GetBopATDDate(string BopEntry, string BPType)
         {
             Dictionary<string, string> dictionary = new Dictionary<string, string>();
-            dictionary.Add("A", "@AVA_FF_OBNO");
-            dictionary.Add("S", "@AVA_SE_OBNO");
-            dictionary.Add("L", "@AVA_LN_OBNO");
-            dictionary.Add("O", "@AVA_OR_OBNO");
+            dictionary.Add("A", "@PELVIVIO_FF_OBNO");
+            dictionary.Add("S", "@PELVIVIO_SE_OBNO");
+            dictionary.Add("L", "@PELVIVIO_LN_OBNO");
+            dictionary.Add("O", "@PELVIVIO_OR_OBNO");
             // The lookup table is filled before this check, but an empty key or type returns
             // today's date without running any query.
             if (string.IsNullOrEmpty(BopEntry) || string.IsNullOrEmpty(BPType))
@@ -257,8 +257,8 @@ namespace BoAddonBiz_FreightForwarder
             Recordset Rs_Manager = (Recordset)B1Addon.b.SBOCompany.GetBusinessObject(BoObjectTypes.BoRecordset);
             string SQLString = @"
                             SELECT T2.UserID,T1.U_UserCode
-                            FROM [@AVA_ODRP] T0
-	                            INNER JOIN [@AVA_DRP1] T1 ON T0.DocEntry = T1.DocEntry
+                            FROM [@PELVIVIO_ODRP] T0
+	                            INNER JOIN [@PELVIVIO_DRP1] T1 ON T0.DocEntry = T1.DocEntry
 	                            INNER JOIN OUSR T2 ON T1.U_UserCode = T2.User_Code
 	                            INNER JOIN OUSR T3 ON T0.U_UserCode = T3.User_Code
                             Where T3.UserID = {0}

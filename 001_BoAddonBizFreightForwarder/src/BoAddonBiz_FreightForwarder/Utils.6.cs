@@ -187,10 +187,10 @@ namespace BoAddonBiz_FreightForwarder
                 switch (k.Value)
                 {
                     case "U_DangerPro":
-                        InitialItemComboBox(company, form.Items.Item(k.Key), "U_DCCode", "U_DCName", "@AVA_FF_ODCM", "U_DCCode", null, null, true, true, true);
+                        InitialItemComboBox(company, form.Items.Item(k.Key), "U_DCCode", "U_DCName", "@PELVIVIO_FF_ODCM", "U_DCCode", null, null, true, true, true);
                         break;
                     case "U_CargoType":
-                        InitialItemComboBox(company, form.Items.Item(k.Key), "Code", "Name", "@AVA_FF_CATY", "Code", null, null, true, true, true);
+                        InitialItemComboBox(company, form.Items.Item(k.Key), "Code", "Name", "@PELVIVIO_FF_CATY", "Code", null, null, true, true, true);
                         break;
                     case "U_Currency":
                     case "U_TraCurrency":
@@ -200,21 +200,21 @@ namespace BoAddonBiz_FreightForwarder
                         break;
                     case "U_QuantityUnit":
                         // Unit lists share one table and are told apart by U_Type.
-                        InitialItemComboBox(company, form.Items.Item(k.Key), "Code", "Name", "@AVA_FF_OPRI", null, string.Empty, "U_Type = 'Number'", true, true, true);
+                        InitialItemComboBox(company, form.Items.Item(k.Key), "Code", "Name", "@PELVIVIO_FF_OPRI", null, string.Empty, "U_Type = 'Number'", true, true, true);
                         break;
                     case "U_SuttleWeightUnit":
                     case "U_GrossWeightUnit":
                     case "U_BillingWeightUnit":
-                        InitialItemComboBox(company, form.Items.Item(k.Key), "Code", "Name", "@AVA_FF_OPRI", null, string.Empty, "U_Type = 'Weight'", true, true, true);
+                        InitialItemComboBox(company, form.Items.Item(k.Key), "Code", "Name", "@PELVIVIO_FF_OPRI", null, string.Empty, "U_Type = 'Weight'", true, true, true);
                         break;
                     case "U_VolumeUnit":
-                        InitialItemComboBox(company, form.Items.Item(k.Key), "Code", "Name", "@AVA_FF_OPRI", null, string.Empty, "U_Type = 'Volume'", true, true, true);
+                        InitialItemComboBox(company, form.Items.Item(k.Key), "Code", "Name", "@PELVIVIO_FF_OPRI", null, string.Empty, "U_Type = 'Volume'", true, true, true);
                         break;
                     case "U_SizeUnit":
-                        InitialItemComboBox(company, form.Items.Item(k.Key), "Code", "Name", "@AVA_FF_OPRI", null, string.Empty, "U_Type = 'Length'", true, true, true);
+                        InitialItemComboBox(company, form.Items.Item(k.Key), "Code", "Name", "@PELVIVIO_FF_OPRI", null, string.Empty, "U_Type = 'Length'", true, true, true);
                         break;
                     case "U_PackForm":
-                        InitialItemComboBox(company, form.Items.Item(k.Key), "Code", "Name", "@AVA_FF_OPCT", null, string.Empty, null, true, true, true);
+                        InitialItemComboBox(company, form.Items.Item(k.Key), "Code", "Name", "@PELVIVIO_FF_OPCT", null, string.Empty, null, true, true, true);
                         break;
                     default:
                         break;
@@ -234,10 +234,10 @@ namespace BoAddonBiz_FreightForwarder
                 switch (k.Value)
                 {
                     case "U_DangerPro":
-                        ComboBox_InitialItem(Rst, form.Items.Item(k.Key), "U_DCCode", "U_DCName", "@AVA_FF_ODCM", null, null, true, true);
+                        ComboBox_InitialItem(Rst, form.Items.Item(k.Key), "U_DCCode", "U_DCName", "@PELVIVIO_FF_ODCM", null, null, true, true);
                         break;
                     case "U_CargoType":
-                        ComboBox_InitialItem(Rst, form.Items.Item(k.Key), "Code", "Name", "@AVA_FF_CATY", null, null, true, true);
+                        ComboBox_InitialItem(Rst, form.Items.Item(k.Key), "Code", "Name", "@PELVIVIO_FF_CATY", null, null, true, true);
                         break;
                     case "U_Currency":
                     case "U_TraCurrency":
@@ -246,22 +246,22 @@ namespace BoAddonBiz_FreightForwarder
                         ComboBox_InitialItem(Rst, form.Items.Item(k.Key), "DocCurrCod", "CurrName", "OCRN", null, null, true, true);
                         break;
                     case "U_QuantityUnit":
-                        ComboBox_InitialItem(Rst, form.Items.Item(k.Key), "Code", "Name", "@AVA_FF_OPRI", null, " Where U_Type = 'Number'", true, true);
+                        ComboBox_InitialItem(Rst, form.Items.Item(k.Key), "Code", "Name", "@PELVIVIO_FF_OPRI", null, " Where U_Type = 'Number'", true, true);
                         break;
                     case "U_SuttleWeightUnit":
                     case "U_GrossWeightUnit":
                     case "U_BillingWeightUnit":
                     case "U_SingleWeightUnit":
-                        ComboBox_InitialItem(Rst, form.Items.Item(k.Key), "Code", "Name", "@AVA_FF_OPRI", null, "Where U_Type = 'Weight'", true, true);
+                        ComboBox_InitialItem(Rst, form.Items.Item(k.Key), "Code", "Name", "@PELVIVIO_FF_OPRI", null, "Where U_Type = 'Weight'", true, true);
                         break;
                     case "U_VolumeUnit":
-                        ComboBox_InitialItem(Rst, form.Items.Item(k.Key), "Code", "Name", "@AVA_FF_OPRI", null, "Where U_Type = 'Volume'", true, true);
+                        ComboBox_InitialItem(Rst, form.Items.Item(k.Key), "Code", "Name", "@PELVIVIO_FF_OPRI", null, "Where U_Type = 'Volume'", true, true);
                         break;
                     case "U_SizeUnit":
-                        ComboBox_InitialItem(Rst, form.Items.Item(k.Key), "Code", "Name", "@AVA_FF_OPRI", null, "Where U_Type = 'Length'", true, true);
+                        ComboBox_InitialItem(Rst, form.Items.Item(k.Key), "Code", "Name", "@PELVIVIO_FF_OPRI", null, "Where U_Type = 'Length'", true, true);
                         break;
                     case "U_PackForm":
-                        ComboBox_InitialItem(Rst, form.Items.Item(k.Key), "Code", "Name", "@AVA_FF_OPCT", null, null, true, true);
+                        ComboBox_InitialItem(Rst, form.Items.Item(k.Key), "Code", "Name", "@PELVIVIO_FF_OPCT", null, null, true, true);
                         break;
                     default:
                         break;

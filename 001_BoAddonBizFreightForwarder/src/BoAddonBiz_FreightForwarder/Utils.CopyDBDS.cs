@@ -34,7 +34,9 @@ namespace BoAddonBiz_FreightForwarder
             // 明细行追加在目标已有行之后；合并多张单据的行时行号重新编排，避免重复
             for (int row = 0; row < source.Size; row++)
             {
-                target.InsertRecord(target.Size);
+                // 新单据的空行（没有行号）先用掉，不另加一行
+                if (target.Size == 0 || !targetFields.Contains("LineId") || target.GetValue("LineId", target.Size - 1).Trim() != "")
+                    target.InsertRecord(target.Size);
                 int targetRow = target.Size - 1;
                 CopyDBDSRow(source, row, target, targetRow, sourceFields, targetFields, supply, removed, backMap);
                 if (targetFields.Contains("LineId"))

@@ -1,6 +1,7 @@
 using SAPbouiCOM;
 using SAPbobsCOM;
 using SAPBoAddon;
+using B1Assistant = SAPBoAddon.B1Assistant;
 using System;
 using System.Windows.Forms;
 using System.Configuration;

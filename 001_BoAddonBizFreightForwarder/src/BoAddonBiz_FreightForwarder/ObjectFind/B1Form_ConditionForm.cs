@@ -9,12 +9,13 @@ namespace BoAddonBiz_FreightForwarder.ObjectFind
         /// Shared across every instance of this form because it is static; setting it from one
         /// instance replaces it for all of them.
         /// </summary>
-        public static SAPBoAddon.ObjectFind Find { get; set; }
+        public static ObjectFind Find { get; set; }
         public B1Form_ConditionForm()
             : base()
         {
             // The handler is subscribed here, but its body is outside this file.
             this.frm_ItemEvent += new SAPBoAddon.IB1FormEvents.B1ItemEventEventHandler(B1Form_ConditionForm_frm_ItemEvent);
+            this.frm_AddonEvent += B1Form_ConditionForm_frm_AddonEvent;
         }
 
         protected override bool BeforeSaveCheckFormData()

@@ -71,14 +71,16 @@ BEGIN
 END
 GO
 -- The fee lines of a job: the lines of its sales orders ('S', receivable) or purchase orders ('P',
--- payable) that carry its business type and entry, one row a line with the fields of an order line.
+-- payable) that carry its business type and entry, one row a line with the fields of an order line,
+-- its amount (CostMoney) and its amount in local currency (AmountRMB).
 CREATE PROCEDURE PELVIVIO_GetFeeLists @BoType NVARCHAR(50), @BoEntry INT, @BoSerial NVARCHAR(50), @Side NVARCHAR(1)
 AS
 BEGIN
     IF @Side = 'S'
         SELECT ROW_NUMBER() OVER (ORDER BY T0.DocEntry, T1.LineNum) [Index], T0.DocEntry, T1.LineNum, T1.VisOrder, T0.CardCode, T0.CardName,
             T0.DocDueDate, T1.U_BoType BoType, T1.U_BoEntry BoEntry, ISNULL(T1.U_BoSerialNum, @BoSerial) BoSerialNum, T1.ItemCode, T2.ItemName,
-            T1.CodeBars, T1.Currency, T1.Price, T1.Quantity, T1.Rate, T1.LineTotal, T1.FreeTxt, ISNULL(T1.U_IsCheck, 'N') IsCheck, T1.U_CheckDate CheckDate,
+            T1.CodeBars, T1.Currency, T1.Price, T1.Quantity, T1.Rate, T1.LineTotal, T1.Quantity * T1.Price CostMoney,
+            T1.Quantity * T1.Price * T1.Rate AmountRMB, T1.FreeTxt, ISNULL(T1.U_IsCheck, 'N') IsCheck, T1.U_CheckDate CheckDate,
             T1.U_Checker Checker, T1.U_Enterman Enterman, T1.U_EnterDate EnterDate, T1.U_BillNumber BillNumber, T1.U_UnitMeasure UnitMeasure,
             T1.U_IsShowTax IsShowTax, T1.U_Cashier Cashier, CASE WHEN T0.DocStatus = 'C' OR T1.LinManClsd = 'Y' THEN 'C' ELSE 'O' END LineStatus
         FROM ORDR T0 INNER JOIN RDR1 T1 ON T0.DocEntry = T1.DocEntry LEFT JOIN OITM T2 ON T1.ItemCode = T2.ItemCode
@@ -86,7 +88,8 @@ BEGIN
     ELSE
         SELECT ROW_NUMBER() OVER (ORDER BY T0.DocEntry, T1.LineNum) [Index], T0.DocEntry, T1.LineNum, T1.VisOrder, T0.CardCode, T0.CardName,
             T0.DocDueDate, T1.U_BoType BoType, T1.U_BoEntry BoEntry, ISNULL(T1.U_BoSerialNum, @BoSerial) BoSerialNum, T1.ItemCode, T2.ItemName,
-            T1.CodeBars, T1.Currency, T1.Price, T1.Quantity, T1.Rate, T1.LineTotal, T1.FreeTxt, ISNULL(T1.U_IsCheck, 'N') IsCheck, T1.U_CheckDate CheckDate,
+            T1.CodeBars, T1.Currency, T1.Price, T1.Quantity, T1.Rate, T1.LineTotal, T1.Quantity * T1.Price CostMoney,
+            T1.Quantity * T1.Price * T1.Rate AmountRMB, T1.FreeTxt, ISNULL(T1.U_IsCheck, 'N') IsCheck, T1.U_CheckDate CheckDate,
             T1.U_Checker Checker, T1.U_Enterman Enterman, T1.U_EnterDate EnterDate, T1.U_BillNumber BillNumber, T1.U_UnitMeasure UnitMeasure,
             T1.U_IsShowTax IsShowTax, T1.U_Cashier Cashier, CASE WHEN T0.DocStatus = 'C' OR T1.LinManClsd = 'Y' THEN 'C' ELSE 'O' END LineStatus
         FROM OPOR T0 INNER JOIN POR1 T1 ON T0.DocEntry = T1.DocEntry LEFT JOIN OITM T2 ON T1.ItemCode = T2.ItemCode

@@ -8,6 +8,7 @@ using System.Linq;
 using SAPBoAddon;
 using System.Xml;
 using SAPBoAddon.B1AddonBase;
+using B1Assistant = SAPBoAddon.B1Assistant;
 
 
 namespace BoAddonBiz_FreightForwarder.SystemForm
@@ -85,7 +86,7 @@ namespace BoAddonBiz_FreightForwarder.SystemForm
         {
             // Rebuilding on OK mode covers both a freshly loaded record and the state after a
             // save.
-            if (frmEditMode == frmItemEditMode.OK)
+            if (frmEditMode == frmItemEditMode.fe_BrowseMode)
             {
                 InitPB();
             }
