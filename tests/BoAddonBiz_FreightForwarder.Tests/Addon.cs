@@ -34,7 +34,23 @@ public static class Addon
 
     public static object Value(string sql)
     {
-        using (SqlServerConnection connection = new SqlServerConnection("Data Source=" + Database))
+        return Execute(Database, sql);
+    }
+
+    /// <summary>
+    /// Adds the company's master data that no screen of the module keeps (airlines, partners) to the database
+    /// that every start copies.
+    /// </summary>
+    public static void Seed(string sql)
+    {
+        if (!File.Exists(Schema))
+            Install();
+        Execute(Schema, sql);
+    }
+
+    static object Execute(string database, string sql)
+    {
+        using (SqlServerConnection connection = new SqlServerConnection("Data Source=" + database))
         {
             connection.Open();
             var command = connection.CreateCommand();

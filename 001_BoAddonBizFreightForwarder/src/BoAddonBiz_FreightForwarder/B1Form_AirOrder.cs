@@ -4,9 +4,8 @@ using SAPbouiCOM;
 using SAPbobsCOM;
 using System.Text.RegularExpressions;
 using SAPBoAddon;
-using SAPBoAddon.B1Service;
 using SAPBoAddon.B1AddonBase;
-using SAPBoAddon.B1Assistant;
+using B1Assistant = SAPBoAddon.B1Assistant;
 using BoAddonBiz_FreightForwarder.BusinessBase;
 
 namespace BoAddonBiz_FreightForwarder
@@ -90,6 +89,36 @@ namespace BoAddonBiz_FreightForwarder
                 m_DataSource.SetValue("U_AirlineCode", m_DataSource.Offset, pVal.SelectedObjects.GetValue("U_UseCode", 0).ToString());
                 m_DataSource.SetValue("U_Airline", m_DataSource.Offset, pVal.SelectedObjects.GetValue("U_AirLineName", 0).ToString());
             }
+        }
+
+        void B1Form_AirOrder_frm_ItemEvent(SAPBoAddon.B1AddonBase.B1ItemEvent pVal, ref bool BubbleEvent)
+        {
+            // 查找模式下不校验
+            if (!pVal.BeforeAction || CurrentForm.Mode == BoFormMode.fm_FIND_MODE) return;
+            if (pVal.EventType == BoEventTypes.et_VALIDATE && pVal.ItemChanged)
+            {
+                if (pVal.ItemUID == "5") ConfirmAirLineNum("5", ref BubbleEvent);  //航空公司代码
+                if (pVal.ItemUID == "9") MatchOrderNum("9", ref BubbleEvent);      //主单号
+            }
+            if (pVal.EventType == BoEventTypes.et_ITEM_PRESSED && pVal.ItemUID == "1" && CurrentForm.Mode == BoFormMode.fm_ADD_MODE)
+            {
+                MatchOrderNum("9", ref BubbleEvent);
+                if (BubbleEvent) SetNewStatus();
+            }
+        }
+
+        void B1Form_AirOrder_frm_MenuEvent(SAPBoAddon.B1AddonBase.B1MenuEvent pVal, ref bool BubbleEvent)
+        {
+            if (!pVal.BeforeAction && pVal.MenuUID == "1282") SetNewStatus();
+        }
+
+        /// <summary>
+        /// 新建主单：状态为未领用(P)
+        /// </summary>
+        private void SetNewStatus()
+        {
+            DBDataSource m_DataSource = this.CurrentForm.DataSources.DBDataSources.Item("@PELVIVIO_FF_OAOD");
+            if (m_DataSource.GetValue("U_Status", m_DataSource.Offset).Trim() == "") m_DataSource.SetValue("U_Status", m_DataSource.Offset, "P");
         }
         #endregion
 

@@ -3,6 +3,7 @@ using SAPbouiCOM;
 using SAPbobsCOM;
 using System.Data;
 using SAPBoAddon;
+using B1Assistant = SAPBoAddon.B1Assistant;
 using BoAddonBiz_FreightForwarder.BusinessBase;
 
 namespace BoAddonBiz_FreightForwarder

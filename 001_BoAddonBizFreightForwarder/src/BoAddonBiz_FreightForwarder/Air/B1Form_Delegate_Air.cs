@@ -1,7 +1,6 @@
 using System;
 using SAPbouiCOM;
 using SAPbobsCOM;
-using BaseAddon;
 using BoAddonBiz_FreightForwarder.BusinessBase;
 
 namespace BoAddonBiz_FreightForwarder.Air
@@ -128,7 +127,7 @@ namespace BoAddonBiz_FreightForwarder.Air
                     case "CFL_EPAgencyNameCardCode"://目的港代理
                         // Both agency lists use the same rule: the partner must have QryGroup7 =
                         // 'Y' and validFor = 'Y', with the two joined by AND.
-                        Conditions blefzz = (Conditions)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("2BF953B9-745C-4CFE-8337-094653DE508B")));//创建条件类型实例
+                        Conditions blefzz = new Conditions();//创建条件类型实例
                         //创建条件参数
                         Condition blefz1 = blefzz.Add();
                         // Each condition's Relationship joins it to the next one added, so the
@@ -147,7 +146,7 @@ namespace BoAddonBiz_FreightForwarder.Air
                     // This repeats the destination agency filter and must stay in step with it if
                     // either changes.
                     case "CFL_TPAgencyNameCardCode"://代理商
-                        Conditions bltpp = (Conditions)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("2BF953B9-745C-4CFE-8337-094653DE508B")));//创建条件类型实例
+                        Conditions bltpp = new Conditions();//创建条件类型实例
                         //创建条件参数
                         Condition bltpp1 = bltpp.Add();
                         bltpp1.Alias = "QryGroup7";
@@ -166,7 +165,7 @@ namespace BoAddonBiz_FreightForwarder.Air
                     case "CFL_SPAgencyInfoCardCode":
                     case "CFL_CarrierNameCardCode":
                         //供应商
-                        Conditions blzsp = (Conditions)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("2BF953B9-745C-4CFE-8337-094653DE508B")));//创建条件类型实例
+                        Conditions blzsp = new Conditions();//创建条件类型实例
                         //创建条件参数
                         Condition blzsp1 = blzsp.Add();
                         // QryGroup5, QryGroup6 and QryGroup7 are chained with OR, and QryGroup7 is

@@ -1,6 +1,7 @@
 using SAPbobsCOM;
 using SAPbouiCOM;
 using SAPBoAddon;
+using SAPBoAddon.B1AddonBase;
 using BoAddonBiz_FreightForwarder.BusinessBase;
 
 namespace BoAddonBiz_FreightForwarder.Air

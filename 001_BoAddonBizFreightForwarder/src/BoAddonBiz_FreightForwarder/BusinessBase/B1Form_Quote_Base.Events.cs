@@ -19,7 +19,20 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
 
         private void B1Form_Quote_Base_frm_ItemEvent(B1AddonBase.B1ItemEvent pVal, ref bool BubbleEvent)
         {
-            if (pVal.BeforeAction) return;
+            if (pVal.BeforeAction)
+            {
+                //保存前子表格显示全部子行：客户端保存时从表格取行
+                if (pVal.EventType == BoEventTypes.et_ITEM_PRESSED && pVal.ItemUID == "1" && BubbleEvent
+                    && (CurrentForm.Mode == BoFormMode.fm_ADD_MODE || CurrentForm.Mode == BoFormMode.fm_UPDATE_MODE))
+                {
+                    foreach (string[] child in new[] { new[] { "mtx_1", PELVIVIO_QOT1 }, new[] { "mtx_2", PELVIVIO_QOT2 }, new[] { "mtx_5", PELVIVIO_QOT5 }, new[] { "mtx_6", PELVIVIO_QOT6 } })
+                    {
+                        FlushMatrix(child[0], child[1], null);
+                        ((Matrix)CurrentForm.Items.Item(child[0]).Specific).LoadFromDataSource();
+                    }
+                }
+                return;
+            }
             switch (pVal.EventType)
             {
                 case BoEventTypes.et_CLICK:

@@ -149,6 +149,8 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
                         default:
                             break;
                     }
+                    // 行已由上面添加，系统不再添加
+                    BubbleEvent = false;
                 }
                 #endregion
                 #region beforeAction and UID = 删除行
