@@ -21,7 +21,7 @@ Public Class B1Form_Message
 
     End Sub
 
-    Private Sub B1Form_Message_frm_ItemEvent(ByVal pVal As B1AddonBase.B1ItemEvent, ByRef BubbleEvent As Boolean)
+    Private Sub B1Form_Message_frm_ItemEvent(ByVal pVal As B1AddonBase.B1ItemEvent, ByRef BubbleEvent As Boolean) Handles Me.frm_ItemEvent
         Try
             ' Only after-events are handled.
             If pVal.BeforeAction Then Exit Sub

@@ -72,12 +72,17 @@ namespace SAPbouiCOM
         public event _IApplicationEvents_ProgressBarEventEventHandler ProgressBarEvent;
         public event _IApplicationEvents_StatusBarEventEventHandler StatusBarEvent;
 
-        /// <summary>Writes the message box to standard output; it answers its default button.</summary>
+        /// <summary>The button the user presses in the next message box (command "answer"); none: its default button.</summary>
+        internal int? Answer;
+
+        /// <summary>Writes the message box to standard output; it answers the button given by "answer", else its default button.</summary>
         public int MessageBox(string Text, int DefaultBtn = 1, string Btn1Caption = "Ok", string Btn2Caption = "", string Btn3Caption = "")
         {
+            int pressed = Answer ?? DefaultBtn;
+            Answer = null;
             string buttons = string.Join(" ", new[] { Btn1Caption, Btn2Caption, Btn3Caption }.Where0());
-            Console.WriteLine("[MessageBox] " + Text + (buttons.Length > 0 ? " [" + buttons + "] -> " + DefaultBtn : string.Empty));
-            return DefaultBtn;
+            Console.WriteLine("[MessageBox] " + Text + (buttons.Length > 0 ? " [" + buttons + "] -> " + pressed : string.Empty));
+            return pressed;
         }
 
         public void SetStatusBarMessage(string Text, BoMessageTime Seconds = BoMessageTime.bmt_Short, bool IsError = true)

@@ -114,6 +114,39 @@ namespace SAPbouiCOM
             App.RaiseItemEvent(e.After(true));
         }
 
+        /// <summary>
+        /// The client's message window (system form 198) for a message of the company (OALR, its data cells in
+        /// ALR3): matrix "6" with the row number column "#" and a column a data column (its title the column's
+        /// name), a column whose cells link to an object being a link column of that object type.
+        /// </summary>
+        internal static void OpenMessage(int code)
+        {
+            var m = Db.Query("SELECT Subject, UserText FROM OALR WHERE Code = @p0", code);
+            if (m.Rows.Count == 0) throw new ArgumentException("No message " + code + ".");
+            var cells = Db.Query("SELECT Location, Line, ColName, Value, ObjType FROM ALR3 WHERE Code = @p0 ORDER BY Location, Line", code).Rows.Cast<System.Data.DataRow>().ToList();
+            var xml = new System.Text.StringBuilder("<Application><forms><action type=\"add\"><form FormType=\"198\" uid=\"198_" + code + "_" + App.Forms.Entries.Count
+                + "\" title=\"" + System.Security.SecurityElement.Escape(Db.Text(m.Rows[0][0])) + "\"><items><action type=\"add\"><item uid=\"6\" type=\"127\"><specific><columns><action type=\"add\"><column uid=\"0\" type=\"16\" title=\"#\"/>");
+            var columns = cells.GroupBy(r => Convert.ToInt32(r["Location"])).OrderBy(g => g.Key).ToList();
+            foreach (var c in columns)
+            {
+                string obj = c.Select(r => Db.Text(r["ObjType"])).FirstOrDefault(o => o != "" && o != "-1") ?? "";
+                xml.Append("<column uid=\"C" + c.Key + "\" type=\"" + (obj != "" ? "116" : "16") + "\" title=\"" + System.Security.SecurityElement.Escape(Db.Text(c.First()["ColName"])) + "\">"
+                    + (obj != "" ? "<ExtendedObject linkedObject=\"" + System.Security.SecurityElement.Escape(obj) + "\"/>" : string.Empty) + "</column>");
+            }
+            xml.Append("</action></columns></specific></item></action></items></form></action></forms></Application>");
+            var doc = new System.Xml.XmlDocument();
+            doc.LoadXml(xml.ToString());
+            var f = FormXml.Read((System.Xml.XmlElement)doc.SelectSingleNode("//form"));
+            f.IsSystem = true;
+            var matrix = (Matrix)f.Items.Item("6").Specific;
+            int lines = cells.Count == 0 ? 0 : cells.Max(r => Convert.ToInt32(r["Line"])) + 1;
+            matrix.AddRow(lines);
+            foreach (var r in cells) matrix.Columns.Item("C" + r["Location"]).SetCell(Convert.ToInt32(r["Line"]) + 1, Db.Text(r["Value"]));
+            for (int i = 1; i <= lines; i++) matrix.Columns.Item("0").SetCell(i, i.ToString(CultureInfo.InvariantCulture));
+            Console.WriteLine("[Message] " + Db.Text(m.Rows[0][0]) + ": " + Db.Text(m.Rows[0][1]));
+            OpenForm(f);
+        }
+
         internal static void CloseForm(Form f)
         {
             if (!App.Forms.Entries.List.Any(x => x.Value == f)) return;
@@ -175,7 +208,7 @@ namespace SAPbouiCOM
 
         // ----- gestures on items -----
 
-        /// <summary>A click: et_CLICK, then for a button, check box, option button or folder et_ITEM_PRESSED with the client's action.</summary>
+        /// <summary>A click: et_CLICK, then for a button, check box, option button, folder or matrix cell et_ITEM_PRESSED with the client's action.</summary>
         internal static void ClickItem(Form f, Item item, string col, int row, int modifiers)
         {
             if (!item.Enabled || !item.Visible) throw new InvalidOperationException("Item " + item.UniqueID + " is disabled or hidden.");
@@ -185,19 +218,28 @@ namespace SAPbouiCOM
             {
                 f.ActiveItem = item.UniqueID;
                 var m = item.Specific as Matrix;
-                if (m != null && row >= 1) m.SetCellFocus(row, m.Columns.Entries.List.FindIndex(x => x.Key == col));
+                if (m != null && row >= 1)
+                {
+                    int at = m.Columns.Entries.List.FindIndex(x => x.Key == col);
+                    m.SetCellFocus(row, at);
+                    // The first column is the row selector: a click selects the row (with Ctrl: adds or removes it).
+                    bool ctrl = modifiers == (int)BoModifiersEnum.mt_CTRL;
+                    if (at == 0) m.SelectRow(row, !(ctrl && m.IsRowSelected(row)), ctrl);
+                }
                 return true;
             })) return;
 
             object spec = item.Specific;
-            bool matrixCheck = spec is Matrix && col != null && row >= 1 && ((Matrix)spec).Columns.Item(col).Type == BoFormItemTypes.it_CHECK_BOX;
-            if (!(spec is Button || spec is CheckBox || spec is OptionBtn || spec is Folder || matrixCheck)) return;
+            bool matrixCell = spec is Matrix && col != null && row >= 1;
+            bool matrixCheck = matrixCell && ((Matrix)spec).Columns.Item(col).Type == BoFormItemTypes.it_CHECK_BOX;
+            if (!(spec is Button || spec is CheckBox || spec is OptionBtn || spec is Folder || matrixCell)) return;
 
             bool close = false;
             Pair(f, NewEvent(f, BoEventTypes.et_ITEM_PRESSED, item.UniqueID, col, row), () =>
             {
                 if (spec is CheckBox) ((CheckBox)spec).Checked = !((CheckBox)spec).Checked;
                 else if (matrixCheck) { var c = (CheckBox)((Matrix)spec).Columns.Item(col).Cells.Item(row).Specific; c.Checked = !c.Checked; f.Changed(item); }
+                else if (spec is Matrix) return true;
                 else if (spec is OptionBtn) ((OptionBtn)spec).Selected = true;
                 else if (spec is Folder) ((Folder)spec).Select();
                 else if (item.UniqueID == "2") close = true;

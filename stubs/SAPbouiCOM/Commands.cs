@@ -19,7 +19,8 @@
 //   click <item>                         click an item (et_CLICK; a button, check box, option button
 //                                        or folder also et_ITEM_PRESSED; button "1" adds, updates or
 //                                        finds the record by the form's mode, "2" closes the form)
-//   clickcell <item> <column> <row> [ctrl|shift]  click a matrix or grid cell
+//   clickcell <item> <column> <row> [ctrl|shift]  click a matrix or grid cell (a matrix's first column selects
+//                                        the row, with ctrl adds or removes it)
 //   dblclick <item> [<column> <row>]     double-click an item or a cell (et_DOUBLE_CLICK)
 //   link <matrix> <column> <row>         press a matrix cell's link arrow (et_MATRIX_LINK_PRESSED)
 //   rclick <item> [<column> <row>]       right-click (RightClickEvent)
@@ -27,6 +28,9 @@
 //                                        equals key ("*": the first that meets the list's conditions)
 //                                        (et_CHOOSE_FROM_LIST before/after with the selected objects)
 //   close                                close the active form (et_FORM_CLOSE, et_FORM_UNLOAD)
+//   answer <button>                      press this button (1-3) in the next message box (else: its default)
+//   message <code>                       open a received message (system form 198: its data lines in matrix
+//                                        "6", a column a data column, linked columns with their object)
 //   quit                                 shut the client down (as at the end of input)
 // Lines that are empty or start with # are skipped. An error is printed as "[Error] ..." and the next
 // command runs.
@@ -135,6 +139,8 @@ namespace SAPbouiCOM
                 case "form": PrintForm(Active()); return;
                 case "activate": Need(w, 2); app.Forms.Item(w[1]).Select(); return;
                 case "close": Active().Close(); return;
+                case "answer": Need(w, 2); app.Answer = Row(w[1]); return;
+                case "message": Need(w, 2); ClientActions.OpenMessage(Row(w[1])); return;
             }
 
             if (!new[] { "set", "cell", "select", "click", "clickcell", "dblclick", "link", "rclick", "choose" }.Contains(verb))

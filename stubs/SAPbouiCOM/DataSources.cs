@@ -102,6 +102,8 @@ namespace SAPbouiCOM
     public class DBDataSource : IDBDataSource
     {
         private readonly List<string[]> rows = new List<string[]>();
+        /// <summary>A new record's values: a user field's default (CUFD.Dflt), "0" for a numeric user field without one.</summary>
+        private readonly string[] blank;
 
         internal DBDataSource(string tableName)
         {
@@ -109,7 +111,18 @@ namespace SAPbouiCOM
             var schema = Db.Query("SELECT * FROM " + Db.Quote(tableName) + " WHERE 1 = 0");
             Fields = new Fields(schema.Columns.Cast<System.Data.DataColumn>()
                 .Select(c => new Field(c.ColumnName, Db.TypeOf(c.DataType), c.MaxLength > 0 ? c.MaxLength : 254)).ToList());
+            blank = Enumerable.Repeat(string.Empty, Fields.Count).ToArray();
+            foreach (System.Data.DataRow u in Db.Query("SELECT AliasID, TypeID, Dflt FROM CUFD WHERE TableID = @p0", tableName).Rows)
+            {
+                string name = "U_" + Db.Text(u[0]);
+                if (!Fields.Has(name)) continue;
+                bool number = Db.Text(u[1]) == "N" || Db.Text(u[1]) == "B";
+                blank[Fields.IndexOf(name)] = Db.Text(u[2]) != "" ? Db.Text(u[2]) : number ? "0" : string.Empty;
+                if (number) numbers.Add(Fields.IndexOf(name));
+            }
         }
+
+        private readonly HashSet<int> numbers = new HashSet<int>();
 
         public string TableName { get; private set; }
         public Fields Fields { get; private set; }
@@ -126,13 +139,14 @@ namespace SAPbouiCOM
                 + (order != null ? " ORDER BY " + order : string.Empty), args.ToArray());
             rows.Clear();
             foreach (System.Data.DataRow r in table.Rows)
-                rows.Add(Enumerable.Range(0, Fields.Count).Select(i => table.Columns.Contains(Fields.Item(i).Name) ? Db.Text(r[Fields.Item(i).Name]) : string.Empty).ToArray());
+                rows.Add(Enumerable.Range(0, Fields.Count).Select(i => table.Columns.Contains(Fields.Item(i).Name) ? Db.Text(r[Fields.Item(i).Name]) : string.Empty)
+                    .Select((v, i) => v == "" && numbers.Contains(i) ? "0" : v).ToArray());
             Offset = 0;
         }
 
         public void Clear() { rows.Clear(); Offset = 0; }
         public void RemoveRecord(int RecordNumber) { rows.RemoveAt(RecordNumber); if (Offset >= rows.Count) Offset = Math.Max(rows.Count - 1, 0); }
-        public void InsertRecord(int Position) { rows.Insert(Math.Min(Math.Max(Position, 0), rows.Count), Enumerable.Repeat(string.Empty, Fields.Count).ToArray()); }
+        public void InsertRecord(int Position) { rows.Insert(Math.Min(Math.Max(Position, 0), rows.Count), (string[])blank.Clone()); }
         public void SetValue(object Index, int RecordNumber, string newVal) { Row(RecordNumber)[Fields.IndexOf(Index)] = newVal ?? string.Empty; }
         public string GetValue(object Index, int RecordNumber) { return Row(RecordNumber)[Fields.IndexOf(Index)]; }
 
@@ -228,8 +242,11 @@ namespace SAPbouiCOM
             Columns.List.Clear();
         }
 
+        /// <summary>True while the table holds only the empty row a query without rows leaves.</summary>
+        public bool IsEmpty { get; internal set; }
+
         public dynamic GetValue(object Column, int rowIndex) { return Columns.Item(Column).Cells.Item(rowIndex).Value; }
-        public void SetValue(object Column, int rowIndex, object Value) { Columns.Item(Column).Cells.Item(rowIndex).Value = Value; }
+        public void SetValue(object Column, int rowIndex, object Value) { Columns.Item(Column).Cells.Item(rowIndex).Value = Value; IsEmpty = false; }
 
         /// <summary>Runs the query on the company database: its columns and rows replace the table's.</summary>
         public void ExecuteQuery(string QueryStr)
@@ -238,6 +255,16 @@ namespace SAPbouiCOM
             Clear();
             foreach (System.Data.DataColumn c in result.Columns)
                 Columns.Add(c.ColumnName, Db.TypeOf(c.DataType), c.MaxLength > 0 ? c.MaxLength : 254);
+            if (result.Rows.Count == 0)
+            {
+                // As the client does: a query without rows leaves one row of empty values (0 in number columns),
+                // which counts as empty until a row is added or a value set.
+                Rows.Add();
+                foreach (DataColumn c in Columns.List)
+                    c.Cells.Values[0] = c.Type == BoFieldsType.ft_Date || c.Type == BoFieldsType.ft_AlphaNumeric || c.Type == BoFieldsType.ft_Text || c.Type == BoFieldsType.ft_NotDefined ? (object)string.Empty : Db.Value("0", c.Type);
+                IsEmpty = true;
+                return;
+            }
             foreach (System.Data.DataRow r in result.Rows)
             {
                 Rows.Add();
@@ -355,6 +382,7 @@ namespace SAPbouiCOM
 
         public void Add(int Count = 1)
         {
+            table.IsEmpty = false;
             for (int i = 0; i < Count; i++) foreach (var c in table.Columns.List) c.Cells.Values.Add(null);
             count += Count;
         }
@@ -367,6 +395,7 @@ namespace SAPbouiCOM
 
         public void Clear()
         {
+            table.IsEmpty = false;
             foreach (var c in table.Columns.List) c.Cells.Values.Clear();
             count = 0;
             Offset = 0;
@@ -394,11 +423,17 @@ namespace SAPbouiCOM
         public int VisualRowCount { get { return Rows.Count; } }
         public CommonSetting CommonSetting { get; private set; }
 
-        /// <summary>Adds empty rows after row Position (at the end when Position is -1 or past the last row).</summary>
+        /// <summary>Adds rows after row Position (at the end when Position is -1 or past the last row), holding
+        /// the values of the bound data sources (DB sources at their Offset).</summary>
         public void AddRow(int RowCount = 1, int Position = -1)
         {
             int at = Position < 0 || Position > Rows.Count ? Rows.Count : Position;
-            for (int i = 0; i < RowCount; i++) Rows.Insert(at, new Dictionary<string, string>());
+            for (int i = 0; i < RowCount; i++)
+            {
+                Rows.Insert(at, new Dictionary<string, string>());
+                foreach (Column c in Columns)
+                    if (c.Bound && (c.DataBind.TableName == "" || c.Size > 0)) c.SetCell(at + 1, c.DataBind.TableName == "" ? Form.DataSources.UserDataSources.Item(c.DataBind.Alias).Value : c.Read(c.Offset));
+            }
         }
 
         public void DeleteRow(int RowNum)
@@ -427,7 +462,8 @@ namespace SAPbouiCOM
             return -1;
         }
 
-        /// <summary>Copies a row's cells into its data sources: DB-bound columns at each source's Offset, user-bound ones to the source.</summary>
+        /// <summary>Copies a row's cells into its data sources: columns bound to a DB data source or a DataTable at
+        /// its Offset, user-bound ones to the source.</summary>
         public void GetLineData(int RowNum)
         {
             RowIndex(RowNum);
@@ -435,54 +471,64 @@ namespace SAPbouiCOM
             {
                 if (!c.Bound) continue;
                 if (c.DataBind.TableName == "") Form.DataSources.UserDataSources.Item(c.DataBind.Alias).Value = c.Cell(RowNum);
-                else { var ds = c.Source; ds.SetValue(c.DataBind.Alias, ds.Offset, c.Cell(RowNum)); }
+                else c.Write(c.Offset, c.Cell(RowNum));
             }
         }
 
-        /// <summary>Copies the data sources' values (DB sources at their Offset) into a row's cells.</summary>
+        /// <summary>Copies the data sources' values (DB data sources and DataTables at their Offset) into a row's cells.</summary>
         public void SetLineData(int RowNum)
         {
             RowIndex(RowNum);
             foreach (Column c in Columns)
             {
                 if (!c.Bound) continue;
-                c.SetCell(RowNum, c.DataBind.TableName == "" ? Form.DataSources.UserDataSources.Item(c.DataBind.Alias).Value : c.Source.GetValue(c.DataBind.Alias, c.Source.Offset));
+                c.SetCell(RowNum, c.DataBind.TableName == "" ? Form.DataSources.UserDataSources.Item(c.DataBind.Alias).Value : c.Read(c.Offset));
             }
         }
 
-        /// <summary>Shows the records of the DB data source the columns are bound to, one row a record.</summary>
+        /// <summary>Shows the records of the DB data source (or the rows of the DataTable) the columns are bound to, one row a record.</summary>
         public void LoadFromDataSource()
         {
-            var ds = Source;
-            if (ds == null) return;
-            while (Rows.Count > ds.Size) Rows.RemoveAt(Rows.Count - 1);
-            while (Rows.Count < ds.Size) Rows.Add(new Dictionary<string, string>());
+            var first = Bound;
+            if (first == null) return;
+            while (Rows.Count > first.Size) Rows.RemoveAt(Rows.Count - 1);
+            while (Rows.Count < first.Size) Rows.Add(new Dictionary<string, string>());
             selected.RemoveAll(r => r > Rows.Count);
             for (int r = 1; r <= Rows.Count; r++)
                 foreach (Column c in Columns)
-                    if (c.Bound) c.SetCell(r, c.DataBind.TableName == "" ? Form.DataSources.UserDataSources.Item(c.DataBind.Alias).Value : c.Source.GetValue(c.DataBind.Alias, r - 1));
+                    if (c.Bound) c.SetCell(r, c.DataBind.TableName == "" ? Form.DataSources.UserDataSources.Item(c.DataBind.Alias).Value : c.Read(r - 1));
         }
 
         public void LoadFromDataSourceEx(bool bRebuildMatrix = false) { LoadFromDataSource(); }
 
-        /// <summary>Writes the rows back into the DB data source: one record a row, the records after the last row dropped.</summary>
+        /// <summary>Writes the rows back: into the DB data source one record a row, the records after the last row
+        /// dropped; into a DataTable row r-1 for row r, rows added as needed.</summary>
         public void FlushToDataSource()
         {
-            var ds = Source;
-            if (ds == null) return;
-            while (ds.Size > Rows.Count) ds.RemoveRecord(ds.Size - 1);
-            while (ds.Size < Rows.Count) ds.InsertRecord(ds.Size);
+            var first = Bound;
+            if (first == null) return;
+            var ds = first.Source;
+            var dt = first.Table;
+            if (ds != null)
+            {
+                while (ds.Size > Rows.Count) ds.RemoveRecord(ds.Size - 1);
+                while (ds.Size < Rows.Count) ds.InsertRecord(ds.Size);
+            }
+            else while (dt.Rows.Count < Rows.Count) dt.Rows.Add();
             for (int r = 1; r <= Rows.Count; r++)
                 foreach (Column c in Columns)
-                    if (c.Bound && c.Source == ds) ds.SetValue(c.DataBind.Alias, r - 1, c.Cell(r));
+                    if (c.Bound && c.DataBind.TableName == first.DataBind.TableName) c.Write(r - 1, c.Cell(r));
         }
+
+        /// <summary>The first column bound to a DB data source or a DataTable.</summary>
+        private Column Bound { get { return Columns.Cast<Column>().FirstOrDefault(x => x.Bound && x.DataBind.TableName != ""); } }
 
         /// <summary>The DB data source the matrix shows: that of its first DB-bound column.</summary>
         internal DBDataSource Source
         {
             get
             {
-                var c = Columns.Cast<Column>().FirstOrDefault(x => x.Bound && x.DataBind.TableName != "");
+                var c = Bound;
                 return c == null ? null : c.Source;
             }
         }
@@ -559,7 +605,30 @@ namespace SAPbouiCOM
         public dynamic ExtendedObject { get; set; }
 
         internal bool Bound { get { return DataBind.DataBound && DataBind.Alias != ""; } }
-        internal DBDataSource Source { get { return DataBind.TableName == "" ? null : matrix.Form.DataSources.DBDataSources.Item(DataBind.TableName); } }
+        private bool OnTable { get { return DataBind.TableName != "" && !matrix.Form.DataSources.DBDataSources.Entries.Has(DataBind.TableName); } }
+        /// <summary>The DB data source the column is bound to (none when bound to a DataTable).</summary>
+        internal DBDataSource Source { get { return DataBind.TableName == "" || OnTable ? null : matrix.Form.DataSources.DBDataSources.Item(DataBind.TableName); } }
+        /// <summary>The form's DataTable the column is bound to (TableName = its UID).</summary>
+        internal DataTable Table { get { return OnTable ? matrix.Form.DataSources.DataTables.Item(DataBind.TableName) : null; } }
+        internal int Offset { get { return Table != null ? Table.Rows.Offset : Source.Offset; } }
+        internal int Size { get { return Table != null ? (Table.IsEmpty ? 0 : Table.Rows.Count) : Source.Size; } }
+
+        /// <summary>The bound record's (or DataTable row's) value as text: numbers invariant, dates yyyyMMdd.</summary>
+        internal string Read(int record) { return Table != null ? Db.Text(Table.GetValue(DataBind.Alias, record)) : Source.GetValue(DataBind.Alias, record); }
+
+        internal void Write(int record, string text)
+        {
+            var t = Table;
+            if (t == null) { Source.SetValue(DataBind.Alias, record, text); return; }
+            var type = t.Columns.Item(DataBind.Alias).Type;
+            object old = record < t.Rows.Count ? t.GetValue(DataBind.Alias, record) : null;
+            // A column of no known type (a query expression) keeps the type of the number it holds.
+            if ((type == BoFieldsType.ft_AlphaNumeric || type == BoFieldsType.ft_Text) && (old is int || old is long)) type = BoFieldsType.ft_Integer;
+            if ((type == BoFieldsType.ft_AlphaNumeric || type == BoFieldsType.ft_Text) && old is double) type = BoFieldsType.ft_Float;
+            object v = Db.Value(text, type);
+            if (v is long && old is int) v = Convert.ToInt32(v);
+            t.SetValue(DataBind.Alias, record, v is DBNull ? null : v);
+        }
 
         internal string Cell(int row)
         {

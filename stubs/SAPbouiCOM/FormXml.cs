@@ -9,7 +9,8 @@
 //     items/action/item[@uid,@type,@left,@top,@width,@height,@visible,@enabled,@from_pane,@to_pane,
 //       @linkto,@AffectsFormMode,@description]
 //       specific[@caption,@ChooseFromListUID,@ChooseFromListAlias,@val_on,@val_off,@pane,@DataTable,
-//         @SelectionMode,@linkedObject] with databind[@databound,@table,@alias],
+//         @SelectionMode,@linkedObject] with databind[@databound,@table,@alias] (or its DataTable[@UniqueId,
+//         @ColumnUID]: bound to that column of the form's DataTable),
 //         ValidValues/action/ValidValue[@value,@description],
 //         columns/action/column[@uid,@type,@title,@visible,@editable,@ChooseFromListUID,
 //           @ChooseFromListAlias,@val_on,@val_off] (with their own databind and ValidValues, and a
@@ -36,7 +37,7 @@ namespace SAPbouiCOM
             foreach (XmlElement e in forms) ClientActions.OpenForm(Read(e));
         }
 
-        private static Form Read(XmlElement e)
+        internal static Form Read(XmlElement e)
         {
             var app = Application.Instance;
             string uid = e.GetAttribute("uid");
@@ -170,7 +171,9 @@ namespace SAPbouiCOM
         private static void Bind(DataBind bind, XmlElement parent)
         {
             var b = (XmlElement)parent.SelectSingleNode("databind");
-            if (b != null) bind.SetBound(b.GetAttribute("databound") == "1", b.GetAttribute("table"), b.GetAttribute("alias"));
+            var t = b == null ? null : (XmlElement)b.SelectSingleNode("DataTable");
+            if (t != null) bind.SetBound(true, t.GetAttribute("UniqueId"), t.GetAttribute("ColumnUID"));
+            else if (b != null) bind.SetBound(b.GetAttribute("databound") == "1", b.GetAttribute("table"), b.GetAttribute("alias"));
         }
 
         private static void ReadValidValues(ValidValues values, XmlElement parent)

@@ -17,6 +17,7 @@ Namespace BoAddonBiz_Authorisation
             Me.FormSetting.FormType = "PELVIVIO_AU_TARGET"
             Me.FormSetting.FormFileName = "PELVIVIO_AU_TARGETForm.srf"
             Me.FormSetting.FormFileIsResource = True
+            Me.FormSetting.AutoGetObjectNextNumber = False
         End Sub
 
         Protected Overrides Sub FormEditModeChange(ByVal frmEditMode As frmItemEditMode)
