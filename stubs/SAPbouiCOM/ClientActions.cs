@@ -582,16 +582,16 @@ namespace SAPbouiCOM
         private static bool Clear(Form f, BoFormMode mode)
         {
             if (string.IsNullOrEmpty(f.BusinessObject.Type)) return true;
-            if (f.Mode == mode) ClearData(f);
+            if (f.Mode == mode) ClearData(f, mode == BoFormMode.fm_FIND_MODE);
             f.Mode = mode;
             return true;
         }
 
-        /// <summary>Empties a UDO form: each DB data source one empty record, its matrices no rows.</summary>
-        internal static void ClearData(Form f)
+        /// <summary>Empties a UDO form: each DB data source one new record (to find by: no defaults), its matrices no rows.</summary>
+        internal static void ClearData(Form f, bool find = false)
         {
             if (string.IsNullOrEmpty(f.BusinessObject.Type)) return;
-            foreach (DBDataSource ds in f.DataSources.DBDataSources) { ds.Clear(); ds.InsertRecord(0); }
+            foreach (DBDataSource ds in f.DataSources.DBDataSources) { ds.Clear(); ds.InsertRecord(0); if (find) ds.Blank(0); }
             foreach (Item i in f.Items) { var m = i.Specific as Matrix; if (m != null && m.Source != null) m.Clear(); }
             f.BusinessObject.Key = string.Empty;
         }

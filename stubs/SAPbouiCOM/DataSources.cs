@@ -147,6 +147,9 @@ namespace SAPbouiCOM
         public void Clear() { rows.Clear(); Offset = 0; }
         public void RemoveRecord(int RecordNumber) { rows.RemoveAt(RecordNumber); if (Offset >= rows.Count) Offset = Math.Max(rows.Count - 1, 0); }
         public void InsertRecord(int Position) { rows.Insert(Math.Min(Math.Max(Position, 0), rows.Count), (string[])blank.Clone()); }
+        /// <summary>Empties a record (a record to find by holds no defaults).</summary>
+        internal void Blank(int record) { rows[record] = Enumerable.Repeat(string.Empty, Fields.Count).ToArray(); }
+
         public void SetValue(object Index, int RecordNumber, string newVal) { Row(RecordNumber)[Fields.IndexOf(Index)] = newVal ?? string.Empty; }
         public string GetValue(object Index, int RecordNumber) { return Row(RecordNumber)[Fields.IndexOf(Index)]; }
 

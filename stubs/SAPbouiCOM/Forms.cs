@@ -150,7 +150,7 @@ namespace SAPbouiCOM
             get { return mode; }
             set
             {
-                if (value != mode && (value == BoFormMode.fm_FIND_MODE || value == BoFormMode.fm_ADD_MODE)) ClientActions.ClearData(this);
+                if (value != mode && (value == BoFormMode.fm_FIND_MODE || value == BoFormMode.fm_ADD_MODE)) ClientActions.ClearData(this, value == BoFormMode.fm_FIND_MODE);
                 mode = value;
             }
         }

@@ -257,7 +257,7 @@ namespace BoAddonBiz_FreightForwarder
                 {
                     matrix.GetCellSpecific("col_c", i).Checked = true;
                     matrix.GetCellSpecific("col_o15", i).Value = System.DateTime.Now.ToString("yyyy-MM-dd hh:mm");
-                    matrix.GetCellSpecific("col_o16", i).Value = Utils.GetUserToEmployee(SBOCompany, SBOCompany.UserSignature).Name;
+                    matrix.GetCellSpecific("col_o16", i).Value = ((dynamic)Utils.GetUserToEmployee(SBOCompany, SBOCompany.UserSignature)).Name;
 
                     BoAddonBiz_FreightForwarder.Cost.Bo.OrderType ordertyp;
                     if (ItemUID == "mtx_0")
@@ -316,7 +316,7 @@ namespace BoAddonBiz_FreightForwarder
                     {
                         dt_Use.SetValue("IsCheck", idx, "Y");
                         dt_Use.SetValue("CheckDate", idx, System.DateTime.Now.ToString("yyyy-MM-dd hh:mm"));
-                        dt_Use.SetValue("Checker", idx, Utils.GetUserToEmployee(SBOCompany, SBOCompany.UserSignature).Name);
+                        dt_Use.SetValue("Checker", idx, ((dynamic)Utils.GetUserToEmployee(SBOCompany, SBOCompany.UserSignature)).Name);
                         // The approval values are written to the DataTable row first, and
                         // SetLineData copies that row into matrix row idx + 1, because matrix rows
                         // are 1-based and DataTable rows are 0-based. FlushData then reads the
@@ -746,7 +746,7 @@ namespace BoAddonBiz_FreightForwarder
 
             string fUID = SBOApp.Forms.ActiveForm.UniqueID;
             B1FormInitializePar compar = new B1FormInitializePar();
-            compar.CallType = B1FormCallType.Show;
+            compar.CallType = B1FormCallType.ct_FormItemCall;
             compar.FatherFormUID = fUID;
             compar.KeyValue = "FeeApparel;" + ItemUID;
             compar.parObject = sql;

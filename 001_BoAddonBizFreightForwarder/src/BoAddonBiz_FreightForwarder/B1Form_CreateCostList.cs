@@ -3,7 +3,6 @@ using System.Linq;
 using SAPbouiCOM;
 using System.Windows.Forms;
 using SAPbobsCOM;
-using SAPbouiCOM.Framework;
 
 namespace BoAddonBiz_FreightForwarder
 {
@@ -21,12 +20,19 @@ namespace BoAddonBiz_FreightForwarder
 
         protected override void FormInfoSetting(SAPBoAddon.B1FormSetting FormSetting)
         {
-            FormSetting.FormType = "AVA_FF_CreateCostList";
-            FormSetting.FormFileName = "AVA_FF_CreateCostListForm.srf";
+            FormSetting.FormType = "PELVIVIO_FF_CreateCostList";
+            FormSetting.FormFileName = "PELVIVIO_FF_CreateCostListForm.srf";
         }
 
         protected override void InitializeForm(SAPBoAddon.B1FormInitializePar InitPar)
         {
+            // 费用录入窗口打开：记录父窗口与客户，先列出费用方案
+            SAPbouiCOM.Form oParentForm = SBOApp.Forms.Item(InitPar.FatherFormUID);
+            CurrentForm.DataSources.UserDataSources.Item("ParentUID").Value = InitPar.FatherFormUID;
+            CurrentForm.DataSources.UserDataSources.Item("CardCode").Value = oParentForm.DataSources.UserDataSources.Item("CardCode").ValueEx;
+            CurrentForm.DataSources.UserDataSources.Item("CardName").Value = oParentForm.DataSources.UserDataSources.Item("CardName").ValueEx;
+            CurrentForm.DataSources.UserDataSources.Item("BaseType").Value = "S";
+            LoadList();
         }
         public B1Form_CreateCostList()
         {
@@ -88,25 +94,25 @@ namespace BoAddonBiz_FreightForwarder
 
             BaseEntry = oGrid.DataTable.GetValue("DocEntry", SelectedRow);
 
-            string OQOT = "AVA_FF_OQOT";
-            string QOT1 = "AVA_FF_QOT1";
-            string QOT2 = "AVA_FF_QOT2";
-            string OBNO = "@AVA_FF_OBNO";
+            string OQOT = "PELVIVIO_FF_OQOT";
+            string QOT1 = "PELVIVIO_FF_QOT1";
+            string QOT2 = "PELVIVIO_FF_QOT2";
+            string OBNO = "@PELVIVIO_FF_OBNO";
             // The grandparent's form type picks the table set. Any type other than the SE and LN
             // ones uses the FF tables.
-            if (oGrandForm.TypeEx == "AVA_SE_BusinessOpera")
+            if (oGrandForm.TypeEx == "PELVIVIO_SE_BusinessOpera")
             {
-                OQOT = "AVA_SE_OQOT";
-                QOT1 = "AVA_SE_QOT1";
-                QOT2 = "AVA_SE_QOT2";
-                OBNO = "@AVA_SE_OBNO";
+                OQOT = "PELVIVIO_SE_OQOT";
+                QOT1 = "PELVIVIO_SE_QOT1";
+                QOT2 = "PELVIVIO_SE_QOT2";
+                OBNO = "@PELVIVIO_SE_OBNO";
             }
-            if (oGrandForm.TypeEx == "AVA_LN_BusinessOpera")
+            if (oGrandForm.TypeEx == "PELVIVIO_LN_BusinessOpera")
             {
-                OQOT = "AVA_LN_OQOT";
-                QOT1 = "AVA_LN_QOT1";
-                QOT2 = "AVA_LN_QOT2";
-                OBNO = "@AVA_LN_OBNO";
+                OQOT = "PELVIVIO_LN_OQOT";
+                QOT1 = "PELVIVIO_LN_QOT1";
+                QOT2 = "PELVIVIO_LN_QOT2";
+                OBNO = "@PELVIVIO_LN_OBNO";
             }
             oBaseDataSource = oGrandForm.DataSources.DBDataSources.Item(OBNO);
             // The value starts at 1 but is not reset between loop passes. SetQuantityByUnit
@@ -118,9 +124,9 @@ namespace BoAddonBiz_FreightForwarder
             if (BaseType == "S")
             {
                 oRecordSet.DoQuery(@"SELECT T1.DocEntry,T1.LineId,T1.U_ItemCode,T3.CodeBars U_CodeBars,T1.U_ItemName ,T2.U_Currency,T2.U_Price,T2.U_Unit
-                            FROM [@AVA_FF_OFEE] T0
-	                            INNER JOIN [@AVA_FF_FEE1] T1 ON T0.DocEntry = T1.DocEntry
-	                            LEFT JOIN [@AVA_FF_FEE2] T2 ON T1.DocEntry = T2.DocEntry And T1.LineId = T2.U_LineID
+                            FROM [@PELVIVIO_FF_OFEE] T0
+	                            INNER JOIN [@PELVIVIO_FF_FEE1] T1 ON T0.DocEntry = T1.DocEntry
+	                            LEFT JOIN [@PELVIVIO_FF_FEE2] T2 ON T1.DocEntry = T2.DocEntry And T1.LineId = T2.U_LineID
                                 LEFT JOIN OITM T3 ON T1.U_ItemCode = T3.ItemCode 
                             Where T0.Status = 'O' And T0.DocEntry = " + BaseEntry + "");
             }

@@ -2,10 +2,9 @@ using SAPbouiCOM;
 using SAPbobsCOM;
 using System.Data;
 using SAPBoAddon;
-using SAPBoAddon.MyExtension;
+using B1AddonBase = SAPBoAddon.B1AddonBase;
 using BoAddonBiz_FreightForwarder;
 using BoAddonBiz_FreightForwarder.BusinessBase;
-using BoAddonBiz_FreightForwarder.Biz_FreightForwarder;
 using System;
 using System.Collections.Generic;
 namespace BoAddonBiz_FreightForwarder
@@ -15,9 +14,9 @@ namespace BoAddonBiz_FreightForwarder
     {
         public B1Form_CreateVoucher()
         {
-            frm_ChooseFormListEvent += new B1ChooseFormListEventEventHandler(B1Form_CreateVoucher_frm_ChooseFormListEvent);
-            frm_ItemEvent += new B1ItemEventEventHandler(B1Form_CreateVoucher_frm_ItemEvent);
-            frm_FormDataEvent += new B1FormDataEventEventHandler(B1Form_CreateVoucher_frm_FormDataEvent);
+            frm_ChooseFormListEvent += new IB1FormEvents.B1ChooseFormListEventEventHandler(B1Form_CreateVoucher_frm_ChooseFormListEvent);
+            frm_ItemEvent += new IB1FormEvents.B1ItemEventEventHandler(B1Form_CreateVoucher_frm_ItemEvent);
+            frm_FormDataEvent += new IB1FormEvents.B1FormDataEventEventHandler(B1Form_CreateVoucher_frm_FormDataEvent);
         }
         protected override bool BeforeSaveCheckFormData()
         {
@@ -85,7 +84,7 @@ namespace BoAddonBiz_FreightForwarder
             DBDataSource dbMain = CurrentForm.DataSources.DBDataSources.Item("@PELVIVIO_FF_OCCV");
             switch (frmEditMode)
             {
-                case frmItemEditMode.Add:
+                case frmItemEditMode.fe_AddMode:
                     // New documents default to the current user as operator and today's date. The
                     // date is in yyyyMMdd, the format the data source expects for dates.
                     dbMain.SetValue("U_Operator", dbMain.Offset, (string)Utils.GetCurrentUser().Operator);
@@ -135,7 +134,7 @@ namespace BoAddonBiz_FreightForwarder
 
             // When opened from the voucher list form, the form switches to add mode before taking
             // data from the parent. AddToParentForm therefore runs against a new record.
-            if (InitPar.FatherFormUID.StartsWith("PELVIVIO_FF_CreateVoucherList"))
+            if (InitPar != null && InitPar.FatherFormUID.StartsWith("PELVIVIO_FF_CreateVoucherList"))
             {
                 string FatherFormUID = InitPar.FatherFormUID;
                 SBOApp.Menus.Item("1282").Activate(); //添加模式
@@ -167,9 +166,9 @@ namespace BoAddonBiz_FreightForwarder
             // clears the audit fields and sets status "P".
             if (IsApprove == "Y")
             {
-                dbMain.SetValue("U_AuditorMan", dbMain.Offset, Utils.GetUserToEmployee(SBOCompany, SBOCompany.UserSignature).EmpID);
+                dbMain.SetValue("U_AuditorMan", dbMain.Offset, ((dynamic)Utils.GetUserToEmployee(SBOCompany, SBOCompany.UserSignature)).EmpId.ToString());
 
-                dbMain.SetValue("U_AuditorName", dbMain.Offset, Utils.GetUserToEmployee(SBOCompany, SBOCompany.UserSignature).Name);
+                dbMain.SetValue("U_AuditorName", dbMain.Offset, ((dynamic)Utils.GetUserToEmployee(SBOCompany, SBOCompany.UserSignature)).Name);
 
                 dbMain.SetValue("U_AuditorDate", dbMain.Offset, DateTime.Now.ToShortDateString());
 

@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Windows.Forms;
 using SAPbouiCOM;
 using SAPBoAddon;
+using B1Assistant = SAPBoAddon.B1Assistant;
 using BoAddonBiz_FreightForwarder.Cost;
 
 namespace BoAddonBiz_FreightForwarder
@@ -179,7 +180,7 @@ namespace BoAddonBiz_FreightForwarder
             // as a parameter; on pane 1 that filter is empty.
             pa.KeyValue = FeeDocEntry.ToString();
             pa.parObject = strParm;
-            this.ShowForm("PELVIVIO_FF_CreateVoucher", pa, B1AddonBase.enumShowFormType.sft_Desktop);
+            this.ShowForm("PELVIVIO_FF_CreateVoucher", pa, SAPBoAddon.B1AddonBase.enumShowFormType.st_CommonWindows);
         }
 
         /// <summary>

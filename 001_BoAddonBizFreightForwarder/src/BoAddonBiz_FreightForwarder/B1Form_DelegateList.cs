@@ -33,6 +33,17 @@ namespace BoAddonBiz_FreightForwarder
         {
         }
         /// <summary>
+        /// 点击“确定”后：按勾选的单据打开目标单据并关闭清单
+        /// </summary>
+        void B1Form_DelegateList_frm_ItemEvent(SAPBoAddon.B1AddonBase.B1ItemEvent pVal, ref bool BubbleEvent)
+        {
+            if (!pVal.BeforeAction && pVal.EventType == BoEventTypes.et_ITEM_PRESSED && pVal.ItemUID == "1")
+            {
+                CopyTo(pVal.FormUID);
+            }
+        }
+
+        /// <summary>
         /// Reads the list form's grid. It opens the target form and closes the list only when at
         /// least one order is ticked; otherwise it shows a warning and leaves the list open.
         /// </summary>

@@ -26,13 +26,24 @@ namespace BoAddonBiz_FreightForwarder
 
         protected override void FormInfoSetting(B1FormSetting FormSetting)
         {
-            FormSetting.FormType = "AVA_FF_SalesOrderList";
-            FormSetting.FormFileName = "AVA_FF_SalesOrderListForm.srf";
+            FormSetting.FormType = "PELVIVIO_FF_SalesOrderList";
+            FormSetting.FormFileName = "PELVIVIO_FF_SalesOrderListForm.srf";
         }
 
         protected override void InitializeForm(B1FormInitializePar InitPar)
         {
 
+        }
+
+        /// <summary>
+        /// 点击“确定”后：按勾选的单据打开目标单据并关闭清单
+        /// </summary>
+        void B1Form_SalesOrderList_frm_ItemEvent(SAPBoAddon.B1AddonBase.B1ItemEvent pVal, ref bool BubbleEvent)
+        {
+            if (!pVal.BeforeAction && pVal.EventType == BoEventTypes.et_ITEM_PRESSED && pVal.ItemUID == "1")
+            {
+                CopyTo(pVal.FormUID);
+            }
         }
 
         private void CopyTo(String ListFormUID)

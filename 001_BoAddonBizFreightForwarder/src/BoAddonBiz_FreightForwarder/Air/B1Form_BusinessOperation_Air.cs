@@ -116,7 +116,7 @@ namespace BoAddonBiz_FreightForwarder.Air
                     case "CFL_OCRD_D":
                         // This creates a Conditions object from its COM class id, since the
                         // interop type has no public constructor.
-                        oConditions = System.Activator.CreateInstance(Type.GetTypeFromCLSID(new System.Guid("2BF953B9-745C-4CFE-8337-094653DE508B"))) as SAPbouiCOM.Conditions;
+                        oConditions = new SAPbouiCOM.Conditions();
                         oCondition = oConditions.Add();
                         oCondition.Alias = "QryGroup5";
                         oCondition.CondVal = "Y";
@@ -146,7 +146,7 @@ namespace BoAddonBiz_FreightForwarder.Air
                     // filter and active-partner filter.
                     case "CFL_OCRD_ED":
                     case "CFL_OCRD_TP":
-                        oConditions = System.Activator.CreateInstance(Type.GetTypeFromCLSID(new System.Guid("2BF953B9-745C-4CFE-8337-094653DE508B"))) as SAPbouiCOM.Conditions;
+                        oConditions = new SAPbouiCOM.Conditions();
                         oCondition = oConditions.Add();
                         oCondition.Alias = "QryGroup7";
                         oCondition.CondVal = "Y";
@@ -161,7 +161,7 @@ namespace BoAddonBiz_FreightForwarder.Air
                     // This is the same filter as the shared case above, but written out as its own
                     // case.
                     case "CFL_OCRD_T":
-                        oConditions = System.Activator.CreateInstance(Type.GetTypeFromCLSID(new System.Guid("2BF953B9-745C-4CFE-8337-094653DE508B"))) as SAPbouiCOM.Conditions;
+                        oConditions = new SAPbouiCOM.Conditions();
                         oCondition = oConditions.Add();
                         oCondition.Alias = "QryGroup7";
                         oCondition.CondVal = "Y";
@@ -174,7 +174,7 @@ namespace BoAddonBiz_FreightForwarder.Air
                         oCFL.SetConditions(oConditions);
                         break;
                     case "CFL_OCRD_F":  //承运商
-                        oConditions = System.Activator.CreateInstance(Type.GetTypeFromCLSID(new System.Guid("2BF953B9-745C-4CFE-8337-094653DE508B"))) as SAPbouiCOM.Conditions;
+                        oConditions = new SAPbouiCOM.Conditions();
                         oCondition = oConditions.Add();
                         oCondition.Alias = "QryGroup5";
                         oCondition.CondVal = "Y";
@@ -238,7 +238,7 @@ namespace BoAddonBiz_FreightForwarder.Air
             // These menu UIDs are disabled in new mode. Every other item in the form XML that is
             // not in this list is enabled.
             string[] str = new string[] { "274", "275", "277", "278", "279", "276", "268", "269", "270", "271", "272", "273" };
-            FormSetting.FormModeSetting.itmNewModeEnable = SAPBoAddon.Utils.GetFormItems(FormSetting.FormXmlDocument, true, str, null);
+            FormSetting.FormModeSetting.itmNewModeEnable = Utils.GetFormItems(FormSetting.FormXmlDocument, true, str, null);
             FormSetting.FormModeSetting.itmNewModeDisable = str;
             base.FormInfoSetting(FormSetting);
         }
@@ -250,7 +250,7 @@ namespace BoAddonBiz_FreightForwarder.Air
             base.FormEditModeChange(frmEditMode);
             switch (frmEditMode)
             {
-                case SAPBoAddon.frmItemEditMode.NewMode:
+                case SAPBoAddon.frmItemEditMode.fe_AddMode:
                     // A new document fills in "N.C.V" and "N.V.D" as the default text for both
                     // BNO3 and BNO4.
                     CurrentForm.DataSources.DBDataSources.Item(PELVIVIO_BNO3).SetValue("U_NCV", 0, "N.C.V");

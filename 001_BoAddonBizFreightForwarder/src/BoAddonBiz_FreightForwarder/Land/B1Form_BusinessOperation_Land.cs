@@ -5,7 +5,7 @@ using SAPBoAddon.B1AddonBase;
 using SAPbobsCOM;
 using BoAddonBiz_FreightForwarder.BusinessBase;
 
-using SAPbouiCOM.Framework;
+using SAPBoAddon;
 
 
 
@@ -152,6 +152,27 @@ namespace BoAddonBiz_FreightForwarder.Land
             }
         }
 
+        private void B1Form_BusinessOperation_Air_frm_ItemEvent(B1ItemEvent pVal, ref bool BubbleEvent)
+        {
+            // 分提单其他费付款方式改变后，预付/到付栏随之可编辑
+            if (pVal.BeforeAction || pVal.EventType != BoEventTypes.et_COMBO_SELECT || !string.IsNullOrEmpty(pVal.ColUID)) return;
+            if (CurrentForm.Items.Item(pVal.ItemUID).Type != BoFormItemTypes.it_COMBO_BOX) return;
+            DataBind bind = ((SAPbouiCOM.ComboBox)CurrentForm.Items.Item(pVal.ItemUID).Specific).DataBind;
+            if (bind.TableName == PELVIVIO_BNO4 && bind.Alias == "U_OtherPayMethod")
+            {
+                DBDataSource bno4 = CurrentForm.DataSources.DBDataSources.Item(PELVIVIO_BNO4);
+                SBLOtherPayChange(CurrentForm, bno4.GetValue("U_OtherPayMethod", bno4.Offset).Trim());
+            }
+        }
+
+        private void B1Form_BusinessOperation_Air_frm_FormDataEvent(B1BusinessObjectInfo BusinessObjectInfo, ref bool BubbleEvent)
+        {
+            // 载入单据后按分提单其他费付款方式设置预付/到付栏
+            if (BusinessObjectInfo.BeforeAction || !BusinessObjectInfo.ActionSuccess || BusinessObjectInfo.EventType != BoEventTypes.et_FORM_DATA_LOAD) return;
+            DBDataSource bno4 = CurrentForm.DataSources.DBDataSources.Item(PELVIVIO_BNO4);
+            SBLOtherPayChange(CurrentForm, bno4.GetValue("U_OtherPayMethod", bno4.Offset).Trim());
+        }
+
         private void B1Form_BusinessOperation_Air_frm_MenuEvent(B1MenuEvent pVal, ref bool BubbleEvent)
         {
             // Runs only after the menu action has finished, so the duplicated values are already
@@ -199,7 +220,7 @@ namespace BoAddonBiz_FreightForwarder.Land
             base.FormEditModeChange(frmEditMode);
             switch (frmEditMode)
             {
-                case frmItemEditMode.New_Mode:
+                case frmItemEditMode.fe_AddMode:
                     {
                         // A new order starts its cargo declarations on row 0 of both BNO3 and BNO4
                         // as "N.C.V" and "N.V.D".

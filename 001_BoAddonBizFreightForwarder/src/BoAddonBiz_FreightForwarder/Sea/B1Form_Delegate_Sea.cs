@@ -2,12 +2,13 @@ using System;
 using System.Linq;
 using BoAddonBiz_FreightForwarder.BusinessBase;
 using SAPBoAddon;
-using BoAddonBiz_FreightForwarder.Data;
+using B1Assistant = SAPBoAddon.B1Assistant;
+using B1AddonBase = SAPBoAddon.B1AddonBase;
 using SAPbobsCOM;
 using SAPbouiCOM;
 namespace BoAddonBiz_FreightForwarder.Sea
 {
-    [ControlB1Form(IsNew = true, FormType = "AVA_SE_Delegate")]
+    [ControlB1Form(IsNew = true, FormType = "PELVIVIO_SE_Delegate")]
     partial class B1Form_Delegate_Sea : B1Form_Delegate_Base
     {
         #region 业务字段
@@ -15,24 +16,24 @@ namespace BoAddonBiz_FreightForwarder.Sea
         /// The sea business supplies its own table names for the shared delegate base, so the same
         /// logic works against the SE tables.
         /// </summary>
-        protected override string AVA_ODLG { get { return "@AVA_SE_ODLG"; } }
-        protected override string AVA_DLG1 { get { return "@AVA_SE_DLG1"; } }
-        protected override string AVA_DLG2 { get { return "@AVA_SE_DLG2"; } }
-        protected override string AVA_DLG3 { get { return "@AVA_SE_DLG3"; } }
-        protected override string AVA_DLG4 { get { return "@AVA_SE_DLG4"; } }
+        protected override string PELVIVIO_ODLG { get { return "@PELVIVIO_SE_ODLG"; } }
+        protected override string PELVIVIO_DLG1 { get { return "@PELVIVIO_SE_DLG1"; } }
+        protected override string PELVIVIO_DLG2 { get { return "@PELVIVIO_SE_DLG2"; } }
+        protected override string PELVIVIO_DLG3 { get { return "@PELVIVIO_SE_DLG3"; } }
+        protected override string PELVIVIO_DLG4 { get { return "@PELVIVIO_SE_DLG4"; } }
 
-        protected override string AVA_OQOT { get { return "@AVA_SE_OQOT"; } }
-        protected override string AVA_QOT3 { get { return "@AVA_SE_QOT3"; } }
+        protected override string PELVIVIO_OQOT { get { return "@PELVIVIO_SE_OQOT"; } }
+        protected override string PELVIVIO_QOT3 { get { return "@PELVIVIO_SE_QOT3"; } }
 
-        protected override string AVA_OSOD { get { return "@AVA_SE_OSOD"; } }
-        protected override string AVA_SOD1 { get { return "@AVA_SE_SOD1"; } }
-        protected override string AVA_SOD2 { get { return "@AVA_SE_SOD2"; } }
-        protected override string AVA_SOD3 { get { return "@AVA_SE_SOD3"; } }
+        protected override string PELVIVIO_OSOD { get { return "@PELVIVIO_SE_OSOD"; } }
+        protected override string PELVIVIO_SOD1 { get { return "@PELVIVIO_SE_SOD1"; } }
+        protected override string PELVIVIO_SOD2 { get { return "@PELVIVIO_SE_SOD2"; } }
+        protected override string PELVIVIO_SOD3 { get { return "@PELVIVIO_SE_SOD3"; } }
 
         protected override string BusinessType { get { return "SE"; } }
-        protected override string TargetObject { get { return "AVA_SE_BusinessOpera"; } }
-        protected override string SourceSalesOrderObject { get { return "AVA_SE_SalesOrder"; } }
-        protected override string SourceQuoteObject { get { return "AVA_SE_Quote"; } }
+        protected override string TargetObject { get { return "PELVIVIO_SE_BusinessOpera"; } }
+        protected override string SourceSalesOrderObject { get { return "PELVIVIO_SE_SalesOrder"; } }
+        protected override string SourceQuoteObject { get { return "PELVIVIO_SE_Quote"; } }
         #endregion
 
         #region 内部字段
@@ -40,7 +41,7 @@ namespace BoAddonBiz_FreightForwarder.Sea
         /// This is the table behind the mtxService matrix; it is not part of the base table set and
         /// is used only by this form.
         /// </summary>
-        string AVA_DLG5 { get { return "@AVA_SE_DLG5"; } }
+        string PELVIVIO_DLG5 { get { return "@PELVIVIO_SE_DLG5"; } }
         #endregion
         /// <summary>
         /// 求和字段映射
@@ -64,10 +65,10 @@ namespace BoAddonBiz_FreightForwarder.Sea
         /// </summary>
         protected override void FormInfoSetting(B1FormSetting FormSetting)
         {
-            FormSetting.FormType = "AVA_SE_Delegate";
+            FormSetting.FormType = "PELVIVIO_SE_Delegate";
             // The form layout file name is formed from the form type, so renaming the form type
             // also changes which .srf file is loaded.
-            FormSetting.FormFileName = "AVA_SE_Delegate" + "Form.srf";
+            FormSetting.FormFileName = "PELVIVIO_SE_Delegate" + "Form.srf";
             base.FormInfoSetting(FormSetting);
 
             //Matrix
@@ -85,7 +86,7 @@ namespace BoAddonBiz_FreightForwarder.Sea
             FormSetting.MatrixSetting.TableKeyField = "LineId";
             FormSetting.MatrixSetting.TableVisOrder = "VisOrder";
             FormSetting.MatrixSetting.PrimaryLineCol = "col_f";
-            FormSetting.MatrixSetting.TableName = AVA_DLG5;
+            FormSetting.MatrixSetting.TableName = PELVIVIO_DLG5;
             FormSetting.MatrixSetting.Add();
         }
 
@@ -98,31 +99,31 @@ namespace BoAddonBiz_FreightForwarder.Sea
         {
             base.InitializeForm(InitPar);
             Utils.InitialMatrixComboBox(SBOCompany, CurrentForm.Items.Item("mtxService").Specific, 
-                "col_1", "Code", "Name", "@AVA_FF_OBOX", "Code", null, null, true, true);
+                "col_1", "Code", "Name", "@PELVIVIO_FF_OBOX", "Code", null, null, true, true);
             Utils.InitialItemComboBox(SBOCompany, CurrentForm.Items.Item("cargo_46"), 
-                "Code", "Name", "@AVA_FF_OPRI", "Code", null, "U_Type = N'Number' OR U_Type = N'Pack'", true, false, true);
+                "Code", "Name", "@PELVIVIO_FF_OPRI", "Code", null, "U_Type = N'Number' OR U_Type = N'Pack'", true, false, true);
 
             if (CurrentForm.Mode == BoFormMode.fm_ADD_MODE)
             {
                 // Only a booking opened from a quotation form inherits order and contract numbers;
                 // the check is a substring match on the parent form UID.
-                if (InitPar.FatherFormUID.Contains("Quote"))
+                if (InitPar != null && InitPar.FatherFormUID != null && InitPar.FatherFormUID.Contains("Quote"))
                 {
                     SAPbouiCOM.Form _frm = SBOApp.Forms.Item(InitPar.FatherFormUID);
-                    DBDataSource _QuoteDts = CurrentForm.DataSources.DBDataSources.Item(AVA_DLG1);
-                    DBDataSource _SaleQuoteDts = _frm.DataSources.DBDataSources.Item(AVA_QOT3);
+                    DBDataSource _QuoteDts = CurrentForm.DataSources.DBDataSources.Item(PELVIVIO_DLG1);
+                    DBDataSource _SaleQuoteDts = _frm.DataSources.DBDataSources.Item(PELVIVIO_QOT3);
 
                     // Rows are paired by index: row i of the booking lines takes the values of row
-                    // i in the quotation's AVA_QOT3 source. The loop runs over the booking line
+                    // i in the quotation's PELVIVIO_QOT3 source. The loop runs over the booking line
                     // count, so the quotation source is expected to hold at least as many rows.
                     for (int i = 0; i < _QuoteDts.Size; i++)
                     {
                         _QuoteDts.SetValue("U_OrderNumber", i, _SaleQuoteDts.GetValue("U_OrderNo", i));
                         _QuoteDts.SetValue("U_ConNumber", i, _SaleQuoteDts.GetValue("U_ContractNo", i));
                     }
-
-                    (CurrentForm.Items.Item("mtxService").Specific as SAPbouiCOM.Matrix).LoadFromDataSource();
                 }
+                // 从报价单或业务订单复制来的服务明细
+                (CurrentForm.Items.Item("mtxService").Specific as SAPbouiCOM.Matrix).LoadFromDataSource();
             }
         }
         #endregion
@@ -130,10 +131,10 @@ namespace BoAddonBiz_FreightForwarder.Sea
         #region 事件处理程序
         public B1Form_Delegate_Sea()
         {
-            base.frm_ItemEvent += new B1ItemEventEventHandler(B1Form_Delegate_Sea_frm_ItemEvent);
-            base.frm_ChooseFormListEvent += new B1ChooseFormListEventEventHandler(B1Form_Delegate_Sea_frm_ChooseFormListEvent);
-            base.frm_FormDataEvent += new B1FormDataEventEventHandler(B1Form_Delegate_Sea_frm_FormDataEvent);
-            base.frm_MenuEvent += new B1MenuEventEventHandler(B1Form_Delegate_Sea_frm_MenuEvent);
+            base.frm_ItemEvent += new IB1FormEvents.B1ItemEventEventHandler(B1Form_Delegate_Sea_frm_ItemEvent);
+            base.frm_ChooseFormListEvent += new IB1FormEvents.B1ChooseFormListEventEventHandler(B1Form_Delegate_Sea_frm_ChooseFormListEvent);
+            base.frm_FormDataEvent += new IB1FormEvents.B1FormDataEventEventHandler(B1Form_Delegate_Sea_frm_FormDataEvent);
+            base.frm_MenuEvent += new IB1FormEvents.B1MenuEventEventHandler(B1Form_Delegate_Sea_frm_MenuEvent);
         }
 
         void B1Form_Delegate_Sea_frm_MenuEvent(B1AddonBase.B1MenuEvent pVal, ref bool BubbleEvent)
@@ -151,6 +152,7 @@ namespace BoAddonBiz_FreightForwarder.Sea
                         // renumbered the same way the matrix settings declare them.
                         B1Assistant.Matrix.AutoAddNewLine(CurrentForm, CurrentForm.Settings.MatrixUID, "col_f",
                             mtx.Columns.Item("col_f").DataBind.TableName, -1, "LineId", "VisOrder", true);
+                        BubbleEvent = false;
                     }
                 }
                 if (pVal.MenuUID == "1293")
@@ -165,6 +167,33 @@ namespace BoAddonBiz_FreightForwarder.Sea
                         }
                     }
                 }
+            }
+        }
+
+        /// <summary>
+        /// 点击表格：记下当前表格，添加行、删除行菜单按它处理服务明细
+        /// </summary>
+        void B1Form_Delegate_Sea_frm_ItemEvent(B1AddonBase.B1ItemEvent pVal, ref bool BubbleEvent)
+        {
+            if (!pVal.BeforeAction && pVal.EventType == BoEventTypes.et_CLICK && CurrentForm.Items.Item(pVal.ItemUID).Type == BoFormItemTypes.it_MATRIX)
+            {
+                CurrentForm.Settings.MatrixUID = pVal.ItemUID;
+            }
+        }
+
+        /// <summary>
+        /// 保存前把服务明细写回数据源；载入后重新显示
+        /// </summary>
+        void B1Form_Delegate_Sea_frm_FormDataEvent(B1AddonBase.B1BusinessObjectInfo BusinessObjectInfo, ref bool BubbleEvent)
+        {
+            Matrix mtxService = CurrentForm.Items.Item("mtxService").Specific;
+            if (BusinessObjectInfo.BeforeAction && (BusinessObjectInfo.EventType == BoEventTypes.et_FORM_DATA_ADD || BusinessObjectInfo.EventType == BoEventTypes.et_FORM_DATA_UPDATE))
+            {
+                mtxService.FlushToDataSource();
+            }
+            else if (!BusinessObjectInfo.BeforeAction && BusinessObjectInfo.ActionSuccess && BusinessObjectInfo.EventType == BoEventTypes.et_FORM_DATA_LOAD)
+            {
+                mtxService.LoadFromDataSource();
             }
         }
 
@@ -270,7 +299,7 @@ namespace BoAddonBiz_FreightForwarder.Sea
                     // are written to the header row at the current offset. The code is trimmed,
                     // but the name is kept as it comes.
                     case "CFL_BookingAgentCardCode":
-                        _Dts = CurrentForm.DataSources.DBDataSources.Item(AVA_ODLG);
+                        _Dts = CurrentForm.DataSources.DBDataSources.Item(PELVIVIO_ODLG);
                         _Dts.SetValue("U_BookingAgentCode", _Dts.Offset, ((object)pVal.SelectedObjects.GetValue("CardCode", 0)).ToString().Trim());
                         _Dts.SetValue("U_BookingAgentName", _Dts.Offset, ((object)pVal.SelectedObjects.GetValue("CardName", 0)).ToString());
                         break;

@@ -1,6 +1,7 @@
 using BoAddonBiz_FreightForwarder.BusinessBase;
 using SAPbouiCOM;
 using SAPBoAddon;
+using B1Assistant = SAPBoAddon.B1Assistant;
 namespace BoAddonBiz_FreightForwarder.Sea
 {
     /// <summary>
@@ -107,6 +108,7 @@ namespace BoAddonBiz_FreightForwarder.Sea
                         // A new line gets its LineId and VisOrder from the bound table. The value
                         // -1 is passed through to AutoAddNewLine.
                         B1Assistant.Matrix.AutoAddNewLine(CurrentForm, CurrentForm.Settings.MatrixUID, "col_f", mtxService.Columns.Item("col_f").DataBind.TableName, -1, "LineId", "VisOrder");
+                        BubbleEvent = false;
                     }
                 }
                 else if (pVal.MenuUID == "1293")//删除行 --服务明细
@@ -122,6 +124,44 @@ namespace BoAddonBiz_FreightForwarder.Sea
                         }
                     }
                 }
+            }
+        }
+
+        /// <summary>
+        /// 点击表格：记下当前表格，添加行、删除行菜单按它处理服务明细
+        /// </summary>
+        private void B1Form_Quote_Sea_frm_ItemEvent(SAPBoAddon.B1AddonBase.B1ItemEvent pVal, ref bool BubbleEvent)
+        {
+            if (!pVal.BeforeAction && pVal.EventType == BoEventTypes.et_CLICK && (pVal.ItemUID == "mtxService" || pVal.ItemUID.StartsWith("mtx_")))
+            {
+                CurrentForm.Settings.MatrixUID = pVal.ItemUID;
+            }
+        }
+
+        /// <summary>
+        /// 选择报价单（复制）后，服务明细随报价单显示
+        /// </summary>
+        private void B1Form_Quote_Sea_frm_ChooseFormListEvent(SAPBoAddon.B1AddonBase.B1ChooseFormList pVal, ref bool BubbleEvent)
+        {
+            if (!pVal.BeforeAction && pVal.ItemUID == "mtxService")
+            {
+                ((Matrix)CurrentForm.Items.Item("mtxService").Specific).FlushToDataSource();
+            }
+        }
+
+        /// <summary>
+        /// 保存前把服务明细写回数据源；载入后重新显示
+        /// </summary>
+        private void B1Form_Quote_Sea_frm_FormDataEvent(SAPBoAddon.B1AddonBase.B1BusinessObjectInfo BusinessObjectInfo, ref bool BubbleEvent)
+        {
+            Matrix mtxService = (Matrix)CurrentForm.Items.Item("mtxService").Specific;
+            if (BusinessObjectInfo.BeforeAction && (BusinessObjectInfo.EventType == BoEventTypes.et_FORM_DATA_ADD || BusinessObjectInfo.EventType == BoEventTypes.et_FORM_DATA_UPDATE))
+            {
+                mtxService.FlushToDataSource();
+            }
+            else if (!BusinessObjectInfo.BeforeAction && BusinessObjectInfo.ActionSuccess && BusinessObjectInfo.EventType == BoEventTypes.et_FORM_DATA_LOAD)
+            {
+                mtxService.LoadFromDataSource();
             }
         }
 
@@ -173,7 +213,7 @@ namespace BoAddonBiz_FreightForwarder.Sea
             base.InitializeForm(InitPar);
             // Container type combo in column col_1 is filled from @PELVIVIO_FF_OBOX. This runs
             // after the base init has loaded the matrix.
-            Utils.InitialMatrixComboBox(typeof(Utils), SBOCompany, CurrentForm.Items.Item("mtxService").Specific, "col_1", "Code", "Name", "@PELVIVIO_FF_OBOX", "Code");
+            Utils.InitialMatrixComboBox(SBOCompany, CurrentForm.Items.Item("mtxService").Specific, "col_1", "Code", "Name", "@PELVIVIO_FF_OBOX", "Code");
         }
     }
 }

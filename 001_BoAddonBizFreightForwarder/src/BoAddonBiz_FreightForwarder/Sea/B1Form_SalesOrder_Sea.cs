@@ -1,40 +1,31 @@
 using BoAddonBiz_FreightForwarder.BusinessBase;
-using BoAddonBiz_FreightForwarder.DataModel;
-using BoAddonBiz_FreightForwarder.Models;
 using SAPbouiCOM;
 using System;
 using System.Linq;
-using utSharedUI;
-using utDataModel;
 using SAPBoAddon.B1AddonBase;
 using SAPBoAddon;
-using SAPBoAddon.B1Assistant;
-using FormSetting_Project.BusinessBase;
-using FormSetting_Project.DataModel;
-using BoAddonBiz_FreightForwarder.UserEntity;
-using SAPbouiCOM.Framework;
-using BoAddonBiz_FreightForwarder.Forms;
+using B1Assistant = SAPBoAddon.B1Assistant;
 using SAPbobsCOM;
 
 namespace BoAddonBiz_FreightForwarder.Sea
 {
-    [ControlB1Form(IsNew = true, FormType = "AVA_SE_SalesOrder")]
+    [ControlB1Form(IsNew = true, FormType = "PELVIVIO_SE_SalesOrder")]
     partial class B1Form_SalesOrder_Sea : B1Form_SalesOrder_Base
     {
-        protected override string AVA_OSOD { get { return "@AVA_SE_OSOD"; } }
-        protected override string AVA_SOD1 { get { return "@AVA_SE_SOD1"; } }
-        protected override string AVA_SOD2 { get { return "@AVA_SE_SOD2"; } }
-        protected override string AVA_SOD3 { get { return "@AVA_SE_SOD3"; } }
-        protected override string AVA_SOD4 { get { return "@AVA_SE_SOD4"; } }
-        protected override string AVA_SOD5 { get { return "@AVA_SE_SOD5"; } }
+        protected override string PELVIVIO_OSOD { get { return "@PELVIVIO_SE_OSOD"; } }
+        protected override string PELVIVIO_SOD1 { get { return "@PELVIVIO_SE_SOD1"; } }
+        protected override string PELVIVIO_SOD2 { get { return "@PELVIVIO_SE_SOD2"; } }
+        protected override string PELVIVIO_SOD3 { get { return "@PELVIVIO_SE_SOD3"; } }
+        protected override string PELVIVIO_SOD4 { get { return "@PELVIVIO_SE_SOD4"; } }
+        protected override string PELVIVIO_SOD5 { get { return "@PELVIVIO_SE_SOD5"; } }
 
-        protected override string AVA_OQOT { get { return "@AVA_SE_OQOT"; } }
-        protected override string AVA_QOT3 { get { return "@AVA_SE_QOT3"; } }
-        protected override string AVA_QOT4 { get { return "@AVA_SE_QOT4"; } }
-        protected override string TargetObject { get { return "AVA_SE_Delegate"; } }
-        protected override string BaseObject { get { return "AVA_SE_Quote"; } }
+        protected override string PELVIVIO_OQOT { get { return "@PELVIVIO_SE_OQOT"; } }
+        protected override string PELVIVIO_QOT3 { get { return "@PELVIVIO_SE_QOT3"; } }
+        protected override string PELVIVIO_QOT4 { get { return "@PELVIVIO_SE_QOT4"; } }
+        protected override string TargetObject { get { return "PELVIVIO_SE_Delegate"; } }
+        protected override string BaseObject { get { return "PELVIVIO_SE_Quote"; } }
 
-        private string AVA_SOD6 { get { return "@AVA_SE_SOD6"; } }
+        private string PELVIVIO_SOD6 { get { return "@PELVIVIO_SE_SOD6"; } }
         /// <summary>
         /// Each entry pairs two field names separated by a colon. Only the cargo value pair uses
         /// two different names.
@@ -52,9 +43,9 @@ namespace BoAddonBiz_FreightForwarder.Sea
 
         protected override void FormInfoSetting(B1FormSetting FormSetting)
         {
-            FormSetting.FormType = "AVA_SE_SalesOrder";
-            // The interpolation gives the file name "AVA_SE_SalesOrderForm.srf".
-            FormSetting.FormFileName = $"{"AVA_SE_SalesOrder".ToString()}Form.srf";
+            FormSetting.FormType = "PELVIVIO_SE_SalesOrder";
+            // The interpolation gives the file name "PELVIVIO_SE_SalesOrderForm.srf".
+            FormSetting.FormFileName = $"{"PELVIVIO_SE_SalesOrder".ToString()}Form.srf";
             // The base settings are applied first, so the matrix values below override them for
             // this form.
             base.FormInfoSetting(FormSetting);
@@ -73,7 +64,7 @@ namespace BoAddonBiz_FreightForwarder.Sea
             FormSetting.MatrixSetting.TableVisOrder = "VisOrder";
             FormSetting.MatrixSetting.PrimaryLineCol = "col_f";
             // The service grid is bound to SOD6, which only this sea form declares.
-            FormSetting.MatrixSetting.TableName = AVA_SOD6;
+            FormSetting.MatrixSetting.TableName = PELVIVIO_SOD6;
             FormSetting.MatrixSetting.Add();
 
         }
@@ -86,18 +77,18 @@ namespace BoAddonBiz_FreightForwarder.Sea
         protected override void InitializeForm(B1FormInitializePar InitPar)
         {
             base.InitializeForm(InitPar);
-            // The col_1 dropdown lists Code/Name pairs from @AVA_FF_OBOX.
-            Utils.InitialMatrixComboBox(SBOCompany, this.CurrentForm.Items.Item("mtxService").Specific, "col_1", "Code", "Name", "@AVA_FF_OBOX", "Code", null, null, true, true);
+            // The col_1 dropdown lists Code/Name pairs from @PELVIVIO_FF_OBOX.
+            Utils.InitialMatrixComboBox(SBOCompany, this.CurrentForm.Items.Item("mtxService").Specific, "col_1", "Code", "Name", "@PELVIVIO_FF_OBOX", "Code", null, null, true, true);
             // The cargo_46 dropdown is limited to entries whose U_Type is Number or Pack.
-            Utils.InitialItemComboBox(SBOCompany, this.CurrentForm.Items.Item("cargo_46"), "Code", "Name", "@AVA_FF_OPRI", "Code", col_descrpt: null, col_whereCol: "U_Type = N'Number' OR U_Type = N'Pack'");
+            Utils.InitialItemComboBox(SBOCompany, this.CurrentForm.Items.Item("cargo_46"), "Code", "Name", "@PELVIVIO_FF_OPRI", "Code", default_value: null, where: "U_Type = N'Number' OR U_Type = N'Pack'");
             // Quote data is copied only when a new order is opened from a form whose UID contains
             // "Quote". Editing an existing order, or opening from any other form, leaves the data
             // untouched.
-            if (CurrentForm.Mode == BoFormMode.fm_ADD_MODE && InitPar.FatherFormUID.Contains("Quote"))
+            if (CurrentForm.Mode == BoFormMode.fm_ADD_MODE && InitPar != null && InitPar.FatherFormUID != null && InitPar.FatherFormUID.Contains("Quote"))
             {
                 var FatherForm = SBOApp.Forms.Item(InitPar.FatherFormUID);
-                var dbds_OSOD = CurrentForm.DataSources.DBDataSources.Item(AVA_SOD1);
-                var dbds_QOT3 = FatherForm.DataSources.DBDataSources.Item("@AVA_SE_QOT3");
+                var dbds_OSOD = CurrentForm.DataSources.DBDataSources.Item(PELVIVIO_SOD1);
+                var dbds_QOT3 = FatherForm.DataSources.DBDataSources.Item(PELVIVIO_QOT3);
                 // Row i of the quote table is read for each row i of the order table. This assumes
                 // the quote table has at least as many rows as the order table.
                 for (int i = 0; i < dbds_OSOD.Size; i++)
@@ -106,8 +97,8 @@ namespace BoAddonBiz_FreightForwarder.Sea
                     dbds_OSOD.SetValue("U_ConNumber", i, dbds_QOT3.GetValue("U_ContractNo", i));
                 }
                 // The quote's service lines are copied into the table behind mtxService.
-                Utils.CopyDBDS(FatherForm.DataSources.DBDataSources.Item("@AVA_SE_QOT8"),
-                    this.CurrentForm.DataSources.DBDataSources.Item("@AVA_SE_SOD6"));
+                Utils.CopyDBDS(FatherForm.DataSources.DBDataSources.Item("@PELVIVIO_SE_QOT8"),
+                    this.CurrentForm.DataSources.DBDataSources.Item(PELVIVIO_SOD6));
                 (this.CurrentForm.Items.Item("mtxService").Specific as Matrix).LoadFromDataSource();
             }
         }
@@ -139,6 +130,7 @@ namespace BoAddonBiz_FreightForwarder.Sea
                             CurrentForm.Settings.MatrixUID, "col_f",
                             oMatrix.Columns.Item("col_f").DataBind.TableName,
                             -1, "LineId", "VisOrder");
+                        BubbleEvent = false;
                     }
                 }
                 else if (pVal.MenuUID == "1293")
@@ -157,6 +149,33 @@ namespace BoAddonBiz_FreightForwarder.Sea
                         }
                     }
                 }
+            }
+        }
+
+        /// <summary>
+        /// 点击表格：记下当前表格，添加行、删除行菜单按它处理服务明细
+        /// </summary>
+        private void B1Form_SalesOrder_Sea_frm_ItemEvent(B1ItemEvent pVal, ref bool BubbleEvent)
+        {
+            if (!pVal.BeforeAction && pVal.EventType == BoEventTypes.et_CLICK && CurrentForm.Items.Item(pVal.ItemUID).Type == BoFormItemTypes.it_MATRIX)
+            {
+                CurrentForm.Settings.MatrixUID = pVal.ItemUID;
+            }
+        }
+
+        /// <summary>
+        /// 保存前把服务明细写回数据源；载入后重新显示
+        /// </summary>
+        private void B1Form_SalesOrder_Sea_frm_FormDataEvent(B1BusinessObjectInfo BusinessObjectInfo, ref bool BubbleEvent)
+        {
+            Matrix mtxService = CurrentForm.Items.Item("mtxService").Specific as Matrix;
+            if (BusinessObjectInfo.BeforeAction && (BusinessObjectInfo.EventType == BoEventTypes.et_FORM_DATA_ADD || BusinessObjectInfo.EventType == BoEventTypes.et_FORM_DATA_UPDATE))
+            {
+                mtxService.FlushToDataSource();
+            }
+            else if (!BusinessObjectInfo.BeforeAction && BusinessObjectInfo.ActionSuccess && BusinessObjectInfo.EventType == BoEventTypes.et_FORM_DATA_LOAD)
+            {
+                mtxService.LoadFromDataSource();
             }
         }
 
@@ -282,7 +301,7 @@ namespace BoAddonBiz_FreightForwarder.Sea
                     // Only the first selected partner is used. Its code and name go into the
                     // header row at the data source's current offset.
                     case "CFL_BookingAgentCardCode":
-                        odbds = CurrentForm.DataSources.DBDataSources.Item(AVA_OSOD);
+                        odbds = CurrentForm.DataSources.DBDataSources.Item(PELVIVIO_OSOD);
                         odbds.SetValue("U_BookingAgentCode", odbds.Offset, pVal.SelectedObjects.GetValue("CardCode", 0).ToString());
                         odbds.SetValue("U_BookingAgentName", odbds.Offset, pVal.SelectedObjects.GetValue("CardName", 0).ToString());
                         break;

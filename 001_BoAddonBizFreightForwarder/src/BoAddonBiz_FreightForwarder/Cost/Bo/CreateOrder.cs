@@ -127,7 +127,7 @@ namespace BoAddonBiz_FreightForwarder.Cost.Bo
                     int result = Order.Update();
                     if (result != 0)
                     {
-                        Marshal.FinalReleaseComObject(Order);
+                        if (Marshal.IsComObject(Order)) Marshal.FinalReleaseComObject(Order);
                         throw new Exception(SBOCompany.GetLastErrorDescription());
                     }
                 }
@@ -146,7 +146,7 @@ namespace BoAddonBiz_FreightForwarder.Cost.Bo
                 int result = Order.Add();
                 if (result != 0)
                 {
-                    Marshal.FinalReleaseComObject(Order);
+                    if (Marshal.IsComObject(Order)) Marshal.FinalReleaseComObject(Order);
 
                     string err = string.Empty;
                     // Error -5002 on add is reported as a missing customer or supplier, depending
@@ -166,7 +166,7 @@ namespace BoAddonBiz_FreightForwarder.Cost.Bo
                     throw new Exception(err + SBOCompany.GetLastErrorCode().ToString() + " -- " + SBOCompany.GetLastErrorDescription());
                 }
             }
-            Marshal.FinalReleaseComObject(Order);
+            if (Marshal.IsComObject(Order)) Marshal.FinalReleaseComObject(Order);
         }
 
         private void delete(OrderLine line)
@@ -196,7 +196,7 @@ namespace BoAddonBiz_FreightForwarder.Cost.Bo
                     }
                 }
             }
-            Marshal.FinalReleaseComObject(Order);            
+            if (Marshal.IsComObject(Order)) Marshal.FinalReleaseComObject(Order);            
         }
 
         private void Fix(OrderLine line)
@@ -209,7 +209,7 @@ namespace BoAddonBiz_FreightForwarder.Cost.Bo
                 {
                     throw new Exception(SBOCompany.GetLastErrorDescription());
                 }
-                Marshal.FinalReleaseComObject(Order);
+                if (Marshal.IsComObject(Order)) Marshal.FinalReleaseComObject(Order);
             }            
         }
 
