@@ -24,11 +24,21 @@ public static class Addon
     /// </summary>
     public static string Start(params string[] commands)
     {
+        return StartWith(null, commands);
+    }
+
+    /// <summary>
+    /// The same, on a database that also holds the rows this SQL adds (the company's own data a job needs).
+    /// </summary>
+    public static string StartWith(string seed, params string[] commands)
+    {
         if (!File.Exists(Schema))
             Install();
         foreach (string file in Directory.GetFiles(Folder, "company.db*"))
             File.Delete(file);
         File.Copy(Schema, Database);
+        if (seed != null)
+            Execute(Database, seed);
         return Run("SAPBoAddon.exe", "ClientConnection", string.Join("\n", commands) + "\n");
     }
 
