@@ -41,6 +41,8 @@ namespace SAPbobsCOM
         public bool Connected { get { return connection != null; } }
         public int UserSignature { get { return userSignature; } }
         public string CompanyName { get { return Connected ? Path.GetFileNameWithoutExtension(connection.DataSource) : string.Empty; } }
+        /// <summary>The company database's file (the client's report logon).</summary>
+        internal string DatabaseFile { get { return Open().DataSource; } }
 
         public string GetContextCookie()
         {
@@ -111,6 +113,7 @@ namespace SAPbobsCOM
                 case BoObjectTypes.oOrders: return new Documents(this, "ORDR", "RDR1", 17);
                 case BoObjectTypes.oPurchaseOrders: return new Documents(this, "OPOR", "POR1", 22);
                 case BoObjectTypes.oDeliveryNotes: return new Documents(this, "ODLN", "DLN1", 15);
+                case BoObjectTypes.oDrafts: return new Documents(this, "ODRF", "DRF1", 112);
                 case BoObjectTypes.oMessages: return new Messages(this);
             }
             throw new NotSupportedException("Business object " + Object + " is not offered by the DI stand-in.");

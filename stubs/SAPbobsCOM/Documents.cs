@@ -1,6 +1,8 @@
 // Stand-in for the ERP's data API (DI API): marketing documents (sales orders ORDR/RDR1, purchase orders
-// OPOR/POR1, deliveries ODLN/DLN1) with their lines. A line based on another document's line (BaseType,
-// BaseEntry, BaseLine) takes its item, quantity and price from it and closes it.
+// OPOR/POR1, deliveries ODLN/DLN1, drafts ODRF/DRF1 of the document DocObjectCode names) with their lines.
+// A line based on another document's line (BaseType, BaseEntry, BaseLine) takes its item, quantity, price,
+// currency and rate from it and closes it (a draft's line does not close it). A line's total is quantity x
+// price x rate (no rate: 1); the document's total is the sum of its lines'.
 using System;
 using System.Collections.Generic;
 using System.Data;
@@ -23,26 +25,35 @@ namespace SAPbobsCOM
             this.objType = objType;
             Lines = new Document_Lines(company, lineTable);
             CardCode = DocCurrency = ShipToCode = string.Empty;
+            DocObjectCode = (BoObjectTypes)objType;
         }
+
+        private bool Draft { get { return objType == (int)BoObjectTypes.oDrafts; } }
 
         public string CardCode { get; set; }
         public DateTime DocDate { get; set; }
         public DateTime DocDueDate { get; set; }
         public string DocCurrency { get; set; }
         public string ShipToCode { get; set; }
+        public double DocRate { get; set; }
+        /// <summary>The kind of document (a draft: the document it will become).</summary>
+        public BoObjectTypes DocObjectCode { get; set; }
         public Document_Lines Lines { get; private set; }
 
         public bool GetByKey(int DocEntry)
         {
-            var rows = company.Query("SELECT CardCode, DocDate, DocDueDate, DocCur, ShipToCode FROM " + header + " WHERE DocEntry = @p0", DocEntry);
+            var rows = company.Query("SELECT * FROM " + header + " WHERE DocEntry = @p0", DocEntry);
             if (rows.Rows.Count == 0) return false;
             var r = rows.Rows[0];
+            Func<string, object> get = c => rows.Columns.Contains(c) && !(r[c] is DBNull) ? r[c] : null;
             docEntry = DocEntry;
-            CardCode = Convert.ToString(r[0]);
-            DocDate = r[1] is DBNull ? default(DateTime) : Convert.ToDateTime(r[1]);
-            DocDueDate = r[2] is DBNull ? default(DateTime) : Convert.ToDateTime(r[2]);
-            DocCurrency = Convert.ToString(r[3]);
-            ShipToCode = Convert.ToString(r[4]);
+            CardCode = Convert.ToString(get("CardCode"));
+            DocDate = get("DocDate") == null ? default(DateTime) : Convert.ToDateTime(get("DocDate"));
+            DocDueDate = get("DocDueDate") == null ? default(DateTime) : Convert.ToDateTime(get("DocDueDate"));
+            DocCurrency = Convert.ToString(get("DocCur"));
+            ShipToCode = Convert.ToString(get("ShipToCode"));
+            DocRate = get("DocRate") == null ? 0 : Convert.ToDouble(get("DocRate"));
+            if (get("ObjType") != null) DocObjectCode = (BoObjectTypes)Convert.ToInt32(get("ObjType"));
             Lines = new Document_Lines(company, lineTable);
             Lines.Load(company.Query("SELECT * FROM " + lineTable + " WHERE DocEntry = @p0 ORDER BY LineNum", DocEntry));
             return true;
@@ -61,10 +72,17 @@ namespace SAPbobsCOM
                 {
                     var max = company.Query("SELECT MAX(DocEntry) FROM " + header);
                     entry = max.Rows[0][0] is DBNull ? 1 : Convert.ToInt32(max.Rows[0][0]) + 1;
-                    company.Execute("INSERT INTO " + header + " (DocEntry, DocNum, CardCode, CardName, DocDate, DocDueDate, DocCur, ShipToCode, CreateDate) VALUES (@p0, @p0, @p1, @p2, @p3, @p4, @p5, @p6, @p7)",
-                        entry, CardCode, card.Rows[0][0], Date(DocDate), Date(DocDueDate), DocCurrency, ShipToCode, DateTime.Today);
+                    var values = HeaderValues();
+                    values["DocEntry"] = values["DocNum"] = entry;
+                    values["CardName"] = card.Rows[0][0];
+                    values["CreateDate"] = DateTime.Today;
+                    values["ObjType"] = ((int)DocObjectCode).ToString();
+                    values["CurSource"] = "L";
+                    var names = values.Keys.Where(Columns(header).Contains).ToList();
+                    company.Execute("INSERT INTO " + header + " (" + string.Join(", ", names) + ") VALUES (" + string.Join(", ", names.Select((n, i) => "@p" + i)) + ")", names.Select(n => values[n]).ToArray());
                     int lineNum = 0;
-                    foreach (var line in lines) Lines.Insert(line, entry, lineNum++, objType);
+                    foreach (var line in lines) Lines.Insert(line, entry, lineNum++, (int)DocObjectCode, !Draft);
+                    Total(entry);
                 });
                 docEntry = entry;
                 company.SetNewObjectKey(entry.ToString());
@@ -83,10 +101,13 @@ namespace SAPbobsCOM
                 if (docEntry == 0) return company.SetError(-1, "No document loaded.");
                 company.Atomically(() =>
                 {
-                    company.Execute("UPDATE " + header + " SET CardCode = @p1, DocDate = @p2, DocDueDate = @p3, DocCur = @p4, ShipToCode = @p5 WHERE DocEntry = @p0",
-                        docEntry, CardCode, Date(DocDate), Date(DocDueDate), DocCurrency, ShipToCode);
+                    var values = HeaderValues();
+                    var names = values.Keys.Where(Columns(header).Contains).ToList();
+                    company.Execute("UPDATE " + header + " SET " + string.Join(", ", names.Select((n, i) => n + " = @p" + (i + 1))) + " WHERE DocEntry = @p0",
+                        new object[] { docEntry }.Concat(names.Select(n => values[n])).ToArray());
                     company.Execute("DELETE FROM " + lineTable + " WHERE DocEntry = @p0", docEntry);
-                    foreach (var line in Lines.Filled().ToList()) Lines.Insert(line, docEntry, line.LineNum >= 0 ? line.LineNum : NextLineNum(), objType);
+                    foreach (var line in Lines.Filled().ToList()) Lines.Insert(line, docEntry, line.LineNum >= 0 ? line.LineNum : NextLineNum(), (int)DocObjectCode, !Draft);
+                    Total(docEntry);
                 });
                 return company.SetError(0, string.Empty);
             }
@@ -116,6 +137,27 @@ namespace SAPbobsCOM
         }
 
         private static object Date(DateTime d) { return d == default(DateTime) ? (object)null : d; }
+
+        /// <summary>The header's fields the caller sets (a rate of 0: none).</summary>
+        private Dictionary<string, object> HeaderValues()
+        {
+            return new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase)
+            {
+                { "CardCode", CardCode }, { "DocDate", Date(DocDate) }, { "DocDueDate", Date(DocDueDate) }, { "DocCur", DocCurrency },
+                { "DocRate", DocRate == 0 ? (object)null : DocRate }, { "ShipToCode", ShipToCode },
+            };
+        }
+
+        private HashSet<string> Columns(string table)
+        {
+            return new HashSet<string>(company.Query("SELECT * FROM " + table + " WHERE 1 = 0").Columns.Cast<DataColumn>().Select(c => c.ColumnName), StringComparer.OrdinalIgnoreCase);
+        }
+
+        /// <summary>The document's total: the sum of its lines' totals.</summary>
+        private void Total(int entry)
+        {
+            company.Execute("UPDATE " + header + " SET DocTotal = (SELECT ISNULL(SUM(LineTotal), 0) FROM " + lineTable + " WHERE DocEntry = @p0) WHERE DocEntry = @p0", entry);
+        }
     }
 
     public class Document_Lines
@@ -231,7 +273,7 @@ namespace SAPbobsCOM
         private void Set(string name, object value) { lines[current].Values[name] = value; }
 
         /// <summary>Writes one line; a line based on another document's line copies it and closes it.</summary>
-        internal void Insert(Line line, int docEntry, int lineNum, int objType)
+        internal void Insert(Line line, int docEntry, int lineNum, int objType, bool closeBase)
         {
             var values = new Dictionary<string, object>(line.Values, StringComparer.OrdinalIgnoreCase);
             object baseType = Get(line, "BaseType"), baseEntry = Get(line, "BaseEntry"), baseLine = Get(line, "BaseLine");
@@ -242,13 +284,19 @@ namespace SAPbobsCOM
                 if (b.Rows.Count == 0) throw new InvalidOperationException("Base document line " + baseEntry + "/" + (baseLine ?? 0) + " not found.");
                 foreach (var col in new[] { "ItemCode", "Quantity", "Price", "Currency", "Rate" })
                     if (!values.ContainsKey(col) || values[col] == null) values[col] = b.Rows[0][col] is DBNull ? null : b.Rows[0][col];
-                company.Execute("UPDATE " + baseTable + " SET LinManClsd = 'Y', TargetType = @p2 WHERE DocEntry = @p0 AND LineNum = @p1", baseEntry, baseLine ?? 0, objType);
+                if (closeBase) company.Execute("UPDATE " + baseTable + " SET LinManClsd = 'Y', TargetType = @p2 WHERE DocEntry = @p0 AND LineNum = @p1", baseEntry, baseLine ?? 0, objType);
             }
+            object q, price, rate;
+            if (values.TryGetValue("Quantity", out q) && q != null && values.TryGetValue("Price", out price) && price != null)
+                values["LineTotal"] = Convert.ToDouble(q) * Convert.ToDouble(price) * (values.TryGetValue("Rate", out rate) && rate != null && Convert.ToDouble(rate) != 0 ? Convert.ToDouble(rate) : 1);
             var columns = new HashSet<string>(company.Query("SELECT * FROM " + table + " WHERE 1 = 0").Columns.Cast<DataColumn>().Select(c => c.ColumnName), StringComparer.OrdinalIgnoreCase);
             values["DocEntry"] = docEntry;
             values["LineNum"] = lineNum;
             if (columns.Contains("VisOrder")) values["VisOrder"] = lineNum;
-            foreach (var uf in line.UserFields.Values.Where(f => f.Value != null)) values[uf.Name] = (object)uf.Value;
+            if (columns.Contains("ObjType")) values["ObjType"] = objType.ToString();
+            // "" in a date user field stores no date
+            var dates = new HashSet<string>(UserTables.Definitions(company, table).Cast<Field>().Where(d => d.Type == BoFieldTypes.db_Date).Select(d => d.Name), StringComparer.OrdinalIgnoreCase);
+            foreach (var uf in line.UserFields.Values.Where(f => f.Value != null)) { object v = uf.Value; values[uf.Name] = dates.Contains(uf.Name) && v as string == "" ? null : v; }
             var names = values.Keys.Where(columns.Contains).ToList();
             var sql = "INSERT INTO " + table + " (" + string.Join(", ", names) + ") VALUES (" + string.Join(", ", names.Select((n, i) => "@p" + i)) + ")";
             company.Execute(sql, names.Select(n => values[n]).ToArray());
@@ -262,6 +310,7 @@ namespace SAPbobsCOM
                 case 17: return "RDR1";
                 case 22: return "POR1";
                 case 15: return "DLN1";
+                case 20: return "PDN1";
             }
             throw new InvalidOperationException("Base type " + baseType + " is not offered by the DI stand-in.");
         }

@@ -11,6 +11,7 @@ namespace SAPbobsCOM
         oPurchaseInvoices = 18,
         oPurchaseOrders = 22,
         oMessages = 81,
+        oDrafts = 112,
         oUserTables = 153,
         oUserFields = 152,
         oUserObjectsMD = 206,

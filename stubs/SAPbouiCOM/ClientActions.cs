@@ -3,7 +3,9 @@
 // with BubbleEvent False cancels the gesture and its after-event), and what it does for a form of a
 // user-defined object (UDO, registered in OUDO/UDO1): button "1" adds (next number from ONNM), updates
 // or finds the record; menus 1281/1282 switch to find/add mode, 1288-1291 browse the records, 1292/1293
-// add and delete matrix rows; FormDataEvent et_FORM_DATA_ADD/UPDATE/LOAD before and after.
+// add and delete matrix rows; FormDataEvent et_FORM_DATA_ADD/UPDATE/LOAD before and after. Its own
+// system forms: the message window (198), business partner master data (134, menu 2561, the same for
+// OCRD) and the parameter form of a report imported into it (4000, a menu of OCMN Type 'C': prints it).
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -26,6 +28,8 @@ namespace SAPbouiCOM
                 new[] { "43521", "Authorizations", "P", "3328" },
                 new[] { "43540", "Inventory", "P", "43520" },
                 new[] { "11520", "Warehouse Setup", "P", "43540" },
+                new[] { "43535", "Business Partners", "P", "43520" },
+                new[] { "2561", "Business Partner Master Data", "S", "43535" },
                 new[] { "512", "File", "P", null },
                 new[] { "519", "Print Preview", "S", "512" },
                 new[] { "520", "Print", "S", "512" },
@@ -147,6 +151,95 @@ namespace SAPbouiCOM
             OpenForm(f);
         }
 
+        private static int partnerForms;
+
+        /// <summary>
+        /// The client's business partner master data (system form 134, object 2 over OCRD, opened in find mode,
+        /// browsed by "5" the partner's code): folders "General" (pane 1) and "Addresses" (pane 7); on pane 7
+        /// matrix "69" lists the partner's address lines (CRD1: "20" the address name, "53" its type) and
+        /// matrix "178" shows the chosen line ("1" name, "2".."6" its details, "43" type), beside the items
+        /// "144" and "10001019" and the hidden "480002075". The address lines are shown, not edited here.
+        /// </summary>
+        private static void OpenPartner()
+        {
+            const string xml = "<form FormType=\"134\" uid=\"{0}\" title=\"Business Partner Master Data\" ObjectType=\"2\" mode=\"0\" pane=\"1\" width=\"700\" height=\"500\">"
+                + "<datasources><dbdatasources><action type=\"add\"><datasource tablename=\"OCRD\"/><datasource tablename=\"CRD1\"/></action></dbdatasources></datasources>"
+                + "<items><action type=\"add\">"
+                + "<item uid=\"1\" type=\"4\" left=\"5\" top=\"470\" width=\"65\" height=\"20\"><specific caption=\"OK\"/></item>"
+                + "<item uid=\"2\" type=\"4\" left=\"75\" top=\"470\" width=\"65\" height=\"20\"><specific caption=\"Cancel\"/></item>"
+                + "<item uid=\"5\" type=\"16\" left=\"120\" top=\"10\" width=\"120\" height=\"15\"><specific><databind databound=\"1\" table=\"OCRD\" alias=\"CardCode\"/></specific></item>"
+                + "<item uid=\"General\" type=\"99\" left=\"5\" top=\"100\" width=\"80\" height=\"20\"><specific caption=\"General\" pane=\"1\"/></item>"
+                + "<item uid=\"Addresses\" type=\"99\" left=\"85\" top=\"100\" width=\"80\" height=\"20\"><specific caption=\"Addresses\" pane=\"7\"/></item>"
+                + "<item uid=\"69\" type=\"127\" left=\"5\" top=\"130\" width=\"200\" height=\"200\" from_pane=\"7\" to_pane=\"7\"><specific><columns><action type=\"add\">"
+                + "<column uid=\"20\" type=\"16\" title=\"Address\" editable=\"0\"><databind databound=\"1\" table=\"CRD1\" alias=\"Address\"/></column>"
+                + "<column uid=\"53\" type=\"16\" title=\"Type\" editable=\"0\"><databind databound=\"1\" table=\"CRD1\" alias=\"AdresType\"/></column>"
+                + "</action></columns></specific></item>"
+                + "<item uid=\"178\" type=\"127\" left=\"215\" top=\"130\" width=\"450\" height=\"200\" from_pane=\"7\" to_pane=\"7\"><specific><columns><action type=\"add\">"
+                + "<column uid=\"1\" type=\"16\" title=\"Address Name\" editable=\"0\"/><column uid=\"2\" type=\"16\" editable=\"0\"/><column uid=\"3\" type=\"16\" editable=\"0\"/>"
+                + "<column uid=\"4\" type=\"16\" editable=\"0\"/><column uid=\"5\" type=\"16\" editable=\"0\"/><column uid=\"6\" type=\"16\" editable=\"0\"/><column uid=\"43\" type=\"16\" title=\"Type\" editable=\"0\"/>"
+                + "</action></columns></specific></item>"
+                + "<item uid=\"144\" type=\"8\" left=\"215\" top=\"340\" width=\"100\" height=\"15\" from_pane=\"7\" to_pane=\"7\"/>"
+                + "<item uid=\"10001019\" type=\"8\" left=\"215\" top=\"360\" width=\"100\" height=\"15\" from_pane=\"7\" to_pane=\"7\"/>"
+                + "<item uid=\"480002075\" type=\"8\" left=\"215\" top=\"380\" width=\"100\" height=\"15\" visible=\"0\" from_pane=\"7\" to_pane=\"7\"/>"
+                + "</action></items><DataBrowser BrowseBy=\"5\"/></form>";
+            var doc = new System.Xml.XmlDocument();
+            doc.LoadXml(string.Format(xml, "F_134_" + (++partnerForms)));
+            var f = FormXml.Read(doc.DocumentElement);
+            f.IsSystem = true;
+            OpenForm(f);
+        }
+
+        private static int reportForms;
+
+        /// <summary>The parameter form of a report imported into the client: the document number "1000003", "1" prints, "2" cancels.</summary>
+        private static void OpenReport(MenuItem menu)
+        {
+            const string xml = "<form FormType=\"4000\" uid=\"{0}\" title=\"{1}\" width=\"300\" height=\"120\"><items><action type=\"add\">"
+                + "<item uid=\"1000003\" type=\"16\" left=\"120\" top=\"10\" width=\"120\" height=\"15\"/>"
+                + "<item uid=\"1\" type=\"4\" left=\"5\" top=\"90\" width=\"65\" height=\"20\"><specific caption=\"OK\"/></item>"
+                + "<item uid=\"2\" type=\"4\" left=\"75\" top=\"90\" width=\"65\" height=\"20\"><specific caption=\"Cancel\"/></item>"
+                + "</action></items></form>";
+            var doc = new System.Xml.XmlDocument();
+            doc.LoadXml(string.Format(xml, "F_4000_" + (++reportForms), System.Security.SecurityElement.Escape(menu.String)));
+            var f = FormXml.Read(doc.DocumentElement);
+            f.IsSystem = true;
+            OpenForm(f);
+        }
+
+        /// <summary>
+        /// Prints the report of a parameter form: its layout, imported into the client, is Reports\(name).rpt in the
+        /// client's folder; it logs on to the company database and takes the document number as its first parameter.
+        /// </summary>
+        private static bool PrintReport(Form f)
+        {
+            try
+            {
+                var report = new CrystalDecisions.CrystalReports.Engine.ReportDocument();
+                report.Load(System.IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Reports", f.Title + ".rpt"));
+                report.DataSourceConnections[0].SetConnection(string.Empty, Db.Company.DatabaseFile, string.Empty, string.Empty);
+                if (report.ParameterFields.Count > 0) report.SetParameterValue(report.ParameterFields[0].Name, ((EditText)f.Items.Item("1000003").Specific).Value.Trim());
+                report.PrintToPrinter(1, false, 0, 0);
+                return true;
+            }
+            catch (Exception ex)
+            {
+                App.StatusBar.SetText(ex.Message, BoMessageTime.bmt_Short, BoStatusBarMessageType.smt_Error);
+                return false;
+            }
+        }
+
+        /// <summary>Form 134: matrix "178" shows the partner's address line at this row of matrix "69".</summary>
+        private static void PartnerAddress(Form f, int row)
+        {
+            var lines = f.DataSources.DBDataSources.Item("CRD1");
+            var m = (Matrix)f.Items.Item("178").Specific;
+            m.Clear();
+            if (row < 1 || row > lines.Size || lines.GetValue("Address", row - 1).Trim() == "") return;
+            m.AddRow();
+            m.Columns.Item("1").SetCell(1, lines.GetValue("Address", row - 1));
+            m.Columns.Item("43").SetCell(1, lines.GetValue("AdresType", row - 1));
+        }
+
         internal static void CloseForm(Form f)
         {
             if (!App.Forms.Entries.List.Any(x => x.Value == f)) return;
@@ -169,6 +262,8 @@ namespace SAPbouiCOM
         /// <summary>What the client does for its own data menus on the active form.</summary>
         private static bool SystemMenu(string uid)
         {
+            if (uid == "2561") { OpenPartner(); return true; }
+            if (App.Menus.Item(uid).Report) { OpenReport(App.Menus.Item(uid)); return true; }
             var f = App.Forms.ActiveForm;
             if (f == null || f.TypeEx == "169") return true;
             switch (uid)
@@ -201,17 +296,18 @@ namespace SAPbouiCOM
 
         private static Matrix ActiveMatrix(Form f)
         {
-            string uid = f.ActiveItem != "" && f.Items.Entries.Has(f.ActiveItem) ? f.ActiveItem : f.Settings.MatrixUID;
+            string uid = f.ActiveItem != "" && f.Items.Entries.Has(f.ActiveItem) && f.Items.Item(f.ActiveItem).Specific is Matrix ? f.ActiveItem : f.Settings.MatrixUID;
             if (string.IsNullOrEmpty(uid) || !f.Items.Entries.Has(uid)) return null;
             return f.Items.Item(uid).Specific as Matrix;
         }
 
         // ----- gestures on items -----
 
-        /// <summary>A click: et_CLICK, then for a button, check box, option button, folder or matrix cell et_ITEM_PRESSED with the client's action.</summary>
+        /// <summary>A click: et_CLICK, then for a button, check box, option button, folder, matrix or grid cell et_ITEM_PRESSED with the client's action.</summary>
         internal static void ClickItem(Form f, Item item, string col, int row, int modifiers)
         {
-            if (!item.Enabled || !item.Visible) throw new InvalidOperationException("Item " + item.UniqueID + " is disabled or hidden.");
+            // a read-only grid's row header still selects rows
+            if (!item.Enabled && !(item.Specific is Grid && col == "RowsHeader") || !item.Visible) throw new InvalidOperationException("Item " + item.UniqueID + " is disabled or hidden.");
             var e = NewEvent(f, BoEventTypes.et_CLICK, item.UniqueID, col, row);
             e.Modifiers = (BoModifiersEnum)modifiers;
             if (!Pair(f, e, () =>
@@ -225,6 +321,16 @@ namespace SAPbouiCOM
                     // The first column is the row selector: a click selects the row (with Ctrl: adds or removes it).
                     bool ctrl = modifiers == (int)BoModifiersEnum.mt_CTRL;
                     if (at == 0) m.SelectRow(row, !(ctrl && m.IsRowSelected(row)), ctrl);
+                    if (f.IsSystem && f.TypeEx == "134" && item.UniqueID == "69") PartnerAddress(f, row);
+                }
+                // A grid's row header selects the row (with Ctrl: adds or removes it).
+                var g = item.Specific as Grid;
+                if (g != null && col == "RowsHeader" && row >= 0)
+                {
+                    bool ctrl = modifiers == (int)BoModifiersEnum.mt_CTRL;
+                    bool was = g.Rows.IsSelected(row);
+                    if (!ctrl) g.Rows.SelectedRows.Clear();
+                    if (ctrl && was) g.Rows.SelectedRows.Remove(row); else g.Rows.SelectedRows.Add(row);
                 }
                 return true;
             })) return;
@@ -232,14 +338,17 @@ namespace SAPbouiCOM
             object spec = item.Specific;
             bool matrixCell = spec is Matrix && col != null && row >= 1;
             bool matrixCheck = matrixCell && ((Matrix)spec).Columns.Item(col).Type == BoFormItemTypes.it_CHECK_BOX;
-            if (!(spec is Button || spec is CheckBox || spec is OptionBtn || spec is Folder || matrixCell)) return;
+            bool gridCell = spec is Grid && col != null && col != "RowsHeader" && row >= 0;
+            bool gridCheck = gridCell && ((Grid)spec).Columns.Item(col).Type == BoGridColumnType.gct_CheckBox && ((Grid)spec).Columns.Item(col).Editable;
+            if (!(spec is Button || spec is CheckBox || spec is OptionBtn || spec is Folder || matrixCell || gridCell)) return;
 
             bool close = false;
             Pair(f, NewEvent(f, BoEventTypes.et_ITEM_PRESSED, item.UniqueID, col, row), () =>
             {
                 if (spec is CheckBox) ((CheckBox)spec).Checked = !((CheckBox)spec).Checked;
                 else if (matrixCheck) { var c = (CheckBox)((Matrix)spec).Columns.Item(col).Cells.Item(row).Specific; c.Checked = !c.Checked; f.Changed(item); }
-                else if (spec is Matrix) return true;
+                else if (gridCheck) { var t = ((Grid)spec).DataTable; t.SetValue(col, row, Convert.ToString(t.GetValue(col, row)).Trim() == "Y" ? "N" : "Y"); }
+                else if (spec is Matrix || spec is Grid) return true;
                 else if (spec is OptionBtn) ((OptionBtn)spec).Selected = true;
                 else if (spec is Folder) ((Folder)spec).Select();
                 else if (item.UniqueID == "2") close = true;
@@ -270,6 +379,19 @@ namespace SAPbouiCOM
         internal static void TypeValue(Form f, Item item, string col, int row, string value)
         {
             if (!item.Enabled) throw new InvalidOperationException("Item " + item.UniqueID + " is disabled.");
+            var grid = item.Specific as Grid;
+            if (grid != null && col != null)
+            {
+                // a grid cell: the value into its DataTable row, as the column's type
+                if (!grid.Columns.Item(col).Editable) throw new InvalidOperationException("Grid " + item.UniqueID + " column " + col + " is not editable.");
+                object v = Db.Value(value, grid.DataTable.Columns.Item(col).Type);
+                f.ActiveItem = item.UniqueID;
+                grid.DataTable.SetValue(col, row, v is DBNull ? null : v);
+                var ge = NewEvent(f, BoEventTypes.et_VALIDATE, item.UniqueID, col, row);
+                ge.ItemChanged = true;
+                Pair(f, ge, null);
+                return;
+            }
             dynamic spec = Spec(item, col, row);
             if (spec is ComboBox) { SelectCombo(f, item, col, row, value); return; }
             if (!(spec is EditText)) throw new InvalidOperationException("Item " + item.UniqueID + (col != null ? " column " + col : string.Empty) + " takes no typed value.");
@@ -347,22 +469,33 @@ namespace SAPbouiCOM
             internal string Header;
             internal bool Document;
             internal List<string> Lines = new List<string>();
-            internal string KeyField { get { return Document ? "DocEntry" : "Code"; } }
+            internal string KeyField;
+            /// <summary>The order in which the records are browsed.</summary>
+            internal string Order;
+            /// <summary>The root of the object key's XML: (name)Params.</summary>
+            internal string Params;
+            /// <summary>The client's own object of a system form: its lines are shown, not written by the form.</summary>
+            internal bool System;
 
             internal static Udo Of(Form f)
             {
                 if (string.IsNullOrEmpty(f.BusinessObject.Type)) return null;
+                // the business partner form (134): OCRD by CardCode in the order of DocEntry, its address lines CRD1
+                if (f.IsSystem && f.BusinessObject.Type == "2")
+                    return new Udo { Code = "2", Header = "OCRD", KeyField = "CardCode", Order = "DocEntry", Params = "BusinessPartner", System = true, Lines = { "CRD1" } };
                 var o = Db.Query("SELECT TableName, TYPE FROM OUDO WHERE Code = @p0", f.BusinessObject.Type);
                 if (o.Rows.Count == 0) return null;
                 var u = new Udo { Code = f.BusinessObject.Type, Header = "@" + o.Rows[0][0], Document = Convert.ToString(o.Rows[0][1]).Trim() == "3" };
-                foreach (System.Data.DataRow r in Db.Query("SELECT TableName FROM UDO1 WHERE Code = @p0", u.Code).Rows) u.Lines.Add("@" + r[0]);
+                u.KeyField = u.Order = u.Document ? "DocEntry" : "Code";
+                u.Params = u.Code;
+                foreach (global::System.Data.DataRow r in Db.Query("SELECT TableName FROM UDO1 WHERE Code = @p0", u.Code).Rows) u.Lines.Add("@" + r[0]);
                 return u;
             }
 
             internal string ObjectKey(string key)
             {
                 string tag = KeyField;
-                return "<?xml version=\"1.0\" encoding=\"UTF-16\"?><" + Code + "Params><" + tag + ">" + System.Security.SecurityElement.Escape(key) + "</" + tag + "></" + Code + "Params>";
+                return "<?xml version=\"1.0\" encoding=\"UTF-16\"?><" + Params + "Params><" + tag + ">" + global::System.Security.SecurityElement.Escape(key) + "</" + tag + "></" + Params + "Params>";
             }
         }
 
@@ -396,6 +529,7 @@ namespace SAPbouiCOM
         /// <summary>Button "1": find, add or update by the form's mode; in OK mode it closes the form.</summary>
         private static bool PressOK(Form f, ref bool close)
         {
+            if (f.IsSystem && f.TypeEx == "4000") return close = PrintReport(f);
             var udo = Udo.Of(f);
             switch (f.Mode)
             {
@@ -456,7 +590,7 @@ namespace SAPbouiCOM
             if (key == "") throw new InvalidOperationException("Enter a code for " + udo.Code + ".");
             Stamp(head, head.Offset, udo, true);
             InsertRow(head, head.Offset);
-            InsertLines(f, udo, key);
+            if (!udo.System) InsertLines(f, udo, key);
             return key;
         }
 
@@ -492,9 +626,10 @@ namespace SAPbouiCOM
                     {
                         Stamp(head, head.Offset, udo, false);
                         var cols = Enumerable.Range(0, head.Fields.Count).Select(i => head.Fields.Item(i)).Where(x => !string.Equals(x.Name, udo.KeyField, StringComparison.OrdinalIgnoreCase)).ToList();
-                        var args = cols.Select(x => Db.Value(head.GetValue(x.Name, head.Offset), x.Type)).ToList();
+                        var args = cols.Select(x => FieldValue(head, x, head.Offset)).ToList();
                         args.Add(key);
                         Db.Execute("UPDATE " + Db.Quote(udo.Header) + " SET " + string.Join(", ", cols.Select((x, i) => Db.Quote(x.Name) + " = @p" + i)) + " WHERE " + Db.Quote(udo.KeyField) + " = @p" + cols.Count, args.ToArray());
+                        if (udo.System) return;
                         foreach (var t in udo.Lines)
                             if (Source(f, t) != null) Db.Execute("DELETE FROM " + Db.Quote(t) + " WHERE " + Db.Quote(udo.KeyField) + " = @p0", key);
                         InsertLines(f, udo, key);
@@ -542,7 +677,7 @@ namespace SAPbouiCOM
         {
             var udo = Udo.Of(f);
             if (udo == null) return true;
-            var keys = Db.Query("SELECT " + Db.Quote(udo.KeyField) + " FROM " + Db.Quote(udo.Header) + " ORDER BY " + Db.Quote(udo.KeyField)).Rows.Cast<System.Data.DataRow>().Select(r => Db.Text(r[0])).ToList();
+            var keys = Db.Query("SELECT " + Db.Quote(udo.KeyField) + " FROM " + Db.Quote(udo.Header) + " ORDER BY " + Db.Quote(udo.Order)).Rows.Cast<System.Data.DataRow>().Select(r => Db.Text(r[0])).ToList();
             if (keys.Count == 0) { App.StatusBar.SetText("No records found", BoMessageTime.bmt_Short, BoStatusBarMessageType.smt_Warning); return false; }
             var head = Source(f, udo.Header);
             int at = f.Mode == BoFormMode.fm_OK_MODE || f.Mode == BoFormMode.fm_UPDATE_MODE ? keys.IndexOf(Get(head, udo.KeyField).Trim()) : -1;
@@ -572,6 +707,7 @@ namespace SAPbouiCOM
                     if (ds != null) ds.Query(conds);
                 }
                 foreach (Item i in f.Items) { var m = i.Specific as Matrix; if (m != null && m.Source != null && udo.Lines.Contains(m.Source.TableName)) m.LoadFromDataSource(); }
+                if (f.IsSystem && f.TypeEx == "134") PartnerAddress(f, 1);
                 f.BusinessObject.Key = udo.ObjectKey(key);
                 f.Mode = BoFormMode.fm_OK_MODE;
                 return true;
@@ -619,7 +755,21 @@ namespace SAPbouiCOM
         {
             var cols = Enumerable.Range(0, ds.Fields.Count).Select(i => ds.Fields.Item(i)).Where(x => ds.GetValue(x.Name, row).Trim() != "").ToList();
             Db.Execute("INSERT INTO " + Db.Quote(ds.TableName) + " (" + string.Join(", ", cols.Select(x => Db.Quote(x.Name))) + ") VALUES (" + string.Join(", ", cols.Select((x, i) => "@p" + i)) + ")",
-                cols.Select(x => Db.Value(ds.GetValue(x.Name, row), x.Type)).ToArray());
+                cols.Select(x => FieldValue(ds, x, row)).ToArray());
+        }
+
+        /// <summary>A record's field as the value its column takes; a text that is no number in a numeric field is refused, naming the field.</summary>
+        private static object FieldValue(DBDataSource ds, Field x, int row)
+        {
+            string text = ds.GetValue(x.Name, row);
+            try
+            {
+                return Db.Value(text, x.Type);
+            }
+            catch (FormatException)
+            {
+                throw new FormatException("[" + ds.TableName + "." + x.Name + "] '" + text.Trim() + "' is not a valid value for a field of type " + x.Type.ToString().Substring(3) + ".");
+            }
         }
     }
 }

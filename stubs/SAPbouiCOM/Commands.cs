@@ -13,14 +13,16 @@
 //   activate <formUID>                   make an open form the active one
 //   set <item> <value>                   type a value into an edit text (et_VALIDATE before/after);
 //                                        a combo box is selected by value or description instead
-//   cell <matrix> <column> <row> <value> type a value into a matrix cell (et_VALIDATE)
+//   cell <matrix> <column> <row> <value> type a value into a matrix cell (et_VALIDATE); also a grid's cell
+//                                        (its DataTable row, as the column's type) when the column is editable
 //   select <combo> <value>               select a combo box value (et_COMBO_SELECT)
 //   select <matrix> <column> <row> <value>
 //   click <item>                         click an item (et_CLICK; a button, check box, option button
 //                                        or folder also et_ITEM_PRESSED; button "1" adds, updates or
 //                                        finds the record by the form's mode, "2" closes the form)
 //   clickcell <item> <column> <row> [ctrl|shift]  click a matrix or grid cell (a matrix's first column selects
-//                                        the row, with ctrl adds or removes it)
+//                                        the row, with ctrl adds or removes it; so does a grid's column
+//                                        RowsHeader; a grid's editable check-box column toggles Y/N)
 //   dblclick <item> [<column> <row>]     double-click an item or a cell (et_DOUBLE_CLICK)
 //   link <matrix> <column> <row>         press a matrix cell's link arrow (et_MATRIX_LINK_PRESSED)
 //   rclick <item> [<column> <row>]       right-click (RightClickEvent)

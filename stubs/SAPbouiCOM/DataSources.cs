@@ -119,6 +119,8 @@ namespace SAPbouiCOM
                 bool number = Db.Text(u[1]) == "N" || Db.Text(u[1]) == "B";
                 blank[Fields.IndexOf(name)] = Db.Text(u[2]) != "" ? Db.Text(u[2]) : number ? "0" : string.Empty;
                 if (number) numbers.Add(Fields.IndexOf(name));
+                // a numeric user field is typed by its definition (CUFD), as the client types it
+                if (number) Fields.Item(name).Type = Db.Text(u[1]) == "N" ? BoFieldsType.ft_Integer : BoFieldsType.ft_Float;
             }
         }
 
@@ -138,19 +140,25 @@ namespace SAPbouiCOM
             var table = Db.Query("SELECT * FROM " + Db.Quote(TableName) + (where.Length > 0 ? " WHERE " + where : string.Empty)
                 + (order != null ? " ORDER BY " + order : string.Empty), args.ToArray());
             rows.Clear();
+            finding = false;
             foreach (System.Data.DataRow r in table.Rows)
                 rows.Add(Enumerable.Range(0, Fields.Count).Select(i => table.Columns.Contains(Fields.Item(i).Name) ? Db.Text(r[Fields.Item(i).Name]) : string.Empty)
                     .Select((v, i) => v == "" && numbers.Contains(i) ? "0" : v).ToArray());
             Offset = 0;
         }
 
-        public void Clear() { rows.Clear(); Offset = 0; }
+        public void Clear() { rows.Clear(); Offset = 0; finding = false; }
         public void RemoveRecord(int RecordNumber) { rows.RemoveAt(RecordNumber); if (Offset >= rows.Count) Offset = Math.Max(rows.Count - 1, 0); }
-        public void InsertRecord(int Position) { rows.Insert(Math.Min(Math.Max(Position, 0), rows.Count), (string[])blank.Clone()); }
+        public void InsertRecord(int Position) { rows.Insert(Math.Min(Math.Max(Position, 0), rows.Count), (string[])blank.Clone()); finding = false; }
         /// <summary>Empties a record (a record to find by holds no defaults).</summary>
-        internal void Blank(int record) { rows[record] = Enumerable.Repeat(string.Empty, Fields.Count).ToArray(); }
+        internal void Blank(int record) { rows[record] = Enumerable.Repeat(string.Empty, Fields.Count).ToArray(); finding = true; }
+        /// <summary>The source holds a record to find by, whose numeric fields may be empty.</summary>
+        private bool finding;
 
-        public void SetValue(object Index, int RecordNumber, string newVal) { Row(RecordNumber)[Fields.IndexOf(Index)] = newVal ?? string.Empty; }
+        /// <summary>As the client holds it: "" in a numeric user field is 0.</summary>
+        public void SetValue(object Index, int RecordNumber, string newVal) { int i = Fields.IndexOf(Index); Row(RecordNumber)[i] = string.IsNullOrEmpty(newVal) && numbers.Contains(i) && !finding ? "0" : newVal ?? string.Empty; }
+        /// <summary>Any other value (a recordset field's) as the client's COM call coerces it: its text (numbers invariant, dates yyyyMMdd).</summary>
+        public void SetValue(object Index, int RecordNumber, object newVal) { SetValue(Index, RecordNumber, Db.Text(newVal)); }
         public string GetValue(object Index, int RecordNumber) { return Row(RecordNumber)[Fields.IndexOf(Index)]; }
 
         private string[] Row(int record)
@@ -190,7 +198,7 @@ namespace SAPbouiCOM
         }
 
         public string Name { get; private set; }
-        public BoFieldsType Type { get; private set; }
+        public BoFieldsType Type { get; internal set; }
         public int Size { get; private set; }
     }
 
@@ -729,7 +737,8 @@ namespace SAPbouiCOM
             if (name != "RowsHeader" && (grid.DataTable == null || !grid.DataTable.Columns.List.Any(c => c.Name == name)))
                 throw new ArgumentException("Grid column '" + Index + "' not found.");
             GridColumn c2;
-            if (!columns.TryGetValue(name, out c2)) columns[name] = c2 = new ComboBoxColumn(grid) { UniqueID = name };
+            // a column's title is its data table column's name until the code sets another
+            if (!columns.TryGetValue(name, out c2)) { columns[name] = c2 = new ComboBoxColumn(grid) { UniqueID = name }; c2.TitleObject.Caption = name; }
             return c2;
         }
     }

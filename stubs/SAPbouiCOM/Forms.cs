@@ -631,8 +631,16 @@ namespace SAPbouiCOM
         {
             if (!(Index is string)) return List[Convert.ToInt32(Index)];
             MenuItem m;
-            if (!All.TryGetValue((string)Index, out m)) throw new ArgumentException("Menu '" + Index + "' not found.");
+            if (!All.TryGetValue((string)Index, out m) && (m = ReportMenu((string)Index)) == null) throw new ArgumentException("Menu '" + Index + "' not found.");
             return m;
+        }
+
+        /// <summary>A report imported into the client (OCMN, Type 'C') is a menu of its own: it opens the report's parameter form.</summary>
+        private static MenuItem ReportMenu(string uid)
+        {
+            var r = Db.Query("SELECT Name FROM OCMN WHERE MenuUID = @p0 AND Type = 'C'", uid);
+            if (r.Rows.Count == 0) return null;
+            return All[uid] = new MenuItem(uid, Db.Text(r.Rows[0][0]), BoMenuType.mt_STRING, null) { Report = true };
         }
 
         public bool Exists(string UID) { return UID != null && All.ContainsKey(UID); }
@@ -684,6 +692,7 @@ namespace SAPbouiCOM
         internal string UID { get; private set; }
         internal BoMenuType Type { get; private set; }
         internal MenuItem Parent { get; private set; }
+        internal bool Report { get; set; }
         public string String { get; set; }
         public bool Enabled { get; set; }
         public Menus SubMenus { get; private set; }

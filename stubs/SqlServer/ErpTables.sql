@@ -2,18 +2,21 @@
 -- columns that code uses. Created by SqlServerConnection on a new database file. User tables
 -- ([@PELVIVIO_*]) and user fields (U_*) are not here: the project's schema adds them.
 CREATE TABLE OUSR (USERID INT PRIMARY KEY, USER_CODE NVARCHAR(25), U_NAME NVARCHAR(155), Locked CHAR(1) DEFAULT 'N', SUPERUSER CHAR(1) DEFAULT 'N', Department INT);
+-- what every new company holds: its superuser manager
+INSERT INTO OUSR (USERID, USER_CODE, U_NAME, SUPERUSER) VALUES (1, 'manager', 'manager', 'Y');
 CREATE TABLE OHEM (empID INT PRIMARY KEY, userId INT, firstName NVARCHAR(50), middleName NVARCHAR(50), lastName NVARCHAR(50), jobTitle NVARCHAR(20), dept INT, position INT, SalesPrson INT);
 CREATE TABLE OUDP (Code INT PRIMARY KEY, Name NVARCHAR(20));
 CREATE TABLE OHPS (posID INT PRIMARY KEY, name NVARCHAR(20));
 CREATE TABLE OHTM (teamID INT PRIMARY KEY, descriptio NTEXT);
 CREATE TABLE HTM1 (teamID INT, empID INT, role CHAR(1));
 CREATE TABLE OSLP (SlpCode INT PRIMARY KEY, SlpName NVARCHAR(155));
-CREATE TABLE OCRD (DocEntry INT, CardCode NVARCHAR(15) PRIMARY KEY, CardName NVARCHAR(100), CardFName NVARCHAR(100), CardType CHAR(1), SlpCode INT, CntctPrsn NVARCHAR(90), ShipType INT);
+CREATE TABLE OCRD (DocEntry INT, CardCode NVARCHAR(15) PRIMARY KEY, CardName NVARCHAR(100), CardFName NVARCHAR(100), CardType CHAR(1), SlpCode INT, CntctPrsn NVARCHAR(90), ShipType INT,
+  QryGroup4 CHAR(1) DEFAULT 'N', QryGroup5 CHAR(1) DEFAULT 'N', QryGroup6 CHAR(1) DEFAULT 'N', QryGroup7 CHAR(1) DEFAULT 'N', QryGroup11 CHAR(1) DEFAULT 'N', QryGroup12 CHAR(1) DEFAULT 'N', QryGroup13 CHAR(1) DEFAULT 'N', validFor CHAR(1) DEFAULT 'Y');
 CREATE TABLE CRD1 (CardCode NVARCHAR(15), Address NVARCHAR(50), AdresType CHAR(1));
 CREATE TABLE OCPR (CntctCode INT PRIMARY KEY, CardCode NVARCHAR(15), Name NVARCHAR(50), Cellolar NVARCHAR(50), Fax NVARCHAR(20), E_MailL NVARCHAR(100), Address NVARCHAR(100), Tel1 NVARCHAR(20), Tel2 NVARCHAR(20));
 CREATE TABLE OCRN (CurrCode NVARCHAR(3) PRIMARY KEY, CurrName NVARCHAR(20), DocCurrCod NVARCHAR(3), Locked CHAR(1) DEFAULT 'N');
 CREATE TABLE ORTT (RateDate DATETIME, Currency NVARCHAR(3), Rate NUMERIC(19,6));
-CREATE TABLE OITM (ItemCode NVARCHAR(20) PRIMARY KEY, ItemName NVARCHAR(100), CodeBars NVARCHAR(16), ItmsGrpCod INT);
+CREATE TABLE OITM (ItemCode NVARCHAR(20) PRIMARY KEY, ItemName NVARCHAR(100), CodeBars NVARCHAR(16), ItmsGrpCod INT DEFAULT 101);
 CREATE TABLE OCMN (MenuUID NVARCHAR(50), Name NVARCHAR(100), Type CHAR(1));
 CREATE TABLE ONNM (ObjectCode NVARCHAR(20) PRIMARY KEY, AutoKey INT, DfltSeries INT);
 CREATE TABLE OUTB (TableName NVARCHAR(30) PRIMARY KEY, Descr NVARCHAR(30), ObjectType INT);
@@ -24,8 +27,8 @@ CREATE TABLE ALR3 (Code INT, Location INT, Line INT, ColName NVARCHAR(254), Valu
 CREATE TABLE UFD1 (TableID NVARCHAR(20), FieldID INT, IndexID INT, FldValue NVARCHAR(254), Descr NVARCHAR(254));
 CREATE TABLE OUDO (Code NVARCHAR(20) PRIMARY KEY, Name NVARCHAR(100), TableName NVARCHAR(19), TYPE CHAR(1));
 CREATE TABLE UDO1 (Code NVARCHAR(20), TableName NVARCHAR(19));
--- documents: sales orders, purchase orders, deliveries, drafts; the lines of those and of
--- goods receipts and A/R and A/P invoices
+-- documents: sales orders, purchase orders, deliveries, drafts, goods receipts; the lines of those and of
+-- A/R and A/P invoices
 CREATE TABLE ORDR (DocEntry INT PRIMARY KEY, DocNum INT, ObjType NVARCHAR(20) DEFAULT '17', CardCode NVARCHAR(15), CardName NVARCHAR(100), DocDate DATETIME, DocDueDate DATETIME, DocCur NVARCHAR(3), DocRate NUMERIC(19,6), DocTotal NUMERIC(19,6), DocStatus CHAR(1) DEFAULT 'O', CANCELED CHAR(1) DEFAULT 'N', ShipToCode NVARCHAR(50), CreateDate DATETIME);
 CREATE TABLE OPOR (DocEntry INT PRIMARY KEY, DocNum INT, ObjType NVARCHAR(20) DEFAULT '22', CardCode NVARCHAR(15), CardName NVARCHAR(100), DocDate DATETIME, DocDueDate DATETIME, DocCur NVARCHAR(3), DocRate NUMERIC(19,6), DocTotal NUMERIC(19,6), DocStatus CHAR(1) DEFAULT 'O', CANCELED CHAR(1) DEFAULT 'N', ShipToCode NVARCHAR(50), CreateDate DATETIME);
 CREATE TABLE ODLN (DocEntry INT PRIMARY KEY, DocNum INT, ObjType NVARCHAR(20) DEFAULT '15', CardCode NVARCHAR(15), CardName NVARCHAR(100), DocDate DATETIME, DocDueDate DATETIME, DocCur NVARCHAR(3), DocRate NUMERIC(19,6), DocTotal NUMERIC(19,6), DocStatus CHAR(1) DEFAULT 'O', CANCELED CHAR(1) DEFAULT 'N', ShipToCode NVARCHAR(50), CreateDate DATETIME);
@@ -33,9 +36,10 @@ CREATE TABLE ODRF (DocEntry INT PRIMARY KEY, DocNum INT, ObjType NVARCHAR(20), C
 CREATE TABLE RDR1 (DocEntry INT, LineNum INT, VisOrder INT, ObjType NVARCHAR(20) DEFAULT '17', ItemCode NVARCHAR(20), Quantity NUMERIC(19,6), Price NUMERIC(19,6), DiscPrcnt NUMERIC(19,6), Currency NVARCHAR(3), Rate NUMERIC(19,6), LineTotal NUMERIC(19,6), FreeTxt NVARCHAR(100), CodeBars NVARCHAR(16), TaxCode NVARCHAR(8), VatGroup NVARCHAR(8), ShipToCode NVARCHAR(50), ShipDate DATETIME, LinManClsd CHAR(1) DEFAULT 'N', BaseType INT, BaseEntry INT, BaseLine INT, TargetType INT, PRIMARY KEY (DocEntry, LineNum));
 CREATE TABLE POR1 (DocEntry INT, LineNum INT, VisOrder INT, ObjType NVARCHAR(20) DEFAULT '22', ItemCode NVARCHAR(20), Quantity NUMERIC(19,6), Price NUMERIC(19,6), DiscPrcnt NUMERIC(19,6), Currency NVARCHAR(3), Rate NUMERIC(19,6), LineTotal NUMERIC(19,6), FreeTxt NVARCHAR(100), CodeBars NVARCHAR(16), TaxCode NVARCHAR(8), VatGroup NVARCHAR(8), ShipToCode NVARCHAR(50), ShipDate DATETIME, LinManClsd CHAR(1) DEFAULT 'N', BaseType INT, BaseEntry INT, BaseLine INT, TargetType INT, PRIMARY KEY (DocEntry, LineNum));
 CREATE TABLE DLN1 (DocEntry INT, LineNum INT, VisOrder INT, ObjType NVARCHAR(20) DEFAULT '15', ItemCode NVARCHAR(20), Quantity NUMERIC(19,6), Price NUMERIC(19,6), Currency NVARCHAR(3), Rate NUMERIC(19,6), LineTotal NUMERIC(19,6), LinManClsd CHAR(1) DEFAULT 'N', BaseType INT, BaseEntry INT, BaseLine INT, TargetType INT, PRIMARY KEY (DocEntry, LineNum));
-CREATE TABLE PDN1 (DocEntry INT, LineNum INT, ObjType NVARCHAR(20) DEFAULT '20', ItemCode NVARCHAR(20), Currency NVARCHAR(3), Rate NUMERIC(19,6), LinManClsd CHAR(1) DEFAULT 'N', BaseType INT, BaseEntry INT, BaseLine INT, TargetType INT, PRIMARY KEY (DocEntry, LineNum));
+CREATE TABLE OPDN (DocEntry INT PRIMARY KEY, DocNum INT, ObjType NVARCHAR(20) DEFAULT '20', CardCode NVARCHAR(15), CardName NVARCHAR(100), DocDate DATETIME, DocCur NVARCHAR(3), DocTotal NUMERIC(19,6), DocStatus CHAR(1) DEFAULT 'O', CANCELED CHAR(1) DEFAULT 'N');
+CREATE TABLE PDN1 (DocEntry INT, LineNum INT, ObjType NVARCHAR(20) DEFAULT '20', ItemCode NVARCHAR(20), Quantity NUMERIC(19,6), Price NUMERIC(19,6), Currency NVARCHAR(3), Rate NUMERIC(19,6), LineTotal NUMERIC(19,6), LinManClsd CHAR(1) DEFAULT 'N', BaseType INT, BaseEntry INT, BaseLine INT, TargetType INT, PRIMARY KEY (DocEntry, LineNum));
 CREATE TABLE INV1 (DocEntry INT, LineNum INT, BaseType INT, BaseEntry INT, BaseLine INT, TargetType INT, PRIMARY KEY (DocEntry, LineNum));
 CREATE TABLE PCH1 (DocEntry INT, LineNum INT, BaseType INT, BaseEntry INT, BaseLine INT, TargetType INT, PRIMARY KEY (DocEntry, LineNum));
-CREATE TABLE DRF1 (DocEntry INT, LineNum INT, ItemCode NVARCHAR(20), Quantity NUMERIC(19,6), Price NUMERIC(19,6), Rate NUMERIC(19,6), LineTotal NUMERIC(19,6), LinManClsd CHAR(1) DEFAULT 'N', PRIMARY KEY (DocEntry, LineNum));
+CREATE TABLE DRF1 (DocEntry INT, LineNum INT, VisOrder INT, ObjType NVARCHAR(20), ItemCode NVARCHAR(20), Quantity NUMERIC(19,6), Price NUMERIC(19,6), Currency NVARCHAR(3), Rate NUMERIC(19,6), LineTotal NUMERIC(19,6), LinManClsd CHAR(1) DEFAULT 'N', BaseType INT, BaseEntry INT, BaseLine INT, PRIMARY KEY (DocEntry, LineNum));
 -- the stand-in's own store of the procedures that CREATE PROCEDURE defines
 CREATE TABLE TSQL_PROCEDURES (Name NVARCHAR(128) PRIMARY KEY COLLATE NOCASE, Params NVARCHAR(4000), Body NTEXT);

@@ -248,6 +248,16 @@ namespace SqlServer
                     for (int i = 0; i < row.Length; i++) row[i] = Value(r, i);
                     rows.Add(row);
                 }
+                // A computed column (no declared type) whose values are all dates of the stand-in's text form
+                // (GETDATE, a DATETIME column) is a datetime, as SQL Server types it.
+                var dateColumns = Enumerable.Range(0, r.FieldCount).Where(i => rows.Any(x => x[i] is string) && rows.All(x => x[i] is DBNull || x[i] is string && DateText.IsMatch((string)x[i]))).ToList();
+                System.Data.DataTable schema = null;
+                try { if (dateColumns.Count > 0) schema = r.GetSchemaTable(); } catch (SqliteException) { }
+                if (schema != null)
+                {
+                    foreach (int i in dateColumns.Where(i => Convert.ToString(schema.Rows[i]["DataTypeName"]).Trim() == ""))
+                        foreach (var row in rows) if (row[i] is string) row[i] = DateTime.Parse((string)row[i], CultureInfo.InvariantCulture);
+                }
                 for (int i = 0; i < r.FieldCount; i++)
                 {
                     var types = rows.Select(x => x[i]).Where(v => !(v is DBNull)).Select(v => v.GetType()).Distinct().ToList();
@@ -262,6 +272,8 @@ namespace SqlServer
             foreach (object[] row in rows) dt.Rows.Add(row);
             return dt;
         }
+
+        private static readonly Regex DateText = new Regex(@"^\d{4}-\d{2}-\d{2}( \d{2}:\d{2}:\d{2}(\.\d+)?)?$");
 
         /// <summary>A value as SQL Server gives it: '' in a date column reads as 1900-01-01.</summary>
         private static object Value(SqliteDataReader r, int i)

@@ -11,7 +11,7 @@
 //   UPDATE alias SET alias.c = .. FROM t alias JOIN .. WHERE .. -> UPDATE t AS alias SET c = .. FROM .. WHERE
 //   DELETE alias FROM t alias JOIN .. WHERE .. -> DELETE FROM t WHERE rowid IN (SELECT alias.rowid FROM ..)
 //   SELECT .. INTO #t FROM ..    -> CREATE TEMP TABLE [#t] AS SELECT .. FROM ..
-//   a + b where the chain holds a text literal -> a || b
+//   a + b where the chain holds a text literal, ISNULL(x, 'text') or CONVERT((n)(var)char, x) -> a || b
 //   DECLARE @v, SET @v = .., SELECT @v = .., IF cond .. [ELSE ..], BEGIN/END blocks, EXEC proc args,
 //   CREATE/ALTER/DROP PROCEDURE: run by SqlServerCommand.
 using System;
@@ -293,10 +293,19 @@ namespace SqlServer
                     if (r != p) pluses.Add(r);
                     r = e + 1;
                 }
-                if (operands.Any(o => o[0] == o[1] && t[o[0]].Kind == TokKind.Str))
+                if (operands.Any(o => IsText(t, o)))
                     foreach (int q in pluses) t[q] = new Tok(TokKind.Sym, "||");
                 p = r - 1;
             }
+        }
+
+        /// <summary>An operand that is text: a text literal, IFNULL/COALESCE(.., 'text') or a conversion to a character type.</summary>
+        private static bool IsText(List<Tok> t, int[] o)
+        {
+            if (o[0] == o[1]) return t[o[0]].Kind == TokKind.Str;
+            if (t[o[0]].Kind != TokKind.Word || !t[o[0] + 1].IsSym("(") || !t[o[1]].IsSym(")")) return false;
+            if (t[o[0]].Is("TSQL_CONVERT")) return t[o[0] + 2].Kind == TokKind.Str && t[o[0] + 2].Text.ToUpperInvariant().Contains("CHAR");
+            return (t[o[0]].Is("IFNULL") || t[o[0]].Is("COALESCE")) && t[o[1] - 1].Kind == TokKind.Str && t[o[1] - 2].IsSym(",");
         }
 
         private static int OperandStart(List<Tok> t, int k)

@@ -111,6 +111,136 @@ public class AirTests
         Assert.Equal(2L, Addon.Value("SELECT CAST(U_Quantity AS INT) FROM [@PELVIVIO_FF_DLG1]"));
     }
 
+    static readonly string[] Sheet = { "menu PELVIVIO_FF_BusinessOpera", "menu 1282", "choose 45 FFC01", "set SBL H-001", "set cargo_12 2", "set cargo_40 120.5" };
+
+    [Fact]
+    public void AirOperationSheetSavesItsPrepaidAndCollectChargesAndRecordsTheAirWaybillUse()
+    {
+        Airlines();
+        Addon.Start(Concat(Master, Concat(Sheet, "set 1000013 12345678",
+            "select MFreightPay PP", "set MPrice 3.2", "set 191 50", "set 193 20", "set 1000064 30",
+            "set SPrice 4", "select SFreightPay CC", "click cb_opup", "click cb_oarp", "click 1")));
+
+        Assert.Equal("385.6|385.6|100|100", Addon.Value("SELECT U_PWeightCharge || '|' || U_PTPOTC || '|' || U_CTOCDC || '|' || U_CTPOTC FROM [@PELVIVIO_FF_BNO3]"));
+        Assert.Equal("482|482", Addon.Value("SELECT U_CWeightCharge || '|' || U_CTPOTC FROM [@PELVIVIO_FF_BNO4]"));
+        Assert.Equal("Y|Y|N", Addon.Value("SELECT U_IsPickup || '|' || U_IsArrivePort || '|' || U_IsWarehouse FROM [@PELVIVIO_FF_OBNO]"));
+        Assert.Equal("12345678|Air China|1", Addon.Value("SELECT u.U_OrderNumber || '|' || u.U_Airline || '|' || o.U_UseCount FROM [@PELVIVIO_FF_OAOU] u, [@PELVIVIO_FF_OAOD] o"));
+    }
+
+    [Fact]
+    public void SwitchingTheMasterBillsOtherChargesToPrepaidMovesThemIntoThePrepaidTotal()
+    {
+        Airlines();
+        Addon.Start(Concat(Sheet, "select MFreightPay PP", "set MPrice 3.2", "set 191 50", "set 193 20", "select MOtherPay PP", "click 1"));
+
+        Assert.Equal("70|455.6|0|0", Addon.Value("SELECT U_PTOCDC || '|' || U_PTPOTC || '|' || U_CTOCDC || '|' || U_CTPOTC FROM [@PELVIVIO_FF_BNO3]"));
+    }
+
+    [Fact]
+    public void TickingWarehouseMakesTheStorageRecordThatFollowsTheSheetUntilUnticked()
+    {
+        Airlines();
+        Addon.Start(Concat(Sheet, "set cargo_24 Electronics", "click cb_ostg", "click 1",
+            "menu 1281", "set 3 1", "click 1", "set cargo_12 5", "click 1"));
+        Assert.Equal("H-001|Beijing Trading|Electronics|5", Addon.Value("SELECT h.U_SBLNumber || '|' || h.U_CardName || '|' || l.U_CargoName || '|' || CAST(l.U_Quantity AS INT) FROM [@PELVIVIO_FF_OSTG] h JOIN [@PELVIVIO_FF_STG1] l ON l.DocEntry = h.DocEntry WHERE h.U_BaseEntry = '1'"));
+
+        Addon.Start(Concat(Sheet, "click cb_ostg", "click 1", "menu 1281", "set 3 1", "click 1", "answer 1", "click cb_ostg", "click 1"));
+        Assert.Equal(0L, Addon.Value("SELECT COUNT(*) FROM [@PELVIVIO_FF_OSTG]"));
+    }
+
+    [Fact]
+    public void ATransitSheetIsMadeFromTheFirstWithItsModeAndLinkedBack()
+    {
+        Airlines();
+        Addon.StartWith("INSERT INTO [@PELVIVIO_FF_OMOT] (Code, Name, U_Type) VALUES ('AIR', 'Air', 'Air'), ('TT', 'Truck transit', NULL)",
+            Concat(Sheet, "click cb_GoOn", "select x-57 TT", "click 1", "menu 1281", "set 3 1", "click 1",
+            "click x-GoOn", "choose 45 FFC02", "set SBL H-002", "click 1"));
+
+        Assert.Equal("TT|PELVIVIO_FF_BusinessOpera|1", Addon.Value("SELECT U_TransportType || '|' || U_BaseType || '|' || U_BaseEntry FROM [@PELVIVIO_FF_OBNO] WHERE DocEntry = 2"));
+        Assert.Equal("Y|2|H-002", Addon.Value("SELECT U_IsOnwardTransit || '|' || U_TargetEntry || '|' || U_TargetSBLNum FROM [@PELVIVIO_FF_OBNO] WHERE DocEntry = 1"));
+    }
+
+    [Fact]
+    public void AnOperationSheetNeedsAHouseBillNumberNotUsedBefore()
+    {
+        Airlines();
+        string output = Addon.Start("menu PELVIVIO_FF_BusinessOpera", "menu 1282", "choose 45 FFC01", "click 1", "set SBL H-001", "click 1",
+            "menu 1282", "choose 45 FFC02", "set SBL H-001", "click 1");
+
+        Assert.Contains("分单号不能为空", output);
+        Assert.Contains("分单号不能重复", output);
+        Assert.Equal(1L, Addon.Value("SELECT COUNT(*) FROM [@PELVIVIO_FF_OBNO]"));
+    }
+
+    [Fact]
+    public void AnOperationSheetIsCreatedFromASentAirWaybillUse()
+    {
+        Airlines();
+        Addon.Start(Concat(Master, "menu PELVIVIO_FF_AirOrderUsed", "choose 9 1", "choose 11 FFC01", "set 15 Mr Wang", "set 17 LAX",
+            "set 19 Los Angeles", "click 1", "menu 1281", "set 3 1", "click 1", "click btn_Send", "click btn_copyto", "set SBL H-009", "click 1"));
+
+        Assert.Equal("PELVIVIO_FF_AirOrderUsed|1|999-12345678|Beijing Trading|Mr Wang|LAX", Addon.Value("SELECT U_BaseType || '|' || U_BaseEntry || '|' || U_MBLNumber || '|' || U_CardName || '|' || U_CntctCode || '|' || U_EndPortCode FROM [@PELVIVIO_FF_OBNO]"));
+        Assert.Equal(1L, Addon.Value("SELECT CAST(U_UseCount AS INT) FROM [@PELVIVIO_FF_OAOD]"));
+    }
+
+    /// <summary>The airport's transport modes, numbering rules of the BJS documents and charge items.</summary>
+    const string Bjs = "INSERT INTO [@PELVIVIO_FF_OMOT] (Code, Name, U_Type) VALUES ('A', 'Air', 'Air'), ('T', 'Truck transit', NULL);"
+        + "INSERT INTO [@PELVIVIO_FF_ONNM] (Code, Name, U_ObjectCode, U_Length, U_IsAutoKey) VALUES ('1', 'Apply', 'PELVIVIO_FF_ApplyCustoms', 3, 'Y'), ('2', 'Clearance', 'PELVIVIO_FF_Clearance', 3, 'Y'), ('3', 'Storage', 'PELVIVIO_FF_Storage', 3, 'Y');"
+        + "INSERT INTO [@PELVIVIO_FF_NNM1] (Code, LineId, U_CharType, U_Chars) VALUES ('1', 1, 'F', 'SB'), ('2', 1, 'F', 'BG'), ('3', 1, 'F', 'RK');"
+        + "INSERT INTO OITM (ItemCode, ItemName, CodeBars) VALUES ('F01', 'Terminal handling', 'THC'), ('F02', 'Storage charge', 'STO'), ('F03', 'Document fee', 'DOC')";
+
+    [Fact]
+    public void BjsCustomsApplicationIsNumberedByItsTransportTypeAndNeedsACustomer()
+    {
+        Airlines();
+        string output = Addon.StartWith(Bjs, "menu PELVIVIO_FF_ApplyCustoms_BJS", "select cmb_tt T", "click 1",
+            "choose 123 FFC01", "set 29 999-12345678", "set 111 H-001", "click 1");
+
+        Assert.Contains("[客户]缺失", output);
+        Assert.Equal("TSB002|T|Beijing Trading|999-12345678|H-001", Addon.Value("SELECT U_BaseSerial || '|' || U_TransportType || '|' || U_CardName || '|' || U_MainBill || '|' || U_SplitBill FROM [@PELVIVIO_FF_OATC]"));
+    }
+
+    [Fact]
+    public void BjsCustomsClearancesAreSavedOneAfterTheOtherWithTheirSerialNumbers()
+    {
+        Airlines();
+        Addon.StartWith(Bjs, "menu PELVIVIO_FF_Clearance_BJS", "choose 123 FFC01", "set 111 H-001", "click 1", "choose 123 FFC02", "click 1");
+
+        Assert.Equal("BG001|FFC01|H-001", Addon.Value("SELECT U_BaseSerial || '|' || U_CardCode || '|' || U_SplitBill FROM [@PELVIVIO_FF_OCTC] WHERE DocEntry = 1"));
+        Assert.Equal("BG002|Tianjin Export", Addon.Value("SELECT U_BaseSerial || '|' || U_CardName FROM [@PELVIVIO_FF_OCTC] WHERE DocEntry = 2"));
+    }
+
+    [Fact]
+    public void BjsWarehouseInWritesTheArrivalToTheSheetAndBillsItsCashChargesAsAnOrderAndADeliveryAndPrintsTheBill()
+    {
+        Airlines();
+        // The cash bill is a report imported into the client: its menu (OCMN) and its definition in the start folder.
+        string folder = System.IO.Path.GetDirectoryName((string)Addon.Value("SELECT file FROM pragma_database_list WHERE name = 'main'"));
+        System.IO.Directory.CreateDirectory(System.IO.Path.Combine(folder, "Reports"));
+        System.IO.File.WriteAllText(System.IO.Path.Combine(folder, "Reports", "机场现结账单.rpt"), "<Report Title=\"Cash bill\"><Parameter Name=\"DocEntry\"/>"
+            + "<Query>SELECT T1.ItemCode, T1.Price FROM ODLN T0 JOIN DLN1 T1 ON T1.DocEntry = T0.DocEntry WHERE T0.DocEntry = @DocEntry</Query></Report>");
+        System.IO.File.Delete(System.IO.Path.Combine(folder, "Default.txt"));
+        Addon.StartWith(Bjs + ";INSERT INTO OCMN (MenuUID, Name, Type) VALUES ('CashBill', '机场现结账单', 'C')", Concat(Sheet, "click 1", "close", "menu PELVIVIO_FF_Storage_In_BJS",
+            "choose 13 FFC01", "set BaseEntry 1", "set ATA 20261210", "set CargoName Electronics", "click 1",
+            "menu 1281", "set 3 1", "click 1", "cell mtx_fee col_price 1 150", "cell mtx_fee col_price 3 80", "click btnBill"));
+
+        Assert.Equal(new System.DateTime(2026, 12, 10), Addon.Value("SELECT U_ATA FROM [@PELVIVIO_FF_OBNO]"));
+        Assert.Equal("F01 150 A 1 RK001,F03 80 A 1 RK001", Addon.Value("SELECT group_concat(ItemCode || ' ' || CAST(Price AS INT) || ' ' || U_BoType || ' ' || U_BoEntry || ' ' || U_BoSerialNum) FROM RDR1"));
+        Assert.Equal("FFC01|F01,F03", Addon.Value("SELECT d.CardCode || '|' || group_concat(l.ItemCode) FROM ODLN d JOIN DLN1 l ON l.DocEntry = d.DocEntry AND l.BaseType = 17"));
+        string bill = System.IO.File.ReadAllText(System.IO.Path.Combine(folder, "Default.txt"));
+        Assert.Contains("DocEntry = 1", bill);
+        Assert.Contains("F03\t80", bill);
+    }
+
+    [Fact]
+    public void BjsWarehouseOutOpensFromItsMenuAndClosesOnOk()
+    {
+        string output = Addon.Start("menu PELVIVIO_FF_Storage_Out_BJS", "form", "click 1", "forms");
+
+        Assert.Contains("PELVIVIO_FF_Storage_Out_BJS_1", output);
+        Assert.DoesNotContain("(PELVIVIO_FF_Storage_Out_BJS) \"", output.Substring(output.IndexOf("> forms")));
+    }
+
     static string[] Concat(string[] first, params string[] then)
     {
         return System.Linq.Enumerable.ToArray(System.Linq.Enumerable.Concat(first, then));

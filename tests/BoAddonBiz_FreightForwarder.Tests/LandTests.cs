@@ -1,4 +1,5 @@
 using System;
+using System.Linq;
 using Xunit;
 
 /// <summary>Land transport (LN) and other business (OR) screens, started from their menus.</summary>
@@ -53,5 +54,120 @@ public class LandTests
         Assert.Equal("A", Addon.Value("SELECT U_Status FROM [@PELVIVIO_LN_OSOD] WHERE DocEntry = 1"));
         Assert.Equal(1600m, Convert.ToDecimal(Addon.Value("SELECT U_BillingWeight FROM [@PELVIVIO_LN_ODLG]")));
         Assert.Equal(12m, Convert.ToDecimal(Addon.Value("SELECT U_Volume FROM [@PELVIVIO_LN_DLG1]")));
+    }
+
+    const string Company = @"
+        INSERT INTO OHEM (empID, userId, firstName, lastName, jobTitle, dept, position) VALUES (1, 1, 'Li', 'Lei', 'Operator', 1, 1);
+        INSERT INTO OCRD (CardCode, CardName, CardType) VALUES ('C001', 'Acme', 'C');";
+
+    [Fact]
+    public void LandOperationSheetFromADelegationClosesItAndRecordsTheAirWaybillUsed()
+    {
+        Addon.StartWith(Company + @"
+            INSERT INTO [@PELVIVIO_LN_OSOD] (DocEntry, DocNum, U_Status, U_CardCode, U_CardName) VALUES (1, 1, 'A', 'C001', 'Acme');
+            INSERT INTO [@PELVIVIO_LN_ODLG] (DocEntry, DocNum, U_SerialNum, U_Status, U_CardCode, U_CardName, U_BaseEntry) VALUES (1, 1, 'LND1', 'R', 'C001', 'Acme', '1');
+            INSERT INTO [@PELVIVIO_LN_DLG1] (DocEntry, LineId, VisOrder, U_Quantity, U_GrossWeight, U_Volume) VALUES (1, 1, 0, 10, 1500.5, 12), (1, 2, 1, 4, 200, 1.5);
+            UPDATE ONNM SET AutoKey = 2 WHERE ObjectCode = 'PELVIVIO_LN_Delegate';
+            INSERT INTO [@PELVIVIO_FF_OAOD] (DocEntry, DocNum, U_OrderNumber, U_Status, U_UseCount) VALUES (1, 1, '12345678', 'P', 0);",
+            "menu PELVIVIO_LN_Delegate", "menu 1291", "click btn_copyto", "click 1",
+            "set 1000013 12345678", "click 1");
+
+        Assert.Equal("C001|PELVIVIO_LN_Delegate|LND1|14|1700.5", Addon.Value("SELECT U_CardCode || '|' || U_BaseType || '|' || U_BaseSerial || '|' || U_Quantity || '|' || U_GrossWeight FROM [@PELVIVIO_LN_OBNO]"));
+        Assert.Equal(2L, Addon.Value("SELECT COUNT(*) FROM [@PELVIVIO_LN_BNO1] WHERE DocEntry = 1"));
+        Assert.Equal("C|1", Addon.Value("SELECT U_Status || '|' || U_TargetEntry FROM [@PELVIVIO_LN_ODLG]"));
+        Assert.Equal("R", Addon.Value("SELECT U_Status FROM [@PELVIVIO_LN_OSOD]"));
+        Assert.Equal("12345678", Addon.Value("SELECT U_OrderNumber FROM [@PELVIVIO_FF_OAOU]"));
+        Assert.Equal(1m, Convert.ToDecimal(Addon.Value("SELECT U_UseCount FROM [@PELVIVIO_FF_OAOD]")));
+    }
+
+    [Fact]
+    public void LandOperationSheetWithOpenChargesIsNotVoided()
+    {
+        string output = Addon.StartWith(Company + @"
+            INSERT INTO [@PELVIVIO_LN_OBNO] (DocEntry, DocNum, U_Status, U_CardCode, U_CardName) VALUES (1, 1, 'P', 'C001', 'Acme');
+            UPDATE ONNM SET AutoKey = 2 WHERE ObjectCode = 'PELVIVIO_LN_BusinessOpera';
+            INSERT INTO ORDR (DocEntry, DocNum, CardCode, U_BoType, U_BoEntry) VALUES (1, 1, 'C001', 'L', '1');
+            INSERT INTO RDR1 (DocEntry, LineNum, ItemCode, Quantity, Price) VALUES (1, 0, 'FRT', 1, 100);",
+            "menu PELVIVIO_LN_BusinessOpera", "menu 1291", "select 7 D", "click 1");
+
+        Assert.Contains("此业务单有费用没有取消不能直接作废", output);
+        Assert.Equal("P", Addon.Value("SELECT U_Status FROM [@PELVIVIO_LN_OBNO]"));
+    }
+
+    [Fact]
+    public void OtherOperationSheetRefusesARepeatedHouseBillNumber()
+    {
+        string output = Addon.StartWith(Company + "INSERT INTO [@PELVIVIO_FF_BAMD] (Code, Name) VALUES ('FOB', 'Free on board');",
+            "menu PELVIVIO_OR_BusinessOpera", "menu 1282",
+            "choose 45 C001", "set SBL H100", "select cargo_72 FOB", "set cargo_12 5", "set cargo_8 80", "click 1",
+            "choose 45 C001", "set SBL H100", "click 1",
+            "set SBL H101", "click 1");
+
+        Assert.Contains("分单号不能重复，分单号'H100'已经存在", output);
+        Assert.Equal("H100,H101", Addon.Value("SELECT GROUP_CONCAT(U_SBLNumber) FROM [@PELVIVIO_OR_OBNO]"));
+        Assert.Equal("FOB|5|80", Addon.Value("SELECT U_Bargain || '|' || U_Quantity || '|' || U_GrossWeight FROM [@PELVIVIO_OR_OBNO] WHERE U_SBLNumber = 'H100'"));
+    }
+
+    /// <summary>A land job with two cargo lines and every step switched on; the steps open from its labels.</summary>
+    const string LandJob = Company + @"
+        INSERT INTO OCRD (CardCode, CardName, CardType) VALUES ('S002', 'Depot Co', 'S');
+        INSERT INTO OCRN (CurrCode, CurrName, DocCurrCod) VALUES ('USD', 'US dollar', 'USD');
+        INSERT INTO [@PELVIVIO_FF_OPCT] (Code, Name) VALUES ('BOX', 'Box'), ('PLT', 'Pallet');
+        INSERT INTO [@PELVIVIO_LN_OBNO] (DocEntry, DocNum, UserSign, U_SerialNum, U_Status, U_CardCode, U_CardName, U_MBLNumber, U_SBLNumber, U_ATA,
+            U_Quantity, U_GrossWeight, U_CargoValue, U_CargoValueUnit, U_IsPickup, U_IsInsure, U_IsCustoms, U_IsWarehouse, U_IsClearance)
+            VALUES (1, 1, 1, 'LN001', 'P', 'C001', 'Acme', 'M100', 'H100', '2026-03-25', 14, 1700.5, 23000, 'USD', 'Y', 'Y', 'Y', 'Y', 'Y');
+        INSERT INTO [@PELVIVIO_LN_BNO1] (DocEntry, LineId, VisOrder, U_CargoName, U_Quantity, U_GrossWeight, U_BillingWeight, U_Volume, U_PackForm)
+            VALUES (1, 1, 0, 'Machines', 10, 1500.5, 1600, 12, 'BOX'), (1, 2, 1, 'Spare parts', 4, 200, 250, 1.5, 'PLT');
+        INSERT INTO [@PELVIVIO_LN_BNO3] (DocEntry, LineId, VisOrder) VALUES (1, 1, 0);
+        INSERT INTO [@PELVIVIO_LN_BNO4] (DocEntry, LineId, VisOrder) VALUES (1, 1, 0);
+        UPDATE ONNM SET AutoKey = 2 WHERE ObjectCode = 'PELVIVIO_LN_BusinessOpera';";
+
+    static string RunStep(string label, params string[] commands)
+    {
+        string[] open = { "menu PELVIVIO_LN_BusinessOpera", "menu 1291", "click " + label };
+        return Addon.StartWith(LandJob, open.Concat(commands).ToArray());
+    }
+
+    [Fact]
+    public void LandPickupCopiesTheChosenCargoLine()
+    {
+        RunStep("btn_opup", "select 1000007 2", "click 1");
+
+        Assert.Equal("1|2|4|250|PLT", Addon.Value("SELECT U_BaseEntry || '|' || U_BaseLine || '|' || U_CargoQuantity || '|' || U_Weight || '|' || U_PackagedForm FROM [@PELVIVIO_LN_OPUP]"));
+    }
+
+    [Fact]
+    public void LandInsuranceAddsThePremiumToTheCargoValue()
+    {
+        RunStep("btn_oisu", "set 52 10", "click 1");
+
+        Assert.Equal("23000|USD|25300", Addon.Value("SELECT U_CargoValue || '|' || U_Currency || '|' || U_AmountInsured FROM [@PELVIVIO_LN_OISU]"));
+    }
+
+    [Fact]
+    public void LandStorageTakesOnlyASupplierForItsCargoLine()
+    {
+        string output = RunStep("btn_ostg", "set CargoName Machines", "set Quantity 10", "choose DelCode C001", "choose DelCode S002", "click 1");
+
+        Assert.Contains("No matching records found in OCRD", output);
+        Assert.Equal("1|Machines|10|S002|Depot Co", Addon.Value("SELECT T0.U_BaseEntry || '|' || U_CargoName || '|' || U_Quantity || '|' || U_DelCode || '|' || U_delName FROM [@PELVIVIO_LN_OSTG] T0 JOIN [@PELVIVIO_LN_STG1] T1 ON T0.DocEntry = T1.DocEntry"));
+    }
+
+    [Fact]
+    public void LandDeclarationCopiesTheJobAndTotalsItsGoodsLines()
+    {
+        RunStep("btn_oact", "cell mtx_0 col_15 1 2.5", "cell mtx_0 col_15 2 100", "click 1");
+
+        Assert.Equal("M100|H100|14|1700.5", Addon.Value("SELECT U_MainBill || '|' || U_SplitBill || '|' || U_TotalNumber || '|' || U_TotalWeight FROM [@PELVIVIO_LN_OATC]"));
+        Assert.Equal("Machines|25,Spare parts|400", Addon.Value("SELECT GROUP_CONCAT(U_ProductName || '|' || U_LineTotal) FROM [@PELVIVIO_LN_ATC1]"));
+    }
+
+    [Fact]
+    public void LandClearanceIsDueFourteenDaysAfterArrival()
+    {
+        RunStep("btn_octc", "click 1");
+
+        Assert.Equal(new DateTime(2026, 4, 8), Convert.ToDateTime(Addon.Value("SELECT U_LagDeclarationDate FROM [@PELVIVIO_LN_OCTC]")));
+        Assert.Equal(2L, Addon.Value("SELECT COUNT(*) FROM [@PELVIVIO_LN_CTC1]"));
     }
 }

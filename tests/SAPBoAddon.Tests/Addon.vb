@@ -6,8 +6,8 @@ Imports SqlServer
 
 ''' <summary>
 ''' The add-on started as the README starts it: a start folder holding the add-on, a new company
-''' database with the schema of 001 installed by Transform and two users (manager, who is logged on,
-''' and clerk), and the client's commands on standard input.
+''' database with the schema of 001 installed by Transform and the users clerk and gone (locked) beside
+''' the company's manager, who is logged on, and the client's commands on standard input.
 ''' </summary>
 Public Module Addon
     Private ReadOnly Bin As String = AppDomain.CurrentDomain.BaseDirectory
@@ -65,11 +65,11 @@ Public Module Addon
             xml.Save(Path.Combine(Folder, config))
         Next
         Dim s = Path.GetFullPath(Path.Combine(Bin, "../../../../../001_BoAddonBizFreightForwarder/src/BoAddonBiz_FreightForwarder/Schema"))
-        For Each job In {"tables Tables.xml", "objects Objects.xml"}
+        For Each job In {"tables Tables.xml", "objects Objects.xml", "procedures Procedures.sql"}
             Dim words = job.Split(" "c)
             Run("Transform.exe", words(0) & " """ & Path.Combine(s, words(1)) & """", "")
         Next
-        Value("INSERT INTO OUSR (USERID, USER_CODE, U_NAME, Locked) VALUES (1, 'manager', 'Manager', 'N'), (2, 'clerk', 'Clerk', 'N'), (3, 'gone', 'Gone', 'Y')", Schema)
+        Value("INSERT INTO OUSR (USERID, USER_CODE, U_NAME, Locked) VALUES (2, 'clerk', 'Clerk', 'N'), (3, 'gone', 'Gone', 'Y')", Schema)
         Dim addonConfig As New XmlDocument
         addonConfig.Load(Path.Combine(Folder, "SAPBoAddon.exe.config"))
         CType(addonConfig.SelectSingleNode("//appSettings/add[@key='CompanyDatabase']"), XmlElement).SetAttribute("value", Database)

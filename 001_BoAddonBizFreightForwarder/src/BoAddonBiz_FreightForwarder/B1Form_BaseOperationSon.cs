@@ -300,7 +300,7 @@ namespace BoAddonBiz_FreightForwarder
             }
 
             //复制数据
-            Utils.CopyDBDS(dFather, dTarget, null, null, null, true);
+            Utils.CopyDBDS(dFather, dTarget, new Dictionary<string, object> { { "DocEntry", dTarget.GetValue("DocEntry", 0) } }, null, null, true);
 
             CurrentForm.DataSources.DBDataSources.Item(ThisTableName).SetValue("U_BaseEntry", 0, dFather.GetValue("DocEntry", 0).Trim());
             CurrentForm.DataSources.DBDataSources.Item(ThisTableName).SetValue("U_BaseSerial", 0, dFather.GetValue("U_SerialNum", 0).Trim());

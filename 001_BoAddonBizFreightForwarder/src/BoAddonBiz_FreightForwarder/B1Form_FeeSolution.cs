@@ -111,6 +111,7 @@ namespace BoAddonBiz_FreightForwarder
                 if (pVal.ItemUID == "mtx_1" && pVal.MenuUID == "1292")
                 {
                     B1Assistant.Matrix.AutoAddNewLine(CurrentForm, "mtx_1", "col_f", "@PELVIVIO_FF_FEE1", -1);
+                    BubbleEvent = false;
                 }
                 if (pVal.ItemUID == "mtx_1" && pVal.MenuUID == "1293")
                 {
@@ -123,6 +124,8 @@ namespace BoAddonBiz_FreightForwarder
                 if (pVal.ItemUID == "mtx_2" && pVal.MenuUID == "1292")
                 {
                     AddRow();
+                    // The row is added here only, not again by the platform.
+                    BubbleEvent = false;
                 }
                 if (pVal.ItemUID == "mtx_2" && pVal.MenuUID == "1293")
                 {

@@ -1,19 +1,19 @@
 using SAPBoAddon;
 using SAPBoAddon.B1AddonBase;
-using SAPBoAddon.EntityBase;
+using B1Assistant = SAPBoAddon.B1Assistant;
+using B1AddonBase = SAPBoAddon.B1AddonBase;
 using SAPbobsCOM;
 using SAPbouiCOM;
 using System;
 using System.Linq;
 using BoAddonBiz_FreightForwarder.BusinessBase;
-using SAPBoAddon.DIManagement;
 
 namespace BoAddonBiz_FreightForwarder
 {
     /// <summary>
     /// 运送保险
     /// </summary>
-    [BusinessBase.ControlB1Form(IsNew = true, FormType = "AVA_FF_Insure")]
+    [BusinessBase.ControlB1Form(IsNew = true, FormType = "PELVIVIO_FF_Insure")]
     public partial class B1Form_Insure : B1Form_BaseOperationSon
     {
         /// <summary>
@@ -54,7 +54,7 @@ namespace BoAddonBiz_FreightForwarder
         {
             get
             {
-                return "@AVA_FF_OISU";
+                return "@PELVIVIO_FF_OISU";
             }
         }
 
@@ -65,7 +65,7 @@ namespace BoAddonBiz_FreightForwarder
         {
             get
             {
-                return "AVA_FF_Insure";
+                return "PELVIVIO_FF_Insure";
             }
         }
 
@@ -105,7 +105,7 @@ namespace BoAddonBiz_FreightForwarder
         protected override void FormInfoSetting(B1FormSetting FormSetting)
         {
             FormSetting.FormType = ThisObjectCode;
-            FormSetting.FormFileName = "AVA_FF_InsureForm.srf";
+            FormSetting.FormFileName = "PELVIVIO_FF_InsureForm.srf";
 
             base.FormInfoSetting(FormSetting);
         }
@@ -129,11 +129,11 @@ namespace BoAddonBiz_FreightForwarder
             //保额
             SAPbouiCOM.DBDataSource SData = CurrentForm.DataSources.DBDataSources.Item(ThisTableName);
             //提单表的头部
-            SAPbouiCOM.DBDataSource PData = ParentForm.DataSources.DBDataSources.Item("@AVA_FF_OBNO");
+            SAPbouiCOM.DBDataSource PData = ParentForm.DataSources.DBDataSources.Item("@PELVIVIO_FF_OBNO");
             //提单头部的货值
             decimal docPriceValue = Convert.ToDecimal(PData.GetValue("U_CargoValue", PData.Offset));
             //提单头部的货值币种
-            string docCurrencyValue = ParentForm.DataSources.DBDataSources.Item("@AVA_FF_OBNO").GetValue("U_CargoValueUnit", 0).ToString().Trim();
+            string docCurrencyValue = ParentForm.DataSources.DBDataSources.Item("@PELVIVIO_FF_OBNO").GetValue("U_CargoValueUnit", 0).ToString().Trim();
 
             // The bill's cargo value is copied only when this record has no insured value yet, so
             // an amount already saved or typed in is never overwritten; a zero or negative cargo
@@ -168,7 +168,7 @@ namespace BoAddonBiz_FreightForwarder
         private void TotalCargoValue(B1FormInitializePar InitPar)
         {
             string ParentFormKId = SBOAddonBase.Forms.Item(InitPar.FatherFormUID.Split(';')[0]).DataSources.UserDataSources.Item("ParentUID").Value.ToString().Trim();
-            SAPbouiCOM.DBDataSource ChildData = SBOAddonBase.Forms.Item(ParentFormKId).DataSources.DBDataSources.Item("@AVA_FF_BNO1");//提单明细
+            SAPbouiCOM.DBDataSource ChildData = SBOAddonBase.Forms.Item(ParentFormKId).DataSources.DBDataSources.Item("@PELVIVIO_FF_BNO1");//提单明细
             SAPbouiCOM.ComboBox combox = CurrentForm.Items.Item("54").Specific;
             decimal cargoValue = 0; //总金额
             // Size covers all rows of the detail data source, so the total includes every line

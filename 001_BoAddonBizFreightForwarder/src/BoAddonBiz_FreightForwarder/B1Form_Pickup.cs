@@ -87,7 +87,7 @@ namespace BoAddonBiz_FreightForwarder
             Utils.InitialItemComboBox(SBOCompany, CurrentForm.Items.Item("95"), "Code", "Name", "@PELVIVIO_FF_OPCT", "Code");
             base.InitializeForm(InitPar);
             //重量默认0
-            CurrentForm.DataSources.DBDataSources.Item(ThisTableName).SetValue("U_Weight", 0, "0");
+            if (CurrentForm.Mode == BoFormMode.fm_ADD_MODE) CurrentForm.DataSources.DBDataSources.Item(ThisTableName).SetValue("U_Weight", 0, "0");
             //找到主UID
             string FatherUid = InitPar.FatherFormUID.Split(';')[0];
             SAPbouiCOM.Form SubFatherForm = SBOApp.Forms.Item(FatherUid);
@@ -110,7 +110,7 @@ namespace BoAddonBiz_FreightForwarder
             }
             // With at least one cargo line, preselect the first and copy its data in. With none,
             // the cargo fields keep their defaults, including U_Weight set to 0.
-            if(cmbBox.ValidValues.Count>0)
+            if(cmbBox.ValidValues.Count>0 && CurrentForm.Mode == BoFormMode.fm_ADD_MODE)
             {
                 cmbBox.Select(0, BoSearchKey.psk_Index);
                 SelectCargo();

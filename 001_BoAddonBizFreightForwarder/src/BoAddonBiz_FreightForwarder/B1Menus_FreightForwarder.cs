@@ -51,6 +51,7 @@ namespace BoAddonBiz_FreightForwarder
             Item(B1MenuTypes.ado_PELVIVIO_SE_SalesOrder, "销售订单", B1MenuTypes.ado_PELVIVIO_SE_OrderMain);
             Item(B1MenuTypes.ado_PELVIVIO_SE_Delegate, "委办单", B1MenuTypes.ado_PELVIVIO_SE_OrderMain);
             Item(B1MenuTypes.ado_PELVIVIO_SE_BusinessOpera, "业务", B1MenuTypes.ado_PELVIVIO_SE_OrderMain);
+            Item(B1FormTypes.ado_PELVIVIO_SE_Container, "集装箱号", B1MenuTypes.ado_PELVIVIO_SE_OrderMain);
             Popup(B1MenuTypes.ado_PELVIVIO_LN_OrderMain, "国际运输贸易订单", Top);
             Item(B1MenuTypes.ado_PELVIVIO_LN_Quote, "报价单", B1MenuTypes.ado_PELVIVIO_LN_OrderMain);
             Item(B1MenuTypes.ado_PELVIVIO_LN_SalesOrder, "销售订单", B1MenuTypes.ado_PELVIVIO_LN_OrderMain);
@@ -103,6 +104,8 @@ namespace BoAddonBiz_FreightForwarder
             if (pVal.BeforeAction) return;
             if (pVal.MenuUID.EndsWith("Find"))
                 ShowForm(B1MenuTypes.ado_PELVIVIO_Find, B1Form_Find.ShowForm(null, pVal.MenuUID));
+            else if (pVal.MenuUID.StartsWith(B1FormTypes.ado_PELVIVIO_BillDraft + "_"))   // A/R or A/P side of the bill screen
+                ShowForm(B1FormTypes.ado_PELVIVIO_BillDraft, new B1FormInitializePar { KeyValue = pVal.MenuUID });
             else
                 ShowForm(pVal.MenuUID);
         }

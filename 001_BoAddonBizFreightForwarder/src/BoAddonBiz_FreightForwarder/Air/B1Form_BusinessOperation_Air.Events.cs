@@ -16,6 +16,11 @@ namespace BoAddonBiz_FreightForwarder.Air
             {
                 SetTransit();
             }
+            //转运：以本单为来源新建转运业务单
+            if (!pVal.BeforeAction && pVal.EventType == BoEventTypes.et_ITEM_PRESSED && pVal.ItemUID == "x-GoOn")
+            {
+                ShowForm(CurrentForm.TypeEx, CurrentForm.UniqueID);
+            }
         }
 
         void B1Form_BusinessOperation_Air_frm_FormDataEvent(B1AddonBase.B1BusinessObjectInfo BusinessObjectInfo, ref bool BubbleEvent)

@@ -4,6 +4,7 @@ using SAPbouiCOM;
 using SAPBoAddon;
 using SAPbobsCOM;
 using System.Data;
+using B1AddonBase = SAPBoAddon.B1AddonBase;
 
 namespace BoAddonBiz_FreightForwarder.Approval
 {
@@ -11,8 +12,8 @@ namespace BoAddonBiz_FreightForwarder.Approval
     {
         public B1Form_ApprovalStages()
         {
-            frm_ItemEvent += new B1ItemEventEventHandler(B1Form_ApprovalStages_frm_ItemEvent);
-            frm_MenuEvent += new B1MenuEventEventHandler(B1Form_ApprovalStages_frm_MenuEvent);
+            frm_ItemEvent += new IB1FormEvents.B1ItemEventEventHandler(B1Form_ApprovalStages_frm_ItemEvent);
+            frm_MenuEvent += new IB1FormEvents.B1MenuEventEventHandler(B1Form_ApprovalStages_frm_MenuEvent);
 
         }
         protected override bool BeforeSaveCheckFormData()
@@ -23,7 +24,7 @@ namespace BoAddonBiz_FreightForwarder.Approval
         {
             switch (frmEditMode)
             {
-                case frmItemEditMode.EditMode_Edit:
+                case frmItemEditMode.fe_BrowseMode:
                     // Entering edit mode appends an empty line so the user can keep adding rows;
                     // empty lines are dropped on save because BeforeSaveDeleteNoValueLine is true.
                     this.Matrix_AutoAddLine();
@@ -34,8 +35,8 @@ namespace BoAddonBiz_FreightForwarder.Approval
         }
         protected override void FormInfoSetting(B1FormSetting FormSetting)
         {
-            this.FormSetting.FormType = "AVA_ApprovalStages";
-            this.FormSetting.FormFileName = "AVA_ApprovalStagesForm.srf";
+            this.FormSetting.FormType = "PELVIVIO_ApprovalStages";
+            this.FormSetting.FormFileName = "PELVIVIO_ApprovalStagesForm.srf";
             // Numbering comes from ONNM in SaveBeforeCheck rather than from the framework.
             FormSetting.AutoGetObjectNextNumber = false;
             FormSetting.MatrixSetting.MtxUID = "mtx_0";//动态matrix必填
@@ -47,7 +48,7 @@ namespace BoAddonBiz_FreightForwarder.Approval
             FormSetting.MatrixSetting.TableKeyField = "LineId";
             FormSetting.MatrixSetting.TableVisOrder = "LineId";
             FormSetting.MatrixSetting.PrimaryLineCol = "col_f";
-            FormSetting.MatrixSetting.TableName = "@AVA_WST1";
+            FormSetting.MatrixSetting.TableName = "@PELVIVIO_WST1";
             FormSetting.MatrixSetting.Add();
         }
         protected override void InitializeForm(B1FormInitializePar InitPar)
@@ -67,7 +68,7 @@ namespace BoAddonBiz_FreightForwarder.Approval
         private void SaveBeforeCheck(string FormUID, ref bool BubbleEvent)
         {
             Form form = SBOApp.Forms.Item(FormUID);
-            DBDataSource oHeader = form.DataSources.DBDataSources.Item("@AVA_OWST");
+            DBDataSource oHeader = form.DataSources.DBDataSources.Item("@PELVIVIO_OWST");
             Recordset oRst = (Recordset)(SBOCompany.GetBusinessObject(BoObjectTypes.BoRecordset));
             string strVal = string.Empty;
 
@@ -93,7 +94,7 @@ namespace BoAddonBiz_FreightForwarder.Approval
             {
                 // The uniqueness check runs only in add mode, so renaming an existing stage to a
                 // name that is already taken is not caught here.
-                oRst.DoQuery("SELECT COUNT(1) FROM [@AVA_OWST] Where U_AppCode='" + strVal.Replace("'", "''") + "'");
+                oRst.DoQuery("SELECT COUNT(1) FROM [@PELVIVIO_OWST] Where U_AppCode='" + strVal.Replace("'", "''") + "'");
                 if (oRst.Fields.Item(0).Value > 0)
                 {
                     BubbleEvent = false;
@@ -104,7 +105,7 @@ namespace BoAddonBiz_FreightForwarder.Approval
 
 
             //设置单号
-            oRst.DoQuery(@"SELECT Autokey FROM ONNM  Where ObjectCode = 'AVA_ApprovalStages'");
+            oRst.DoQuery(@"SELECT Autokey FROM ONNM  Where ObjectCode = 'PELVIVIO_ApprovalStages'");
             oHeader.SetValue("Code", oHeader.Offset, oRst.Fields.Item("Autokey").Value);
             oHeader.SetValue("Name", oHeader.Offset, oRst.Fields.Item("Autokey").Value);
 
@@ -134,10 +135,10 @@ namespace BoAddonBiz_FreightForwarder.Approval
         private void Delete(ref bool BubbleEvent)
         {
             Recordset oRst = (Recordset)(SBOCompany.GetBusinessObject(BoObjectTypes.BoRecordset));
-            // Item "4" holds the stage's U_AppCode; if any approval template line in @AVA_WTM2
+            // Item "4" holds the stage's U_AppCode; if any approval template line in @PELVIVIO_WTM2
             // references it, the delete is cancelled. Quotes are doubled so a name containing '
             // stays inside the SQL literal.
-            oRst.DoQuery("select COUNT(U_AppCode) from [@AVA_WTM2] Where U_AppCode = '" + SAPBoAddon.B1Assistant.Item.GetValue(CurrentForm, "4").ToString().Replace("'", "''") + "'");
+            oRst.DoQuery("select COUNT(U_WstCode) from [@PELVIVIO_WTM2] Where U_WstCode = '" + SAPBoAddon.B1Assistant.Item.GetValue(CurrentForm, "4").ToString().Replace("'", "''") + "'");
 
             if (oRst.Fields.Item(0).Value > 0)
             {

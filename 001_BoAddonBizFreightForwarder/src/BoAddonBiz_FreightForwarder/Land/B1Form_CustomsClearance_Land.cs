@@ -9,7 +9,7 @@ namespace BoAddonBiz_FreightForwarder.Land
     /// <summary>
     ///  錄入陸運或空運進口清關時的表單
     /// </summary>
-    [ControlB1Form(IsNew = true, FormType = "AVA_LN_Clearance")]
+    [ControlB1Form(IsNew = true, FormType = "PELVIVIO_LN_Clearance")]
     public partial class B1Form_CustomsClearance_Land : B1Form_BaseOperationSon
     {
         /// <summary>
@@ -25,12 +25,12 @@ namespace BoAddonBiz_FreightForwarder.Land
         /// <summary>
         /// 該訂單中的主表名稱
         /// </summary>
-        public override string ThisTableName { get { return "@AVA_LN_OCTC"; } }
+        public override string ThisTableName { get { return "@PELVIVIO_LN_OCTC"; } }
 
         /// <summary>
         /// 訂單中的子表名稱
         /// </summary>
-        public override string ThisSubTableName { get { return "@AVA_LN_CTC1"; } }
+        public override string ThisSubTableName { get { return "@PELVIVIO_LN_CTC1"; } }
 
         /// <summary>
         /// 訂單中的第二級子表名稱
@@ -40,7 +40,7 @@ namespace BoAddonBiz_FreightForwarder.Land
         /// <summary>
         /// 該訂單的編碼編號
         /// </summary>
-        public override string ThisObjectCode { get { return "AVA_LN_Clearance"; } }
+        public override string ThisObjectCode { get { return "PELVIVIO_LN_Clearance"; } }
 
         /// <summary>
         /// Holds the UID of the shipment form reached through the parent form's ParentUID, set only
@@ -61,8 +61,8 @@ namespace BoAddonBiz_FreightForwarder.Land
         /// <param name="FormSetting"></param>
         protected override void FormInfoSetting(B1FormSetting FormSetting)
         {
-            FormSetting.FormType = "AVA_LN_Clearance"; //與B1FormBase中的屬性FormType相同
-            FormSetting.FormFileName = "AVA_LN_CustomsClearanceForm.srf"; //這部分表示表單文件的名稱
+            FormSetting.FormType = "PELVIVIO_LN_Clearance"; //與B1FormBase中的屬性FormType相同
+            FormSetting.FormFileName = "PELVIVIO_LN_CustomsClearanceForm.srf"; //這部分表示表單文件的名稱
             FormSetting.AutoGetObjectNextNumber = true;  // 表示單號為自動生成。
 
             //當前表單中是否有格子，所有的含有子表的表單都需添加如下的格子信息。
@@ -78,7 +78,7 @@ namespace BoAddonBiz_FreightForwarder.Land
             FormSetting.MatrixSetting.TableKeyField = "LineId"; //表示子表中最小粒度字段對應的字段名稱
             FormSetting.MatrixSetting.TableVisOrder = "VisOrder"; //表示子表中記錄行號的字段名稱
             FormSetting.MatrixSetting.PrimaryLineCol = "col_f"; //這是格子上對應子表TableKeyField的對應列
-            FormSetting.MatrixSetting.TableName = "@AVA_LN_CTC1"; //子表的名稱
+            FormSetting.MatrixSetting.TableName = "@PELVIVIO_LN_CTC1"; //子表的名稱
 
             // Registers the matrix settings configured above, so every MatrixSetting value has to
             // be assigned before this call and before the base call below.
@@ -94,22 +94,22 @@ namespace BoAddonBiz_FreightForwarder.Land
         {
             Utils.InitialItemComboBox(SBOCompany, CurrentForm.Items.Item("57"), "DocCurrCod", "CurrName", "OCRN", "DocCurrCod");
             //運輸條款
-            Utils.InitialItemComboBox(SBOCompany, CurrentForm.Items.Item("75"), "Code", "Name", "@AVA_FF_OTRM", "Code");
+            Utils.InitialItemComboBox(SBOCompany, CurrentForm.Items.Item("75"), "Code", "Name", "@PELVIVIO_FF_OTRM", "Code");
             //進出口貿易方式
-            Utils.InitialItemComboBox(SBOCompany, CurrentForm.Items.Item("77"), "Code", "Name", "@AVA_FF_BAMD", "Code");
+            Utils.InitialItemComboBox(SBOCompany, CurrentForm.Items.Item("77"), "Code", "Name", "@PELVIVIO_FF_BAMD", "Code");
             //集裝箱包裝方式
-            Utils.InitialItemComboBox(SBOCompany, CurrentForm.Items.Item("69"), "Code", "Name", "@AVA_FF_PAMD", "Code");
+            Utils.InitialItemComboBox(SBOCompany, CurrentForm.Items.Item("69"), "Code", "Name", "@PELVIVIO_FF_PAMD", "Code");
             //規費類型
-            Utils.InitialItemComboBox(SBOCompany, CurrentForm.Items.Item("879"), "Code", "Name", "@AVA_FF_QTRT", "Code");
+            Utils.InitialItemComboBox(SBOCompany, CurrentForm.Items.Item("879"), "Code", "Name", "@PELVIVIO_FF_QTRT", "Code");
             //稅款支付方式
-            Utils.InitialItemComboBox(SBOCompany, CurrentForm.Items.Item("885"), "Code", "Name", "@AVA_FF_OSTM", "Code");
+            Utils.InitialItemComboBox(SBOCompany, CurrentForm.Items.Item("885"), "Code", "Name", "@PELVIVIO_FF_OSTM", "Code");
             //完稅價格
             ((SAPbouiCOM.Matrix)CurrentForm.Items.Item("mtx_0").Specific).AutoResizeColumns();
 
             // Matrix combo lists are filled before base.InitializeForm and the line loading below,
             // so copied rows show their values in these columns.
-            Utils.InitialMatrixComboBox(SBOCompany, CurrentForm.Items.Item("mtx_0").Specific, "col_20", "Code", "Name", "@AVA_FF_OSUC");
-            Utils.InitialMatrixComboBox(SBOCompany, CurrentForm.Items.Item("mtx_0").Specific, "col_16", "Code", "Name", "@AVA_FF_OPRI");
+            Utils.InitialMatrixComboBox(SBOCompany, CurrentForm.Items.Item("mtx_0").Specific, "col_20", "Code", "Name", "@PELVIVIO_FF_OSUC");
+            Utils.InitialMatrixComboBox(SBOCompany, CurrentForm.Items.Item("mtx_0").Specific, "col_16", "Code", "Name", "@PELVIVIO_FF_OPRI");
 
 
             base.InitializeForm(InitPar);
@@ -121,21 +121,21 @@ namespace BoAddonBiz_FreightForwarder.Land
             {
                 // FatherFormUID can hold several UIDs separated by ';' and only the first is the
                 // direct parent; that parent's ParentUID in turn names the shipment form holding
-                // @AVA_LN_OBNO.
+                // @PELVIVIO_LN_OBNO.
                 SAPbouiCOM.Form FatherForm = SBOApp.Forms.Item(InitPar.FatherFormUID.Split(';')[0]);
                 FormUID_OBNO = FatherForm.DataSources.UserDataSources.Item("ParentUID").Value;
                 SAPbouiCOM.Form SonForm = SBOApp.Forms.Item(FatherForm.DataSources.UserDataSources.Item("ParentUID").Value);
 
 
-                SAPbouiCOM.DBDataSource sds = SonForm.DataSources.DBDataSources.Item("@AVA_LN_OBNO");
+                SAPbouiCOM.DBDataSource sds = SonForm.DataSources.DBDataSources.Item("@PELVIVIO_LN_OBNO");
                 SAPbouiCOM.DBDataSource threeds = CurrentForm.DataSources.DBDataSources.Item(ThisTableName);
 
                 // Values are copied only while adding, so reopening a saved clearance never
                 // overwrites its stored bill, cargo or line data.
                 if (CurrentForm.Mode == SAPbouiCOM.BoFormMode.fm_ADD_MODE)
                 {
-                    CurrentForm.DataSources.DBDataSources.Item("@AVA_LN_OCTC").SetValue("U_MainBill", 0, SonForm.DataSources.DBDataSources.Item("@AVA_LN_OBNO").GetValue("U_MBLNumber", 0));
-                    CurrentForm.DataSources.DBDataSources.Item("@AVA_LN_OCTC").SetValue("U_SplitBill", 0, SonForm.DataSources.DBDataSources.Item("@AVA_LN_OBNO").GetValue("U_SBLNumber", 0));
+                    CurrentForm.DataSources.DBDataSources.Item("@PELVIVIO_LN_OCTC").SetValue("U_MainBill", 0, SonForm.DataSources.DBDataSources.Item("@PELVIVIO_LN_OBNO").GetValue("U_MBLNumber", 0));
+                    CurrentForm.DataSources.DBDataSources.Item("@PELVIVIO_LN_OCTC").SetValue("U_SplitBill", 0, SonForm.DataSources.DBDataSources.Item("@PELVIVIO_LN_OBNO").GetValue("U_SBLNumber", 0));
                     Dictionary<string, string> MapFields = new Dictionary<string, string>();
                     MapFields.Add("U_TotalAmount", "U_CargoValue");
                     MapFields.Add("U_TotalNumber", "U_Quantity");
@@ -156,7 +156,7 @@ namespace BoAddonBiz_FreightForwarder.Land
                     // the same name need no entry.
                     Utils.CopyDBDS(sds, threeds, null, IgnoreFields, MapFields, true);
 
-                    SAPbouiCOM.DBDataSource fromSubds = SonForm.DataSources.DBDataSources.Item("@AVA_LN_BNO1");
+                    SAPbouiCOM.DBDataSource fromSubds = SonForm.DataSources.DBDataSources.Item("@PELVIVIO_LN_BNO1");
                     SAPbouiCOM.DBDataSource toSubds = CurrentForm.DataSources.DBDataSources.Item(ThisSubTableName);
                     {
                         Dictionary<string, string> MapSubFields = new Dictionary<string, string>();
@@ -197,7 +197,7 @@ namespace BoAddonBiz_FreightForwarder.Land
             // the shipment's arrival date.
             string FatherUID = SBOAddonBase.Forms.Item(InitPar.FatherFormUID.Split(';')[0]).UniqueID.ToString().Trim();
             FatherUID = SBOAddonBase.Forms.Item(FatherUID).DataSources.UserDataSources.Item("ParentUID").Value.ToString().Trim();
-            SAPbouiCOM.DBDataSource dsOBNO = SBOAddonBase.Forms.Item(FatherUID).DataSources.DBDataSources.Item("@AVA_LN_OBNO");
+            SAPbouiCOM.DBDataSource dsOBNO = SBOAddonBase.Forms.Item(FatherUID).DataSources.DBDataSources.Item("@PELVIVIO_LN_OBNO");
 
 
             string atadate = dsOBNO.GetValue("U_ATA", dsOBNO.Offset).Trim();

@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Data.SqlClient;
 using SAPbouiCOM;
 using SAPbobsCOM;
+using SAPBoAddon;
 
 namespace BoAddonBiz_FreightForwarder.Land
 {
@@ -10,7 +11,7 @@ namespace BoAddonBiz_FreightForwarder.Land
     /// 近洋报关单
     /// </summary>
     [BusinessBase.ControlB1Form(IsNew = true, FormType = "PELVIVIO_LN_ApplyCustoms")]
-    public partial class B1Form_Declaration_Land : BusinessBase.B1Form_BaseOperationSon
+    public partial class B1Form_Declaration_Land : B1Form_BaseOperationSon
     {
         #region override override
         public override string FatherField

@@ -4,7 +4,6 @@ using System.Linq;
 using SAPbobsCOM;
 using SAPbouiCOM;
 
-using SAPBOAddonStrict;
 using SAPBoAddon;
 
 using BoAddonBiz_FreightForwarder.BusinessBase;
@@ -100,8 +99,8 @@ namespace BoAddonBiz_FreightForwarder.Land
         #region 计算保险费和投保金额
         private void CalculationAmountInsured()
         {
-            string Insured_Ratio = SAPBoAddon.B1Assistant.Item.GetValue(CurrentForm, "52").Trim();
-            string AmountInsured = SAPBoAddon.B1Assistant.Item.GetValue(CurrentForm, "49").Trim();
+            string Insured_Ratio = SAPBoAddon.B1Assistant.Item.GetValue(CurrentForm, "52").ToString().Trim();
+            string AmountInsured = SAPBoAddon.B1Assistant.Item.GetValue(CurrentForm, "49").ToString().Trim();
             // Both the ratio and the amount must be filled; otherwise the result field keeps its
             // previous value.
             if (!string.IsNullOrEmpty(Insured_Ratio) && !string.IsNullOrEmpty(AmountInsured))

@@ -4,7 +4,6 @@ using System.Linq;
 using SAPbobsCOM;
 using SAPbouiCOM;
 
-using SAPBOAddonStrict;
 using SAPBoAddon;
 
 using BoAddonBiz_FreightForwarder.BusinessBase;

@@ -4,7 +4,7 @@ using SAPbouiCOM;
 using System.Data.SqlClient;
 using System.Data;
 using System.Windows.Forms;
-using SAPB1;
+using B1AddonBase = SAPBoAddon.B1AddonBase;
 using SAPBoAddon;
 using BoAddonBiz_FreightForwarder.BusinessBase;
 

@@ -13,7 +13,7 @@ namespace BoAddonBiz_FreightForwarder.ObjectFind
         void B1Form_ObjectFind_frm_ItemEvent(B1ItemEvent pVal, ref bool BubbleEvent)
         {
             if (pVal.BeforeAction) return;
-            if (pVal.EventType == BoEventTypes.et_CLICK && pVal.ItemUID == "Grid" && pVal.Row >= 0 && (pVal.ColUID == "IsFind" || pVal.ColUID == "IsDisplay"))
+            if (pVal.EventType == BoEventTypes.et_ITEM_PRESSED && pVal.ItemUID == "Grid" && pVal.Row >= 0 && (pVal.ColUID == "IsFind" || pVal.ColUID == "IsDisplay"))
             {
                 UIChanged(pVal.ItemUID, pVal.ColUID, pVal.Row);
             }

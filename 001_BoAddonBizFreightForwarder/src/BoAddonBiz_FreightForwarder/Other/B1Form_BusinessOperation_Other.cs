@@ -2,7 +2,6 @@ using SAPbobsCOM;
 using SAPbouiCOM;
 using System.Data.SqlClient;
 using System.Windows.Forms;
-using SAPB1;
 using SAPBoAddon;
 using BoAddonBiz_FreightForwarder.BusinessBase;
 namespace BoAddonBiz_FreightForwarder.Other
@@ -179,6 +178,19 @@ namespace BoAddonBiz_FreightForwarder.Other
             // item event handler.
             this.frm_ItemEvent += new IB1FormEvents.B1ItemEventEventHandler(B1Form_BusinessOperation_Air_frm_ItemEvent);
         }
+        private void B1Form_BusinessOperation_Air_frm_ItemEvent(SAPBoAddon.B1AddonBase.B1ItemEvent pVal, ref bool BubbleEvent)
+        {
+            // 分提单其他费付款方式改变后，预付/到付栏随之可编辑
+            if (pVal.BeforeAction || pVal.EventType != BoEventTypes.et_COMBO_SELECT || !string.IsNullOrEmpty(pVal.ColUID)) return;
+            if (CurrentForm.Items.Item(pVal.ItemUID).Type != BoFormItemTypes.it_COMBO_BOX) return;
+            DataBind bind = ((SAPbouiCOM.ComboBox)CurrentForm.Items.Item(pVal.ItemUID).Specific).DataBind;
+            if (bind.TableName == PELVIVIO_BNO4 && bind.Alias == "U_OtherPayMethod")
+            {
+                DBDataSource bno4 = CurrentForm.DataSources.DBDataSources.Item(PELVIVIO_BNO4);
+                SBLOtherPayChange(CurrentForm, bno4.GetValue("U_OtherPayMethod", bno4.Offset).Trim());
+            }
+        }
+
         protected override void FormInfoSetting(B1FormSetting FormSetting)
         {
 

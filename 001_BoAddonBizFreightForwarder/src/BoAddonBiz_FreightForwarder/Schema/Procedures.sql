@@ -98,7 +98,8 @@ END
 GO
 -- What a bill can be made of. 'AR'/'AP': a partner's open fee lines (sales/purchase order lines,
 -- @Sel 'F') and open deliveries/goods receipts (@Sel 'B'), or both ('A'), by partner name, date
--- range and currency. 'DR'/'DP': the lines of the A/R or A/P invoice draft @BillNo, chosen.
+-- range and currency. 'DR'/'DP': the lines of the A/R or A/P invoice draft @BillNo, chosen, with the order line or
+-- the delivery/goods receipt (one row) each is based on.
 CREATE PROCEDURE PELVIVIO_OpenBill @Type NVARCHAR(2), @CardName NVARCHAR(100), @StartDate NVARCHAR(30), @EndDate NVARCHAR(30),
     @Currency NVARCHAR(3), @Sel NVARCHAR(1), @BillNo NVARCHAR(20) = ''
 AS
@@ -130,9 +131,9 @@ BEGIN
             AND (ISNULL(@StartDate, '') = '' OR T0.DocDate >= CONVERT(DATETIME, @StartDate)) AND (ISNULL(@EndDate, '') = '' OR T0.DocDate <= CONVERT(DATETIME, @EndDate))
             AND (ISNULL(@Currency, '') = '' OR T1.Currency = @Currency)
     IF @Type IN ('DR', 'DP')
-        SELECT 'Y' Choose, N'费用' OrderType, T0.CardCode, T0.CardName, T0.DocEntry, T0.DocDate, T0.ObjType BaseType, T1.DocEntry BaseEntry, T1.LineNum BaseLine,
-            T1.ItemCode, T0.DocCur Currency, T1.LineTotal Total
+        SELECT 'Y' Choose, CASE WHEN T1.BaseType IN (15, 20) THEN CASE @Type WHEN 'DR' THEN N'交货' ELSE N'收货' END ELSE N'费用' END OrderType,
+            T0.CardCode, T0.CardName, T0.DocEntry, T0.DocDate, T1.BaseType, T1.BaseEntry, T1.BaseLine, T1.ItemCode, T0.DocCur Currency, T1.LineTotal Total
         FROM ODRF T0 INNER JOIN DRF1 T1 ON T0.DocEntry = T1.DocEntry
-        WHERE T0.DocEntry = @BillNo AND T0.ObjType = CASE @Type WHEN 'DR' THEN '13' ELSE '18' END
+        WHERE T0.DocEntry = @BillNo AND T0.ObjType = CASE @Type WHEN 'DR' THEN '13' ELSE '18' END AND (T1.BaseType NOT IN (15, 20) OR T1.BaseLine = 0)
 END
 GO

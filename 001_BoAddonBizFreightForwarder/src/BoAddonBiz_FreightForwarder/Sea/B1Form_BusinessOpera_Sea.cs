@@ -3,6 +3,8 @@ using System.Collections.Generic;
 using System.Linq;
 
 using SAPBoAddon;
+using SAPBoAddon.B1AddonBase;
+using B1Assistant = SAPBoAddon.B1Assistant;
 using SAPbobsCOM;
 using SAPbouiCOM;
 using System.Data;
@@ -215,15 +217,15 @@ namespace BoAddonBiz_FreightForwarder.Sea
 
             switch (frmEditMode)
             {
-                case frmItemEditMode.EditMode:
+                case frmItemEditMode.fe_BrowseMode:
 
                     // In edit mode the item "FCL" is clicked each time, so the form always enters
                     // editing with that item selected.
                     CurrentForm.Items.Item("FCL").Click(BoCellClickType.ct_Regular);
                     break;
-                case frmItemEditMode.ViewMode:
+                case frmItemEditMode.fe_FindMode:
                     break;
-                case frmItemEditMode.AddMode:
+                case frmItemEditMode.fe_AddMode:
                     break;
                 default:
                     break;
@@ -245,7 +247,7 @@ namespace BoAddonBiz_FreightForwarder.Sea
                         "Code", null,
                     "U_Type = N'Number' OR U_Type = N'Pack'", true, false, true
                         );
-            Marshal.FinalReleaseComObject(oitmRecordSet);
+            if (Marshal.IsComObject(oitmRecordSet)) Marshal.FinalReleaseComObject(oitmRecordSet);
             ((Matrix)CurrentForm.Items.Item("mtxService").Specific).LoadFromDataSource();
             // The container type is matched both by name and by numeric code, so "FCL" and "1"
             // behave the same; any other value, including empty, leaves U_ServiceType unchanged.

@@ -2,9 +2,8 @@ using SAPbobsCOM;
 using SAPbouiCOM;
 using SAPbouiCOM;
 using SAPBoAddon;
+using B1AddonBase = SAPBoAddon.B1AddonBase;
 using BoAddonBiz_FreightForwarder.BusinessBase;
-using BoAddonBiz_FreightForwarder.Models;
-using InfoAddon_FreightForwarder;
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -14,7 +13,7 @@ namespace BoAddonBiz_FreightForwarder.Sea
     {
         #region ininit事件
 
-        private void B1Form_CustomsClearance_frm_ChooseFormListEvent(B1AddonBase.B1ChooseFormListEvent pVal)
+        private void B1Form_CustomsClearance_frm_ChooseFormListEvent(B1AddonBase.B1ChooseFormList pVal, ref bool BubbleEvent)
         {
         }
 
@@ -137,7 +136,6 @@ namespace BoAddonBiz_FreightForwarder.Sea
                     Utils.CopyDBDS(btnoDBDataSource, octc1DBDataSource, null, null,sorowAliasDic, false);
 
                     var oQuery = (Recordset)SBOCompany.GetBusinessObject(BoObjectTypes.BoRecordset);
-                    var Value1 = BookForm.DataSources.DBDataSources.Item("@PELVIVIO_SE_OBKI").GetValue("DocEntry", 0).Trim();
                     int baseEntry;
                     // If U_BaseEntry is empty or not a number, baseEntry stays 0, the query
                     // returns no rows and the currency and contract fields are left as they are.

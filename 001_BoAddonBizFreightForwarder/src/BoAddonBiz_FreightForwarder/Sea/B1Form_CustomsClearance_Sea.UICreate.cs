@@ -1,8 +1,6 @@
 using SAPbouiCOM;
 using SAPbouiCOM;
 using BoAddonBiz_FreightForwarder.BusinessBase;
-using BoAddonBiz_FreightForwarder.Models;
-using InfoAddon_FreightForwarder;
 using SAPbouiCOM;
 namespace BoAddonBiz_FreightForwarder.Sea
 {

@@ -1,9 +1,6 @@
 using SAPbobsCOM;
 using SAPbouiCOM;
 using BoAddonBiz_FreightForwarder.BusinessBase;
-using BoAddonBiz_FreightForwarder.Models;
-using InfoAddon_FreightForwarder;
-using InfoAddon_FreightForwarder;
 using SAPbouiCOM;
 using SAPBoAddon;
 namespace BoAddonBiz_FreightForwarder.Sea

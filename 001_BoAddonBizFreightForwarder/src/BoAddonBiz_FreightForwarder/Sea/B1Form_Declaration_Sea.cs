@@ -4,14 +4,12 @@ using System.Linq;
 using System.Windows.Forms;
 using System.Data;
 using BoAddonBiz_FreightForwarder.BusinessBase;
-using BoAddonBiz_FreightForwarder.BusinessServices;
 
 using SAPbobsCOM;
 using SAPbouiCOM;
 
 using SAPBoAddon;
 using SAPBoAddon.B1AddonBase;
-using SAPBoAddon.B1FormEvent;
 
 namespace BoAddonBiz_FreightForwarder.Sea
 {

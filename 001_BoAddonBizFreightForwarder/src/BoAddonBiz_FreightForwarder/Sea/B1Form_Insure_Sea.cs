@@ -2,7 +2,7 @@ using System;
 using System.Linq;
 using SAPbouiCOM;
 using SAPBoAddon;
-using BoAddonBiz_FreightForwarder.ConstantVariable;
+using B1Assistant = SAPBoAddon.B1Assistant;
 using BoAddonBiz_FreightForwarder.BusinessBase;
 using MSforms = System.Windows.Forms;
 using System.Data;

@@ -6,7 +6,7 @@ using SAPbouiCOM;
 
 namespace BoAddonBiz_FreightForwarder.Sea
 {
-    [ControlB1Form(IsNew = true, FormType = "AVA_SE_Packing")]
+    [ControlB1Form(IsNew = true, FormType = "PELVIVIO_SE_Packing")]
     public partial class B1Form_Packing : B1Form_BaseOperationSon
     {
         private class Packing
@@ -29,19 +29,19 @@ namespace BoAddonBiz_FreightForwarder.Sea
         /// These names tie the base form to the packing header and its two line tables; they must
         /// match the tables behind the form file.
         /// </summary>
-        public override string ThisSubTableName => "@AVA_SE_PCK1";
-        public override string ThisSubTableName2 => "@AVA_SE_PCK2";
+        public override string ThisSubTableName => "@PELVIVIO_SE_PCK1";
+        public override string ThisSubTableName2 => "@PELVIVIO_SE_PCK2";
         public override string FatherField => "U_IsBox";
         public override string FatherUDS => "OPCK_UID";
-        public override string ThisTableName => "@AVA_SE_OPCK";
-        public override string ThisObjectCode => "AVA_SE_Packing";
+        public override string ThisTableName => "@PELVIVIO_SE_OPCK";
+        public override string ThisObjectCode => "PELVIVIO_SE_Packing";
         #endregion
 
         #region  表单预设置
         protected override void FormInfoSetting(B1FormSetting FormSetting)
         {
-            FormSetting.FormType = "AVA_SE_Packing";
-            FormSetting.FormFileName = "AVA_SE_PackingForm.srf";
+            FormSetting.FormType = "PELVIVIO_SE_Packing";
+            FormSetting.FormFileName = "PELVIVIO_SE_PackingForm.srf";
             // Type and form file are set before the base call, which may rely on them; the matrix
             // settings after it then apply to this form.
             base.FormInfoSetting(FormSetting);
@@ -61,7 +61,7 @@ namespace BoAddonBiz_FreightForwarder.Sea
             FormSetting.MatrixSetting.PrimaryLineCol = "col_f";
             // Must equal ThisSubTableName, the first line table, for the automatic line handling
             // to hit the right table.
-            FormSetting.MatrixSetting.TableName = "@AVA_SE_PCK1";
+            FormSetting.MatrixSetting.TableName = "@PELVIVIO_SE_PCK1";
             FormSetting.MatrixSetting.Add();
         }
         #endregion

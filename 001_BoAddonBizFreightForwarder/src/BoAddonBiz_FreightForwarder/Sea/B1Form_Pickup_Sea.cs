@@ -3,7 +3,6 @@ using System.Linq;
 using System.Windows.Forms;
 using SAPbouiCOM;
 using SAPbobsCOM;
-using BaseAddon;
 using BoAddonBiz_FreightForwarder.BusinessBase;
 using System.Text.RegularExpressions;
 

@@ -1,13 +1,12 @@
 using System;
 
-using BoAddonBiz_FreightForwarder.BusinessLogic;
 using BoAddonBiz_FreightForwarder.BusinessBase;
-using BoAddonBiz_FreightForwarder.Data;
 using SAPbouiCOM;
 using System.Windows.Forms;
 using SAPbobsCOM;
 using SAPBoAddon;
 using SAPBoAddon.B1AddonBase;
+using B1AddonBase = SAPBoAddon.B1AddonBase;
 namespace BoAddonBiz_FreightForwarder.Sea
 {[ControlB1Form(IsNew = true, FormType = "PELVIVIO_SE_Storage")]
   public partial class B1Form_Storage_Sea : B1Form_BaseOperationSon
@@ -78,7 +77,7 @@ namespace BoAddonBiz_FreightForwarder.Sea
             
             // Builds the CFL condition set through COM by class ID, then keeps only business
             // partners whose CardType is S, so the partner lookup lists suppliers alone.
-            var k = (SAPbouiCOM.Conditions)System.Activator.CreateInstance(System.Type.GetTypeFromCLSID(new System.Guid("2BF953B9-745C-4CFE-8337-094653DE508B")));
+            var k = new SAPbouiCOM.Conditions();
             var k1 = k.Add();
             k1.Alias = "CardType";
             k1.CondVal = "S";

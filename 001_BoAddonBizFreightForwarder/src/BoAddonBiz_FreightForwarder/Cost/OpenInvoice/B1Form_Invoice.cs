@@ -5,6 +5,9 @@ using SAPbouiCOM;
 using SAPbobsCOM;
 using System.Globalization;
 using SAPBoAddon.B1Assistant;
+using B1AddonBase = SAPBoAddon.B1AddonBase;
+using B1FormList = SAPBoAddon.B1FormList;
+using DBDataSource = SAPbouiCOM.DBDataSource;
 using BoAddonBiz_FreightForwarder.BusinessBase;
 
 
@@ -257,7 +260,7 @@ namespace BoAddonBiz_FreightForwarder.Cost.OpenInvoice
                 return;
             }
 
-            SAPbouiCOM.Form frmChild = SAPBoAddon.B1Assistant.Form.LoadToSBOApplciation(System.Windows.Forms.Application.StartupPath + @"\Form\PELVIVIO_InvoiceListForm.srf");
+            SAPbouiCOM.Form frmChild = SAPBoAddon.B1Assistant.Form.LoadToSBOApplciation(System.Windows.Forms.Application.StartupPath + @"\Form\PELVIVIO_InvoiceListForm.srf", "", true, -1);
             // Each form stores the other's UniqueID so the child list can write selected
             // statements back to this invoice.
             frmParent.DataSources.UserDataSources.Item("ChildUID").Value = frmChild.UniqueID;

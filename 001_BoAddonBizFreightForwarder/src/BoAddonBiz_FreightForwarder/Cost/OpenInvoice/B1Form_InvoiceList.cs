@@ -5,7 +5,6 @@ using SAPbouiCOM;
 
 
 using SAPBoAddon;
-using SAPBOAddonStrict;
 
 using BoAddonBiz_FreightForwarder.BusinessBase;
 
@@ -44,8 +43,8 @@ namespace BoAddonBiz_FreightForwarder.Cost.OpenInvoice
         {
             SBOApp.Forms.Item(FormUID);
             // Item 5 names the grid column to search and item 6 holds the value to match.
-            string FindField = SAPBoAddon.B1Assistant.Item.GetValue(FormUID, "5");
-            string FindVal = SAPBoAddon.B1Assistant.Item.GetValue(FormUID, "6");
+            string FindField = (string)SAPBoAddon.B1Assistant.Item.GetValue(FormUID, "5");
+            string FindVal = (string)SAPBoAddon.B1Assistant.Item.GetValue(FormUID, "6");
             // A blank or whitespace column choice falls back to searching by CardName.
             if (string.IsNullOrWhiteSpace(FindField))
             {

@@ -2,6 +2,7 @@ using System;
 using SAPbobsCOM;
 using SAPbouiCOM;
 using SAPBoAddon;
+using B1AddonBase = SAPBoAddon.B1AddonBase;
 
 namespace BoAddonBiz_FreightForwarder.Cost.OpenInvoice
 {

@@ -2,7 +2,6 @@ using System;
 using System.Linq;
 using SAPBoAddon.B1AddonBase;
 using SAPBoAddon;
-using BasisObject;
 using SAPbouiCOM;
 using SAPbobsCOM;
 using BoAddonBiz_FreightForwarder.BusinessBase;

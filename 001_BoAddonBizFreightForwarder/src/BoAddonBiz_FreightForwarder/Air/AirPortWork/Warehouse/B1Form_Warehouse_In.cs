@@ -219,7 +219,7 @@ namespace BoAddonBiz_FreightForwarder.Air.AirPortWork.Warehouse
             // still refers to the failed Add.
             if (SalesOrder.Add() != 0)
             {
-                System.Runtime.InteropServices.Marshal.FinalReleaseComObject(SalesOrder);
+                if (System.Runtime.InteropServices.Marshal.IsComObject(SalesOrder)) System.Runtime.InteropServices.Marshal.FinalReleaseComObject(SalesOrder);
                 string ex = string.Empty;
                 // Code -5002 gets an extra message naming the customer so the clerk knows to add
                 // the business partner first.
@@ -229,7 +229,7 @@ namespace BoAddonBiz_FreightForwarder.Air.AirPortWork.Warehouse
                 }
                 throw new Exception(ex + SBOCompany.GetLastErrorCode().ToString() + " -- " + SBOCompany.GetLastErrorDescription());
             }
-            System.Runtime.InteropServices.Marshal.FinalReleaseComObject(SalesOrder);
+            if (System.Runtime.InteropServices.Marshal.IsComObject(SalesOrder)) System.Runtime.InteropServices.Marshal.FinalReleaseComObject(SalesOrder);
 
             // GetNewObjectKey holds the DocEntry of the order just added; it has to be read before
             // any other object is added.
@@ -256,10 +256,10 @@ namespace BoAddonBiz_FreightForwarder.Air.AirPortWork.Warehouse
             }
             if (Delivery.Add() != 0)
             {
-                System.Runtime.InteropServices.Marshal.FinalReleaseComObject(Delivery);
+                if (System.Runtime.InteropServices.Marshal.IsComObject(Delivery)) System.Runtime.InteropServices.Marshal.FinalReleaseComObject(Delivery);
                 throw new Exception(SBOCompany.GetLastErrorCode().ToString() + " -- " + SBOCompany.GetLastErrorDescription());
             }
-            System.Runtime.InteropServices.Marshal.FinalReleaseComObject(Delivery);
+            if (System.Runtime.InteropServices.Marshal.IsComObject(Delivery)) System.Runtime.InteropServices.Marshal.FinalReleaseComObject(Delivery);
 
             return int.Parse(SBOCompany.GetNewObjectKey());
         }

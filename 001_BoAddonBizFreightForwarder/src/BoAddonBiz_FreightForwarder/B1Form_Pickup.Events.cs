@@ -1,0 +1,38 @@
+using SAPbouiCOM;
+using B1AddonBase = SAPBoAddon.B1AddonBase;
+
+namespace BoAddonBiz_FreightForwarder
+{
+    /// <summary>
+    /// 提货：窗体事件
+    /// </summary>
+    public partial class B1Form_Pickup
+    {
+        /// <summary>
+        /// 选另一条货物明细时带出该行货物
+        /// </summary>
+        void B1Form_Pickup_frm_ItemEvent(B1AddonBase.B1ItemEvent pVal, ref bool BubbleEvent)
+        {
+            if (!pVal.BeforeAction && pVal.EventType == BoEventTypes.et_COMBO_SELECT && pVal.ItemUID == "1000007")
+            {
+                SelectCargo();
+            }
+        }
+
+        /// <summary>
+        /// 提货的业务伙伴只选供应商
+        /// </summary>
+        void B1Form_Pickup_frm_ChooseFormListEvent(B1AddonBase.B1ChooseFormList pVal, ref bool BubbleEvent)
+        {
+            if (!pVal.BeforeAction) return;
+            ChooseFromList cfl = CurrentForm.ChooseFromLists.Item(pVal.ChooseFromListUID);
+            if (cfl.ObjectType != "2") return;
+            Conditions cons = new Conditions();
+            Condition con = cons.Add();
+            con.Alias = "CardType";
+            con.CondVal = "S";
+            con.Operation = BoConditionOperation.co_EQUAL;
+            cfl.SetConditions(cons);
+        }
+    }
+}
