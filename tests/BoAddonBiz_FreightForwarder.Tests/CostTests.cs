@@ -229,7 +229,7 @@ static class TaxService
         free.Start();
         int port = ((IPEndPoint)free.LocalEndpoint).Port;
         free.Stop();
-        var start = new ProcessStartInfo("mono", "\"" + Path.Combine(src, "bin", "AspNetHost.exe") + "\" \"" + folder + "\" " + port) { UseShellExecute = false, RedirectStandardOutput = true };
+        var start = new ProcessStartInfo("mono", "\"" + Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AspNetHost.exe") + "\" \"" + folder + "\" " + port) { UseShellExecute = false, RedirectStandardOutput = true };
         start.EnvironmentVariables["MONO_IOMAP"] = "all";
         using (Process host = Process.Start(start))
         {
