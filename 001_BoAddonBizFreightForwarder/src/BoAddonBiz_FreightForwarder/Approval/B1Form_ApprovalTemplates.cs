@@ -16,7 +16,7 @@ namespace BoAddonBiz_FreightForwarder.Approval
         {
             switch (frmEditMode)
             {
-                case frmItemEditMode.EditModeChangeAfterFormLoad:
+                case frmItemEditMode.fe_AddMode:
                     {
                         // The document type list is loaded after the form loads, and mtx_4 is
                         // hidden, though it is still bound to @PELVIVIO_WTM4 in the settings.
