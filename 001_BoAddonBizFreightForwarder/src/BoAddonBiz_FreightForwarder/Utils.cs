@@ -384,5 +384,45 @@ namespace BoAddonBiz_FreightForwarder
                     return null;
             }
         }
+    
+
+        /// <summary>
+        /// 上一条、下一条、清单: a document's line buttons (…Previous, …Next, …Survey) move its current line
+        /// of the table and show the counter; returns the new offset.
+        /// </summary>
+        public static int MoveLine(SAPbouiCOM.Form form, string itemUID, string table, int offset, string lineUds, string totalUds)
+        {
+            SAPbouiCOM.Application SBOApp = SAPBoAddon.B1Addon.b.SBOApp;
+            try
+            {
+                if (itemUID.EndsWith("Survey"))
+                {
+                    Survey(SBOApp, SAPBoAddon.B1Addon.b.SBOCompany, form.UniqueID, table);
+                    return offset;
+                }
+                offset = itemUID.EndsWith("Previous") ? Previous(SBOApp, form.UniqueID, table) : Next(SBOApp, form.UniqueID, table);
+                ShowDBDSNum(form, table, offset, lineUds, totalUds);
+            }
+            catch (Exception ex)
+            {
+                SBOApp.StatusBar.SetText(ex.Message, BoMessageTime.bmt_Short, BoStatusBarMessageType.smt_Warning);
+            }
+            return offset;
+        }
+
+        /// <summary>
+        /// 打开消息窗体，把当前单据转发给员工
+        /// </summary>
+        public static void SendDocument(SAPbouiCOM.Form form)
+        {
+            SAPBoAddon.B1FormInitializePar par = new SAPBoAddon.B1FormInitializePar();
+            par.FatherFormUID = form.UniqueID;
+            par.KeyValue = string.Empty;
+            par.CallType = SAPBoAddon.B1FormCallType.ct_FormItemCall;
+            SAPBoAddon.B1Addon.b.ShowForm("PELVIVIO_FF_Message", par);
+            SAPbouiCOM.Form message = SAPBoAddon.B1Addon.b.SBOApp.Forms.ActiveForm;
+            if (message != null && message.TypeEx == "PELVIVIO_FF_Message")
+                message.DataSources.UserDataSources.Item("ParentUID").Value = form.UniqueID;
+        }
     }
 }

@@ -77,22 +77,22 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
                     ShowForm("PELVIVIO_FF_CreateCost", CurrentForm.UniqueID);
                     return;
                 case "btn_Send":    //转发单据
-                    SendDocument();
+                    Utils.SendDocument(CurrentForm);
                     return;
                 case "CaPrevious":
                 case "CargoNext":
                 case "CarSurvey":
-                    CargoCurrentOffset = MoveLine(pVal.ItemUID, PELVIVIO_BNO1, CargoCurrentOffset, "CargoLine", "CargoTal");
+                    CargoCurrentOffset = Utils.MoveLine(CurrentForm, pVal.ItemUID, PELVIVIO_BNO1, CargoCurrentOffset, "CargoLine", "CargoTal");
                     return;
                 case "PtPrevious":
                 case "PortNext":
                 case "PrtSurvey":
-                    PortCurrentOffset = MoveLine(pVal.ItemUID, PELVIVIO_BNO2, PortCurrentOffset, "TnsLine", "TnsTal");
+                    PortCurrentOffset = Utils.MoveLine(CurrentForm, pVal.ItemUID, PELVIVIO_BNO2, PortCurrentOffset, "TnsLine", "TnsTal");
                     return;
                 case "FlPrevious":
                 case "FileNext":
                 case "FleSurvey":
-                    FileCurrentOffset = MoveLine(pVal.ItemUID, PELVIVIO_BNO5, FileCurrentOffset, "FileLine", "FileTal");
+                    FileCurrentOffset = Utils.MoveLine(CurrentForm, pVal.ItemUID, PELVIVIO_BNO5, FileCurrentOffset, "FileLine", "FileTal");
                     return;
             }
             //子单据：勾选框与按钮
@@ -301,44 +301,5 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
             SerialNumber.GetInstance().GetSerialNumberByProc(CurrentForm);
         }
 
-        /// <summary>
-        /// 上一条、下一条、清单
-        /// </summary>
-        private int MoveLine(string itemUID, string table, int offset, string lineUds, string totalUds)
-        {
-            try
-            {
-                if (itemUID.EndsWith("Survey"))
-                {
-                    Utils.Survey(SBOApp, SBOCompany, CurrentForm.UniqueID, table);
-                    return offset;
-                }
-                offset = itemUID.EndsWith("Previous") ? Utils.Previous(SBOApp, CurrentForm.UniqueID, table) : Utils.Next(SBOApp, CurrentForm.UniqueID, table);
-                Utils.ShowDBDSNum(CurrentForm, table, offset, lineUds, totalUds);
-            }
-            catch (Exception ex)
-            {
-                SBOApp.StatusBar.SetText(ex.Message, BoMessageTime.bmt_Short, BoStatusBarMessageType.smt_Warning);
-            }
-            return offset;
-        }
-
-        /// <summary>
-        /// 打开消息窗体，把当前单据转发给员工
-        /// </summary>
-        private void SendDocument()
-        {
-            string parentUID = CurrentForm.UniqueID;
-            B1FormInitializePar par = new B1FormInitializePar();
-            par.FatherFormUID = parentUID;
-            par.KeyValue = string.Empty;
-            par.CallType = B1FormCallType.ct_FormItemCall;
-            ShowForm("PELVIVIO_FF_Message", par);
-            SAPbouiCOM.Form message = SBOApp.Forms.ActiveForm;
-            if (message != null && message.TypeEx == "PELVIVIO_FF_Message")
-            {
-                message.DataSources.UserDataSources.Item("ParentUID").Value = parentUID;
-            }
-        }
     }
 }

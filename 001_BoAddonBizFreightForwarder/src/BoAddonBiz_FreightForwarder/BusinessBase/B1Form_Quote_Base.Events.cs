@@ -66,17 +66,17 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
                             CopyTo(Target_Delegate_Object);
                             break;
                         case "btn_Send":    //转发单据
-                            SendDocument();
+                            Utils.SendDocument(CurrentForm);
                             break;
                         case "QuPrevious":
                         case "QuoteNext":
                         case "QuoSurvey":
-                            CargoCurrentOffset = MoveLine(pVal.ItemUID, PELVIVIO_QOT3, CargoCurrentOffset, "CargoLine", "CargoTal");
+                            CargoCurrentOffset = Utils.MoveLine(CurrentForm, pVal.ItemUID, PELVIVIO_QOT3, CargoCurrentOffset, "CargoLine", "CargoTal");
                             break;
                         case "FlPrevious":
                         case "FileNext":
                         case "FleSurvey":
-                            FileCurrentOffset = MoveLine(pVal.ItemUID, PELVIVIO_QOT7, FileCurrentOffset, "FileLine", "FileTal");
+                            FileCurrentOffset = Utils.MoveLine(CurrentForm, pVal.ItemUID, PELVIVIO_QOT7, FileCurrentOffset, "FileLine", "FileTal");
                             break;
                     }
                     break;
@@ -123,46 +123,6 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
                 OQOT.SetValue("U_CntctCode", OQOT.Offset, contact.S_ContactPerson);
                 OQOT.SetValue("U_CntctPhone", OQOT.Offset, contact.S_Tel);
                 OQOT.SetValue("U_CntctFax", OQOT.Offset, contact.S_Fax);
-            }
-        }
-
-        /// <summary>
-        /// 上一条、下一条、清单
-        /// </summary>
-        private int MoveLine(string itemUID, string table, int offset, string lineUds, string totalUds)
-        {
-            try
-            {
-                if (itemUID.EndsWith("Survey"))
-                {
-                    Utils.Survey(SBOApp, SBOCompany, CurrentForm.UniqueID, table);
-                    return offset;
-                }
-                offset = itemUID.EndsWith("Previous") ? Utils.Previous(SBOApp, CurrentForm.UniqueID, table) : Utils.Next(SBOApp, CurrentForm.UniqueID, table);
-                Utils.ShowDBDSNum(CurrentForm, table, offset, lineUds, totalUds);
-            }
-            catch (Exception ex)
-            {
-                SBOApp.StatusBar.SetText(ex.Message, BoMessageTime.bmt_Short, BoStatusBarMessageType.smt_Warning);
-            }
-            return offset;
-        }
-
-        /// <summary>
-        /// 打开消息窗体，把当前单据转发给员工
-        /// </summary>
-        private void SendDocument()
-        {
-            string parentUID = CurrentForm.UniqueID;
-            B1FormInitializePar par = new B1FormInitializePar();
-            par.FatherFormUID = parentUID;
-            par.KeyValue = string.Empty;
-            par.CallType = B1FormCallType.ct_FormItemCall;
-            ShowForm("PELVIVIO_FF_Message", par);
-            SAPbouiCOM.Form message = SBOApp.Forms.ActiveForm;
-            if (message != null && message.TypeEx == "PELVIVIO_FF_Message")
-            {
-                message.DataSources.UserDataSources.Item("ParentUID").Value = parentUID;
             }
         }
 

@@ -33,22 +33,22 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
                             ShowSalesOrderListForm(CurrentForm);
                             break;
                         case "btn_Send":
-                            SendDocument();
+                            Utils.SendDocument(CurrentForm);
                             break;
                         case "CaPrevious":
                         case "CargoNext":
                         case "CarSurvey":
-                            CargoCurrentOffset = MoveLine(pVal.ItemUID, PELVIVIO_SOD1, CargoCurrentOffset, "CargoLine", "CargoTal");
+                            CargoCurrentOffset = Utils.MoveLine(CurrentForm, pVal.ItemUID, PELVIVIO_SOD1, CargoCurrentOffset, "CargoLine", "CargoTal");
                             break;
                         case "CoPrevious":
                         case "ComNext":
                         case "ComSurvey":
-                            CompanyCurrentOffset = MoveLine(pVal.ItemUID, PELVIVIO_SOD2, CompanyCurrentOffset, "ComLine", "ComTal");
+                            CompanyCurrentOffset = Utils.MoveLine(CurrentForm, pVal.ItemUID, PELVIVIO_SOD2, CompanyCurrentOffset, "ComLine", "ComTal");
                             break;
                         case "FlPrevious":
                         case "FileNext":
                         case "FleSurvey":
-                            FileCurrentOffset = MoveLine(pVal.ItemUID, PELVIVIO_SOD5, FileCurrentOffset, "FileLine", "FileTal");
+                            FileCurrentOffset = Utils.MoveLine(CurrentForm, pVal.ItemUID, PELVIVIO_SOD5, FileCurrentOffset, "FileLine", "FileTal");
                             break;
                     }
                     break;
@@ -95,44 +95,5 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
             }
         }
 
-        /// <summary>
-        /// 上一条、下一条、清单
-        /// </summary>
-        private int MoveLine(string itemUID, string table, int offset, string lineUds, string totalUds)
-        {
-            try
-            {
-                if (itemUID.EndsWith("Survey"))
-                {
-                    Utils.Survey(SBOApp, SBOCompany, CurrentForm.UniqueID, table);
-                    return offset;
-                }
-                offset = itemUID.EndsWith("Previous") ? Utils.Previous(SBOApp, CurrentForm.UniqueID, table) : Utils.Next(SBOApp, CurrentForm.UniqueID, table);
-                Utils.ShowDBDSNum(CurrentForm, table, offset, lineUds, totalUds);
-            }
-            catch (Exception ex)
-            {
-                SBOApp.StatusBar.SetText(ex.Message, BoMessageTime.bmt_Short, BoStatusBarMessageType.smt_Warning);
-            }
-            return offset;
-        }
-
-        /// <summary>
-        /// 打开消息窗体，把当前单据转发给员工
-        /// </summary>
-        private void SendDocument()
-        {
-            string parentUID = CurrentForm.UniqueID;
-            B1FormInitializePar par = new B1FormInitializePar();
-            par.FatherFormUID = parentUID;
-            par.KeyValue = string.Empty;
-            par.CallType = B1FormCallType.ct_FormItemCall;
-            ShowForm("PELVIVIO_FF_Message", par);
-            SAPbouiCOM.Form message = SBOApp.Forms.ActiveForm;
-            if (message != null && message.TypeEx == "PELVIVIO_FF_Message")
-            {
-                message.DataSources.UserDataSources.Item("ParentUID").Value = parentUID;
-            }
-        }
     }
 }
