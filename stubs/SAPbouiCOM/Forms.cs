@@ -452,11 +452,23 @@ namespace SAPbouiCOM
         public string Caption { get; set; }
         internal int Pane { get; set; }
 
-        /// <summary>Selects the folder: its form shows the folder's pane.</summary>
+        /// <summary>Selects the folder (the form's other unbound folders are no longer selected): its form shows the folder's pane.</summary>
         public void Select()
         {
+            if (Owner != null)
+                foreach (Item i in Owner.Form.Items)
+                {
+                    var other = i.Specific as Folder;
+                    if (other != null && other != this && !other.DataBind.DataBound) other.Slot.Value = other.ValOff;
+                }
             Slot.Value = ValOn;
             if (Owner != null && Pane > 0) Owner.Form.PaneLevel = Pane;
+        }
+
+        public bool Selected
+        {
+            get { return Slot.Value.TrimEnd() == ValOn; }
+            set { if (value) Select(); else if (Selected) Slot.Value = ValOff; }
         }
     }
 
