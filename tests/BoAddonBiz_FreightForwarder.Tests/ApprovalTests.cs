@@ -88,6 +88,7 @@ public class ApprovalTests
         Assert.Equal("R|1", Addon.Value("SELECT U_Status || '|' || U_Appraiser FROM [@PELVIVIO_SE_OQOT]"));
         Assert.Equal("C|2|Fine by me", Addon.Value("SELECT U_Status || '|' || U_AppStatus || '|' || U_Response FROM [@PELVIVIO_OWDD]"));
         Assert.Equal("审批通过|1", Addon.Value("SELECT Subject || '|' || b.UserSign FROM OALR a JOIN OAIB b ON b.AlertCode = a.Code WHERE a.Code = 2"));
+        Assert.Equal("1|Finance check|1|Fine by me", Addon.Value("SELECT COUNT(*) || '|' || IFNULL(MAX(U_WstCode),'-') || '|' || IFNULL(MAX(U_UserID),'-') || '|' || IFNULL(MAX(U_Response),'-') FROM [@PELVIVIO_WDD1]"));
     }
 
     [Fact]

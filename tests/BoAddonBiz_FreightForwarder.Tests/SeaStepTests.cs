@@ -108,4 +108,16 @@ public class SeaStepTests
         Assert.Equal("MBL-9|C002|Hamburg Imports|S001|Harbour Trucking", Addon.Value("SELECT U_MBLNumber || '|' || U_SBLReceiverCode || '|' || U_SBLReceiverName || '|' || U_SBLNotifierCode || '|' || U_SBLNotifierName FROM [@PELVIVIO_SE_OARP]"));
         Assert.Equal(new DateTime(2026, 12, 3), Convert.ToDateTime(Addon.Value("SELECT U_ATA FROM [@PELVIVIO_SE_OBNO] WHERE DocEntry = 1")));
     }
+
+    [Fact]
+    public void AnOnwardSheetIsMadeFromTheArrivalAndLinkedBack()
+    {
+        Addon.StartWith(Job + "UPDATE [@PELVIVIO_SE_OBNO] SET U_IsOnwardTransit = 'Y'; INSERT INTO [@PELVIVIO_FF_OMOT] (Code, Name) VALUES ('TT', 'Truck transit');"
+            + "UPDATE ONNM SET AutoKey = 2 WHERE ObjectCode = 'PELVIVIO_SE_BusinessOpera';",
+            "menu PELVIVIO_SE_BusinessOpera", "menu 1281", "set 3 1", "click 1", "click btn_oarp", "select x-57 TT", "click 1", "close",
+            "click btn_oarp", "click x-GoOn", "choose 45 C001", "set 1000013 MBL-2", "set SBL HBL-2", "click 1");
+
+        Assert.Equal("TT|PELVIVIO_SE_ArrivePort|1", Addon.Value("SELECT U_TransportType || '|' || U_BaseType || '|' || U_BaseEntry FROM [@PELVIVIO_SE_OBNO] WHERE DocEntry = 2"));
+        Assert.Equal("2|MBL-2", Addon.Value("SELECT U_TargetEntry || '|' || U_TargetMBLNum FROM [@PELVIVIO_SE_OARP]"));
+    }
 }

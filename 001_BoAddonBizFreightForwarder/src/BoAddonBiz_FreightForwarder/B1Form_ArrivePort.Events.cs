@@ -13,6 +13,9 @@ namespace BoAddonBiz_FreightForwarder
         /// </summary>
         void B1Form_ArrivePort_frm_ItemEvent(SAPBoAddon.B1AddonBase.B1ItemEvent pVal, ref bool BubbleEvent)
         {
+            //转运：以本到港单为来源新建转运业务单
+            if (!pVal.BeforeAction && pVal.EventType == BoEventTypes.et_ITEM_PRESSED && pVal.ItemUID == "x-GoOn")
+                ShowForm(BNOForm.TypeEx, CurrentForm.UniqueID);
             if (!pVal.BeforeAction && pVal.EventType == BoEventTypes.et_VALIDATE && pVal.ItemChanged && pVal.ItemUID == "NoticeDate" && BNOForm != null)
             {
                 NoticeDate(pVal.ItemUID);
@@ -52,6 +55,7 @@ namespace BoAddonBiz_FreightForwarder
             bool transit = BNOForm.DataSources.DBDataSources.Item("@PELVIVIO_FF_OBNO").GetValue("U_IsOnwardTransit", 0).Trim() == "Y";
             CurrentForm.Items.Item("TargetSerial").Visible = transit;
             CurrentForm.Items.Item("TargetMBLNum").Visible = transit;
+            CurrentForm.Items.Item("x-GoOn").Visible = transit;
         }
     }
 }
