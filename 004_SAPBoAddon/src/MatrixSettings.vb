@@ -85,6 +85,16 @@ Public Class MatrixSettings
         Return False
 
     End Function
+    ''' <summary>
+    ''' The i-th matrix setting (from 0): one already added, or, for the next index, the staging
+    ''' entry that Add stores as that one.
+    ''' </summary>
+    Default Public ReadOnly Property Item(ByVal i As Integer) As MatrixSetting
+        Get
+            Return If(i < _Items.Count, _Items(i + 1), Me)
+        End Get
+    End Property
+
     Public Sub MatrixSettingRemove(ByVal Key As String)
         MatrixSettingItems.Remove(Key)
     End Sub

@@ -129,6 +129,10 @@ namespace BoAddonBiz_FreightForwarder
         public const string ado_PELVIVIO_FF_ApprovalTemplates = "PELVIVIO_ApprovalTem";
         //审批进度
         public const string ado_PELVIVIO_FF_ApprovalStep = "PELVIVIO_ApprovalStep";
+        //调查方案
+        public const string ado_PELVIVIO_QS_SurveyProgram = "PELVIVIO_QS_SurveyProgram";
+        //调查结果
+        public const string ado_PELVIVIO_QS_SurveyResult = "PELVIVIO_QS_SurveyResult";
 
 
         /// <summary>

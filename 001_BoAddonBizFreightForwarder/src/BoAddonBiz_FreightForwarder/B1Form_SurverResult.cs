@@ -2,6 +2,7 @@ using System.Windows.Forms;
 using SAPBoAddon;
 using SAPbouiCOM;
 using SAPbobsCOM;
+using B1AddonBase = SAPBoAddon.B1AddonBase;
 
 namespace BoAddonBiz_FreightForwarder
 {
@@ -122,12 +123,12 @@ namespace BoAddonBiz_FreightForwarder
         {
             switch (frmEditMode)
             {
-                case frmItemEditMode.DataAdd:
+                case frmItemEditMode.fe_AddMode:
                     // Only add mode gets a fresh empty line; update mode keeps the loaded lines
                     // unchanged.
                     this.Matrix_AutoAddLine();
                     break;
-                case frmItemEditMode.DataUpdate:
+                case frmItemEditMode.fe_BrowseMode:
                     break;
                 default:
                     break;
@@ -138,6 +139,8 @@ namespace BoAddonBiz_FreightForwarder
         #region 表单初始化前18行默认的（修改）
         protected override void FormInfoSetting(B1FormSetting FormSetting)
         {
+            FormSetting.FormType = B1FormTypes.ado_PELVIVIO_QS_SurveyResult;
+            FormSetting.FormFileName = B1FormTypes.ado_PELVIVIO_QS_SurveyResult + "Form.srf";
             //A:自动获取单号
             FormSetting.AutoGetObjectNextNumber = true;
 
@@ -154,7 +157,7 @@ namespace BoAddonBiz_FreightForwarder
             FormSetting.MatrixSetting.TableKeyField = "LineId";
             FormSetting.MatrixSetting.TableVisOrder = "VisOrder";
             FormSetting.MatrixSetting.PrimaryLineCol = "col_f";
-            FormSetting.MatrixSetting.TableName = "@AVA_QS_QSR1";
+            FormSetting.MatrixSetting.TableName = "@PELVIVIO_QS_QSR1";
             FormSetting.MatrixSetting.Add();
             //===============================================================================
         }
@@ -163,10 +166,10 @@ namespace BoAddonBiz_FreightForwarder
         #region 初始化表单 （修改）
         protected override void InitializeForm(B1FormInitializePar InitPar)
         {
-            // "mtx_0" and "@AVA_QS_QSR1" must match the names set in FormInfoSetting, or the
+            // "mtx_0" and "@PELVIVIO_QS_QSR1" must match the names set in FormInfoSetting, or the
             // form's matrix and line table are not found.
             this.mtx_fct1 = (Matrix)CurrentForm.Items.Item("mtx_0").Specific;
-            this.dbds_SurverResult = CurrentForm.DataSources.DBDataSources.Item("@AVA_QS_QSR1");
+            this.dbds_SurverResult = CurrentForm.DataSources.DBDataSources.Item("@PELVIVIO_QS_QSR1");
         }
         #endregion
     }

@@ -86,7 +86,7 @@ namespace BoAddonBiz_FreightForwarder
             // modes leave the tables as they are.
             switch (frmEditMode)
             {
-                case frmItemEditMode.Add:
+                case frmItemEditMode.fe_AddMode:
                     Matrix_AutoAddLine();
                     break;
             }
@@ -102,6 +102,8 @@ namespace BoAddonBiz_FreightForwarder
             // Both table settings are registered in this method; each block fills the current last
             // entry of MatrixSetting and then calls Add, so the order of blocks decides which
             // index each table gets.
+            FormSetting.FormType = B1FormTypes.ado_PELVIVIO_QS_SurveyProgram;
+            FormSetting.FormFileName = B1FormTypes.ado_PELVIVIO_QS_SurveyProgram + "Form.srf";
             FormSetting.AutoGetObjectNextNumber = true;
             FormSetting.MatrixSetting[0].MtxUID = "mtx_1";
             FormSetting.MatrixSetting[0].AutoAddNewLine = true;

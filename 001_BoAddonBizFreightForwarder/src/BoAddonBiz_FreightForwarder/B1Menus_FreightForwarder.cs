@@ -30,6 +30,8 @@ namespace BoAddonBiz_FreightForwarder
             Item(B1FormTypes.ado_PELVIVIO_FF_CustomsCargo, "保关口岸", B1MenuTypes.ado_PELVIVIO_MasterData_Main);
             Item(B1MenuTypes.ado_PELVIVIO_FF_ApprovalStages, "审批阶段", B1MenuTypes.ado_PELVIVIO_MasterData_Main);
             Item(B1MenuTypes.ado_PELVIVIO_FF_ApprovalTemplates, "审批模版", B1MenuTypes.ado_PELVIVIO_MasterData_Main);
+            Item(B1FormTypes.ado_PELVIVIO_QS_SurveyProgram, "调查方案", B1MenuTypes.ado_PELVIVIO_MasterData_Main);
+            Item(B1FormTypes.ado_PELVIVIO_QS_SurveyResult, "调查结果", B1MenuTypes.ado_PELVIVIO_MasterData_Main);
             Popup(B1MenuTypes.ado_PELVIVIO_FF_FEEScenario_Main, "费用方案", Top);
             Item(B1MenuTypes.ado_PELVIVIO_FF_FEEScenario, "费用方案", B1MenuTypes.ado_PELVIVIO_FF_FEEScenario_Main);
             Popup(B1MenuTypes.ado_PELVIVIO_AirOrder_Main, "空运订单", Top);
