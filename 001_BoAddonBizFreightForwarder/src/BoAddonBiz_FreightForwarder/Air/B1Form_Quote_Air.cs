@@ -27,15 +27,7 @@ namespace BoAddonBiz_FreightForwarder.Air
         void B1Form_Quote_Air_frm_ChooseFormListEvent(SAPBoAddon.B1AddonBase.B1ChooseFormList pVal, ref bool BubbleEvent)
         {
             // 选择客户之前：报价单只列出客户
-            if (!pVal.BeforeAction) return;
-            ChooseFromList cfl = CurrentForm.ChooseFromLists.Item(pVal.ChooseFromListUID);
-            if (cfl.ObjectType != "2") return;
-            Conditions cons = new Conditions();
-            Condition con = cons.Add();
-            con.Alias = "CardType";
-            con.CondVal = "C";
-            con.Operation = BoConditionOperation.co_EQUAL;
-            cfl.SetConditions(cons);
+            Utils.PartnerTypeOnly(CurrentForm, pVal, "C");
         }
 
         #region Variables

@@ -45,15 +45,7 @@ namespace BoAddonBiz_FreightForwarder.Land
         void B1Form_Quote_Land_frm_ChooseFormListEvent(B1ChooseFormList pVal, ref bool BubbleEvent)
         {
             // Before the list opens: a quote's partner list offers customers only.
-            if (!pVal.BeforeAction) return;
-            ChooseFromList cfl = CurrentForm.ChooseFromLists.Item(pVal.ChooseFromListUID);
-            if (cfl.ObjectType != "2") return;
-            Conditions cons = new Conditions();
-            Condition con = cons.Add();
-            con.Alias = "CardType";
-            con.CondVal = "C";
-            con.Operation = BoConditionOperation.co_EQUAL;
-            cfl.SetConditions(cons);
+            Utils.PartnerTypeOnly(CurrentForm, pVal, "C");
         }
 
         protected override void FormInfoSetting(B1FormSetting FormSetting)
