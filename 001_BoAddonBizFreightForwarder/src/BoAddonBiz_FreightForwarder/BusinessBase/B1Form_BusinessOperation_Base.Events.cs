@@ -225,6 +225,21 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
         }
 
         /// <summary>
+        /// 分提单其他费付款方式改变后，预付/到付栏随之可编辑
+        /// </summary>
+        protected void SBLOtherPaySelected(B1ItemEvent pVal)
+        {
+            if (pVal.BeforeAction || pVal.EventType != BoEventTypes.et_COMBO_SELECT || !string.IsNullOrEmpty(pVal.ColUID)) return;
+            if (CurrentForm.Items.Item(pVal.ItemUID).Type != BoFormItemTypes.it_COMBO_BOX) return;
+            DataBind bind = ((SAPbouiCOM.ComboBox)CurrentForm.Items.Item(pVal.ItemUID).Specific).DataBind;
+            if (bind.TableName == PELVIVIO_BNO4 && bind.Alias == "U_OtherPayMethod")
+            {
+                DBDataSource bno4 = CurrentForm.DataSources.DBDataSources.Item(PELVIVIO_BNO4);
+                SBLOtherPayChange(CurrentForm, bno4.GetValue("U_OtherPayMethod", bno4.Offset).Trim());
+            }
+        }
+
+        /// <summary>
         /// 前五项为预付栏，后五项为到付栏
         /// </summary>
         private void SetPayItemsEnabled(SAPbouiCOM.Form form, string[] items, string payMethod)

@@ -154,15 +154,7 @@ namespace BoAddonBiz_FreightForwarder.Land
 
         private void B1Form_BusinessOperation_Air_frm_ItemEvent(B1ItemEvent pVal, ref bool BubbleEvent)
         {
-            // 分提单其他费付款方式改变后，预付/到付栏随之可编辑
-            if (pVal.BeforeAction || pVal.EventType != BoEventTypes.et_COMBO_SELECT || !string.IsNullOrEmpty(pVal.ColUID)) return;
-            if (CurrentForm.Items.Item(pVal.ItemUID).Type != BoFormItemTypes.it_COMBO_BOX) return;
-            DataBind bind = ((SAPbouiCOM.ComboBox)CurrentForm.Items.Item(pVal.ItemUID).Specific).DataBind;
-            if (bind.TableName == PELVIVIO_BNO4 && bind.Alias == "U_OtherPayMethod")
-            {
-                DBDataSource bno4 = CurrentForm.DataSources.DBDataSources.Item(PELVIVIO_BNO4);
-                SBLOtherPayChange(CurrentForm, bno4.GetValue("U_OtherPayMethod", bno4.Offset).Trim());
-            }
+            SBLOtherPaySelected(pVal);
         }
 
         private void B1Form_BusinessOperation_Air_frm_FormDataEvent(B1BusinessObjectInfo BusinessObjectInfo, ref bool BubbleEvent)
