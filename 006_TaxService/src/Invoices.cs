@@ -387,7 +387,7 @@ namespace TaxService
             ddb.BeginTransaction();
             foreach (XmlNode item in returnXml.SelectNodes("//Item"))
             {
-                string otid = item.SelectSingleNode("..//INCOME_INVOICE_NUM").InnerText;
+                string otid = item.SelectSingleNode("INCOME_INVOICE_NUM").InnerText;
 
                 if (string.IsNullOrEmpty(otid))
                 {
@@ -404,7 +404,7 @@ namespace TaxService
                     return doc.OuterXml;
                 }
 
-                string ORDER_STATU = item.SelectSingleNode("..//ORDER_STATU").InnerText;
+                string ORDER_STATU = item.SelectSingleNode("ORDER_STATU").InnerText;
                 string sql = @"UPDATE T0 SET T0.U_Status = 'P'
                                 FROM [@PELVIVIO_OINV] T0 
                                     INNER JOIN OCRD T1 ON T0.U_CardCode = T1.CardCode

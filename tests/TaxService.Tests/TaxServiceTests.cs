@@ -97,12 +97,14 @@ namespace TaxService.Tests
         [Fact]
         public void DeleteInvoiceInfo_SetsSentInvoiceBackToP()
         {
-            site.Sql("INSERT INTO [@PELVIVIO_OINV] (DocEntry, Canceled, U_CardCode, U_Status) VALUES (401, 'N', 'C001', 'G')");
+            site.Sql("INSERT INTO [@PELVIVIO_OINV] (DocEntry, Canceled, U_CardCode, U_Status) VALUES (401, 'N', 'C001', 'G'), (402, 'N', 'C001', 'G')");
 
-            XmlDocument result = Xml(site.Call("DeleteInvoiceInfo", "<ROOT><Item><INCOME_INVOICE_NUM>401</INCOME_INVOICE_NUM><ORDER_STATU>1</ORDER_STATU></Item></ROOT>"));
+            XmlDocument result = Xml(site.Call("DeleteInvoiceInfo", "<ROOT><Item><INCOME_INVOICE_NUM>401</INCOME_INVOICE_NUM><ORDER_STATU>1</ORDER_STATU></Item>"
+                + "<Item><INCOME_INVOICE_NUM>402</INCOME_INVOICE_NUM><ORDER_STATU>1</ORDER_STATU></Item></ROOT>"));
 
             Assert.Equal("0", result.SelectSingleNode("//CODE").InnerText);
             Assert.Equal("P", site.Value("SELECT U_Status FROM [@PELVIVIO_OINV] WHERE DocEntry = 401"));
+            Assert.Equal("P", site.Value("SELECT U_Status FROM [@PELVIVIO_OINV] WHERE DocEntry = 402"));
         }
 
         [Fact]
