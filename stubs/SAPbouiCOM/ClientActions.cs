@@ -628,7 +628,8 @@ namespace SAPbouiCOM
                         var cols = Enumerable.Range(0, head.Fields.Count).Select(i => head.Fields.Item(i)).Where(x => !string.Equals(x.Name, udo.KeyField, StringComparison.OrdinalIgnoreCase)).ToList();
                         var args = cols.Select(x => FieldValue(head, x, head.Offset)).ToList();
                         args.Add(key);
-                        Db.Execute("UPDATE " + Db.Quote(udo.Header) + " SET " + string.Join(", ", cols.Select((x, i) => Db.Quote(x.Name) + " = @p" + i)) + " WHERE " + Db.Quote(udo.KeyField) + " = @p" + cols.Count, args.ToArray());
+                        if (Db.Execute("UPDATE " + Db.Quote(udo.Header) + " SET " + string.Join(", ", cols.Select((x, i) => Db.Quote(x.Name) + " = @p" + i)) + " WHERE " + Db.Quote(udo.KeyField) + " = @p" + cols.Count, args.ToArray()) == 0)
+                            throw new InvalidOperationException("No matching records found");
                         if (udo.System) return;
                         foreach (var t in udo.Lines)
                             if (Source(f, t) != null) Db.Execute("DELETE FROM " + Db.Quote(t) + " WHERE " + Db.Quote(udo.KeyField) + " = @p0", key);

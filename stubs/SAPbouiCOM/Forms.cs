@@ -100,7 +100,8 @@ namespace SAPbouiCOM
         internal readonly Keyed<Form> Entries = new Keyed<Form>();
         private Form active;
         public int Count { get { return Entries.Count; } }
-        public IEnumerator GetEnumerator() { return Entries.GetEnumerator(); }
+        // A copy: the client lets a form be closed while its forms are walked.
+        public IEnumerator GetEnumerator() { return Entries.List.Select(e => e.Value).ToList().GetEnumerator(); }
         public Form Item(object Index) { return Entries.Find(Index); }
 
         private Form mainMenu;

@@ -47,6 +47,18 @@ public class CostTests
     }
 
     [Fact]
+    public void AReviewRequestOfOpenFeesIsSentToCustomerService()
+    {
+        string output = Run(SeaJob + "INSERT INTO OHPS (posID, name) VALUES (1, '客服');", OpenFees[0], OpenFees[1], OpenFees[2],
+            "click 67", "choose mtx_0 col_1 1 FRT", "cell mtx_0 col_Price 1 100", "click 1",
+            "click DSend", "clickcell grid RowsHeader 0", "click 1", "forms");
+
+        Assert.Contains("费用审核信息已发送至客服", output);
+        Assert.Equal("费用单审核|manager", Addon.Value("SELECT Subject || '|' || T2.USER_CODE FROM OALR T0 JOIN OAIB T1 ON T1.AlertCode = T0.Code JOIN OUSR T2 ON T2.USERID = T1.UserSign"));
+        Assert.DoesNotContain("PELVIVIO_FF_Message", output.Substring(output.LastIndexOf("费用审核信息已发送至客服")));
+    }
+
+    [Fact]
     public void FeeLinesAreCopiedFromAFeeScheme()
     {
         string output = Run(SeaJob + @"

@@ -20,10 +20,14 @@ public class ModuleTests
         string output = Addon.Start("menu PELVIVIO_FF_Dangerous",
             "set DCCode 3", "set DCName Flammable liquids", "click 1",
             "set DCCode 2", "set DCName Gases", "click 1",
-            "menu 1281", "set DCCode 2", "click 1", "form");
+            "menu 1281", "set DCCode 2", "click 1", "form",
+            "set DCName Toxic gases", "click 1");
 
         Assert.Equal("2", Addon.Value("SELECT Code FROM [@PELVIVIO_FF_ODCM] WHERE U_DCCode = '2'"));
         Assert.Contains("Code EDIT = \"2\"", output);
         Assert.Contains("DCName EDIT = \"Gases\"", output);
+        // the screen renumbers the record before saving, so the client's update finds no record
+        Assert.Contains("No matching records found", output);
+        Assert.Equal("Gases", Addon.Value("SELECT U_DCName FROM [@PELVIVIO_FF_ODCM] WHERE Code = '2'"));
     }
 }

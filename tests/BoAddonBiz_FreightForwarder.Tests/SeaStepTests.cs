@@ -45,6 +45,16 @@ public class SeaStepTests
     }
 
     [Fact]
+    public void UpdatingTheSheetClosesItsOpenStepList()
+    {
+        string output = Step("btn_opup", "select 1000007 2", "click 1", "activate " + Sheet, "set SBL SBL-10", "click 1", "forms");
+
+        Assert.Equal("SBL-10", Addon.Value("SELECT U_SBLNumber FROM [@PELVIVIO_SE_OBNO]"));
+        Assert.DoesNotContain("PELVIVIO_FF_BOSonList_1", output.Substring(output.LastIndexOf("> forms")));
+        Assert.DoesNotContain("error", output.Substring(output.LastIndexOf("> activate")));
+    }
+
+    [Fact]
     public void DeliveryTakesTheChosenCargoLine()
     {
         Step("btn_odlv", "select 1000006 2", "set Weight 990", "click 1");

@@ -75,13 +75,13 @@ Public Class FrameworkTests
     <Fact>
     Public Sub PickListSearchSelectsARowAndChoosingItOpensTheDocument()
         ' The pick list of the sea quote's search: quotes 1 and 3 of customer C001 are listed; the search
-        ' text selects the first row whose first column starts with it, and "3" hands the choice on.
+        ' text selects the row whose document number starts with it, and "3" hands the choice on.
         Dim output = Addon.StartOn("INSERT INTO [@PELVIVIO_SE_OQOT] (DocEntry, DocNum, Object, U_CardCode, U_Status, U_SerialNum) VALUES " &
             "(1, 1, 'PELVIVIO_SE_Quote', 'C001', 'P', 'SQ-0001'), (2, 2, 'PELVIVIO_SE_Quote', 'C002', 'P', 'SQ-0002'), (3, 3, 'PELVIVIO_SE_Quote', 'C001', 'P', 'SQ-0003')",
             "menu PELVIVIO_SE_QuoteFind", "clickcell Grid IsFind 5", "click 1", "set txt1_1 C001", "click 1", "form",
-            "set 6 PELVIVIO", "click 3", "form")
+            "set 6 3", "click 3", "form")
 
         Assert.Contains("grd_0 GRID grid, 2 rows", output)
-        Assert.Contains("154 EDIT = ""SQ-0001""", output)
+        Assert.Contains("154 EDIT = ""SQ-0003""", output)
     End Sub
 End Class

@@ -195,7 +195,7 @@ namespace BoAddonBiz_FreightForwarder
                 }
                 oMsg = SBOCompany.GetBusinessObject(BoObjectTypes.oMessages) as SAPbobsCOM.Messages;
             }
-            System.Runtime.InteropServices.Marshal.FinalReleaseComObject(oMsg);
+            if (System.Runtime.InteropServices.Marshal.IsComObject(oMsg)) System.Runtime.InteropServices.Marshal.FinalReleaseComObject(oMsg);
             SBOApp.StatusBar.SetText("费用审核信息已发送至客服.", BoMessageTime.bmt_Medium, BoStatusBarMessageType.smt_Success);
             return true;
         }

@@ -28,6 +28,7 @@ namespace BoAddonBiz_FreightForwarder.ObjectFind
             list.FormType = FormType;
             list.FormUID = CurrentForm.UniqueID;
             list.ListSQL = Find.Lines.SQL;
+            list.FindField = "DocEntry";     // the first column, Object, is the same on every row
             CreateFormList(list);
             BubbleEvent = false;
         }

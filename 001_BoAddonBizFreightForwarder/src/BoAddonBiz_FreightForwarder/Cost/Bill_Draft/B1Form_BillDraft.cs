@@ -452,7 +452,7 @@ namespace BoAddonBiz_FreightForwarder.Cost.Bill_Draft
                             vLine.Rate = rs.Fields.Item("Rate").Value;
                             rs.MoveNext();
                         }
-                        System.Runtime.InteropServices.Marshal.FinalReleaseComObject(rs);
+                        if (System.Runtime.InteropServices.Marshal.IsComObject(rs)) System.Runtime.InteropServices.Marshal.FinalReleaseComObject(rs);
                     }
                 }
                 else
