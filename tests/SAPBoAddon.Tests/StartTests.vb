@@ -49,4 +49,23 @@ Public Class StartTests
         Assert.Contains("columns: col_f ""#"" | col_0 ""用户"" | col_1 ""用户代码"" | col_2 ""用户名称""", text)
         Assert.Contains("row 2:  | 2 | clerk | Clerk", text)
     End Sub
+
+    <Fact>
+    Public Sub HelpersSendAQueryAsAMessageAndReadAUserTable()
+        ' B1Assistant.SendMessage and B1Data.B1DataTable, which no screen calls, on the add-on's connection.
+        Dim database = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "inprocess.db")
+        File.Copy(Addon.SchemaFile(), database, True)
+        Dim connection = B1Connections.CreateInstance()
+        Assert.Equal(0, connection.Init("ClientConnection", "", B1Connections.ConnectionType.SingleSignOn))
+
+        ' a failing send shows a message box and waits
+        Assert.True(Tasks.Task.Run(Sub() Call New B1Assistant.SendMessage(connection.SBOApp, connection.SBOCompany).SendMessage(
+            "Users", {"clerk"}, "SELECT USER_CODE, U_NAME FROM OUSR ORDER BY USERID", "12")).Wait(60000))
+        Dim table As New B1Data.B1DataTable("@PELVIVIO_AU_TARGET", connection.SBOCompany, Nothing, CreateColumn:=True)
+
+        Assert.Equal("clerk", Addon.Value("SELECT USER_CODE FROM OAIB JOIN OUSR ON USERID = UserSign", database))
+        Assert.Equal("manager|12|manager,clerk|12|clerk,gone|12|gone", Addon.Value("SELECT GROUP_CONCAT(Value || '|' || ObjType || '|' || KeyStr) FROM (SELECT * FROM ALR3 WHERE Location = 0 ORDER BY Line)", database))
+        Assert.Equal("manager,Clerk,Gone", Addon.Value("SELECT GROUP_CONCAT(Value) FROM (SELECT * FROM ALR3 WHERE Location = 1 ORDER BY Line)", database))
+        Assert.True(table.Columns.Contains("U_Target"))
+    End Sub
 End Class

@@ -26,8 +26,8 @@ Public Class SendMessage
         If B1Connections.CreateInstance.SBOApp Is Nothing Then Throw New Exception("Sbo Application Object is not initialized.")
         If B1Connections.CreateInstance.SBOCompany Is Nothing Then Throw New Exception("Sbo Company Object is not initialized.")
 
-        SBOApp = sboApp
-        SBOCompany = sboCompany
+        Me.SBOApp = sboApp
+        Me.SBOCompany = sboCompany
 
     End Sub
 
@@ -158,6 +158,7 @@ Public Class SendMessage
                     colMDL = MDC.MessageDataLines
 
 
+                    oRs.MoveFirst()
                     For RecordIndex = 1 To oRs.RecordCount
 
                         MDL = colMDL.Add()
@@ -171,6 +172,7 @@ Public Class SendMessage
                             MDL.Object = FirstField_LinkObjectCode
                             MDL.ObjectKey = oField.Value
                         End If
+                        oRs.MoveNext()
                     Next
 
 

@@ -210,10 +210,10 @@ Namespace B1Data
             Catch ex As Exception
                 Throw
             Finally
-                If Not rsField Is Nothing Then
+                If Not rsField Is Nothing AndAlso Runtime.InteropServices.Marshal.IsComObject(rsField) Then
                     Runtime.InteropServices.Marshal.ReleaseComObject(rsField)
                 End If
-                If Not rs Is Nothing Then
+                If Not rs Is Nothing AndAlso Runtime.InteropServices.Marshal.IsComObject(rs) Then
                     Runtime.InteropServices.Marshal.ReleaseComObject(rs)
                 End If
             End Try
