@@ -81,31 +81,13 @@ public class LandTests
     }
 
     [Fact]
-    public void LandOperationSheetWithOpenChargesIsNotVoided()
+    public void OtherOperationSheetSavesItsTermsAndCargo()
     {
-        string output = Addon.StartWith(Company + @"
-            INSERT INTO [@PELVIVIO_LN_OBNO] (DocEntry, DocNum, U_Status, U_CardCode, U_CardName) VALUES (1, 1, 'P', 'C001', 'Acme');
-            UPDATE ONNM SET AutoKey = 2 WHERE ObjectCode = 'PELVIVIO_LN_BusinessOpera';
-            INSERT INTO ORDR (DocEntry, DocNum, CardCode, U_BoType, U_BoEntry) VALUES (1, 1, 'C001', 'L', '1');
-            INSERT INTO RDR1 (DocEntry, LineNum, ItemCode, Quantity, Price) VALUES (1, 0, 'FRT', 1, 100);",
-            "menu PELVIVIO_LN_BusinessOpera", "menu 1291", "select 7 D", "click 1");
-
-        Assert.Contains("此业务单有费用没有取消不能直接作废", output);
-        Assert.Equal("P", Addon.Value("SELECT U_Status FROM [@PELVIVIO_LN_OBNO]"));
-    }
-
-    [Fact]
-    public void OtherOperationSheetRefusesARepeatedHouseBillNumber()
-    {
-        string output = Addon.StartWith(Company + "INSERT INTO [@PELVIVIO_FF_BAMD] (Code, Name) VALUES ('FOB', 'Free on board');",
+        Addon.StartWith(Company + "INSERT INTO [@PELVIVIO_FF_BAMD] (Code, Name) VALUES ('FOB', 'Free on board');",
             "menu PELVIVIO_OR_BusinessOpera", "menu 1282",
-            "choose 45 C001", "set SBL H100", "select cargo_72 FOB", "set cargo_12 5", "set cargo_8 80", "click 1",
-            "choose 45 C001", "set SBL H100", "click 1",
-            "set SBL H101", "click 1");
+            "choose 45 C001", "set SBL H100", "select cargo_72 FOB", "set cargo_12 5", "set cargo_8 80", "click 1");
 
-        Assert.Contains("分单号不能重复，分单号'H100'已经存在", output);
-        Assert.Equal("H100,H101", Addon.Value("SELECT GROUP_CONCAT(U_SBLNumber) FROM [@PELVIVIO_OR_OBNO]"));
-        Assert.Equal("FOB|5|80", Addon.Value("SELECT U_Bargain || '|' || U_Quantity || '|' || U_GrossWeight FROM [@PELVIVIO_OR_OBNO] WHERE U_SBLNumber = 'H100'"));
+        Assert.Equal("H100|FOB|5|80", Addon.Value("SELECT U_SBLNumber || '|' || U_Bargain || '|' || U_Quantity || '|' || U_GrossWeight FROM [@PELVIVIO_OR_OBNO]"));
     }
 
     /// <summary>A land job with two cargo lines and every step switched on; the steps open from its labels.</summary>

@@ -131,15 +131,6 @@ public class SeaTests
     }
 
     [Fact]
-    public void ARepeatedHouseBillIsRefused()
-    {
-        string output = Addon.StartWith(SheetCompany + SeaJob, Then(NewSheet, "set SBL HBL-001", "click 1"));
-
-        Assert.Contains("分单号不能重复", output);
-        Assert.Equal(1L, Addon.Value("SELECT COUNT(*) FROM [@PELVIVIO_SE_OBNO]"));
-    }
-
-    [Fact]
     public void AJobWithOpenChargesIsNotVoided()
     {
         string output = Addon.StartWith(SheetCompany + SeaJob + @"

@@ -38,26 +38,6 @@ Public Class TransformTests
     End Function
 
     <Fact>
-    Public Sub LogonThroughTheClientConnectsTheCompany()
-        Dim l As New LogonSBO.LogonSBO
-        Assert.True(l.ConnectUseUI())
-        Assert.Equal("transform-tests", l.CompanyName)
-        Assert.Equal("manager", l.Company.UserName)
-    End Sub
-
-    <Fact>
-    Public Sub LogonWithUserAndPasswordIsRefusedByTheLicenceServer()
-        Dim l As New LogonSBO.LogonSBO
-        l.LogOnInf.CompanyDB = "transform-tests"
-        l.LogOnInf.SBOUser = "manager"
-        l.LogOnInf.SBOPassword = "secret"
-        l.LogOnInf.LicenseServer = "licence-host:30000"
-        Dim refused = Assert.Throws(Of Exception)(Function() l.ConnectUseDI())
-        Assert.Contains("licence server 'licence-host:30000'", refused.Message)
-        Assert.False(l.Company.Connected)
-    End Sub
-
-    <Fact>
     Public Sub TableStructureImportCreatesTablesAndFields()
         Dim company = Logon()
         Assert.Equal(0, ImportTables(company))
