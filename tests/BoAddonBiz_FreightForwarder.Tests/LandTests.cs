@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.Linq;
 using Xunit;
 
@@ -169,5 +170,67 @@ public class LandTests
 
         Assert.Equal(new DateTime(2026, 4, 8), Convert.ToDateTime(Addon.Value("SELECT U_LagDeclarationDate FROM [@PELVIVIO_LN_OCTC]")));
         Assert.Equal(2L, Addon.Value("SELECT COUNT(*) FROM [@PELVIVIO_LN_CTC1]"));
+    }
+
+    /// <summary>An other-business job with two cargo lines, its house bill's receiver and all seven steps switched on.</summary>
+    const string OtherJob = Company + @"
+        INSERT INTO OCRN (CurrCode, CurrName, DocCurrCod) VALUES ('USD', 'US dollar', 'USD');
+        INSERT INTO [@PELVIVIO_FF_OPCT] (Code, Name) VALUES ('BOX', 'Box'), ('PLT', 'Pallet');
+        INSERT INTO [@PELVIVIO_OR_OBNO] (DocEntry, DocNum, UserSign, U_SerialNum, U_Status, U_CardCode, U_CardName, U_MBLNumber, U_SBLNumber, U_ATA,
+            U_Quantity, U_GrossWeight, U_CargoValue, U_CargoValueUnit, U_IsPickup, U_IsInsure, U_IsCustoms, U_IsWarehouse, U_IsDelivery, U_IsClearance, U_IsArrivePort)
+            VALUES (1, 1, 1, 'OR001', 'P', 'C001', 'Acme', 'M200', 'H200', '2026-05-10', 14, 1700.5, 23000, 'USD', 'Y', 'Y', 'Y', 'Y', 'Y', 'Y', 'Y');
+        INSERT INTO [@PELVIVIO_OR_BNO1] (DocEntry, LineId, VisOrder, U_CargoName, U_Quantity, U_GrossWeight, U_BillingWeight, U_Volume, U_PackForm)
+            VALUES (1, 1, 0, 'Machines', 10, 1500.5, 1600, 12, 'BOX'), (1, 2, 1, 'Spare parts', 4, 200, 250, 1.5, 'PLT');
+        INSERT INTO [@PELVIVIO_OR_BNO3] (DocEntry, LineId, VisOrder) VALUES (1, 1, 0);
+        INSERT INTO [@PELVIVIO_OR_BNO4] (DocEntry, LineId, VisOrder, U_Receiver, U_ReceiverCode) VALUES (1, 1, 0, 'Acme', 'C001');
+        UPDATE ONNM SET AutoKey = 2 WHERE ObjectCode = 'PELVIVIO_OR_BusinessOpera';";
+
+    /// <summary>Each step of the job: its label on the sheet, what the user enters, and how its record reads from the job.</summary>
+    static readonly string[][] OtherSteps =
+    {
+        new[] { "btn_opup", "", "SELECT U_BaseEntry || '|' || U_BaseLine || '|' || U_CargoQuantity || '|' || U_Weight || '|' || U_PackagedForm FROM [@PELVIVIO_OR_OPUP]", "1|1|10|1600|BOX" },
+        new[] { "btn_oisu", "set 52 10", "SELECT U_BaseEntry || '|' || U_CargoValue || '|' || U_Currency || '|' || U_AmountInsured FROM [@PELVIVIO_OR_OISU]", "1|23000|USD|25300" },
+        new[] { "btn_oact", "cell mtx_0 col_15 2 100", "SELECT T0.U_BaseEntry || '|' || U_MainBill || '|' || U_TotalNumber || '|' || U_ProductName || '|' || U_LineTotal FROM [@PELVIVIO_OR_OATC] T0 JOIN [@PELVIVIO_OR_ATC1] T1 ON T1.DocEntry = T0.DocEntry AND T1.LineId = 2", "1|M200|14|Spare parts|400" },
+        new[] { "btn_ostg", "set CargoName Machines", "SELECT T0.U_BaseEntry || '|' || U_SerialNum || '|' || U_SBLNumber || '|' || U_CargoName FROM [@PELVIVIO_OR_OSTG] T0 JOIN [@PELVIVIO_OR_STG1] T1 ON T1.DocEntry = T0.DocEntry", "1|OR001|H200|Machines" },
+        new[] { "btn_odlv", "select 1000006 2", "SELECT U_BaseEntry || '|' || U_BaseLine || '|' || U_CargoQuantity || '|' || U_Weight FROM [@PELVIVIO_OR_ODLV]", "1|2|4|250" },
+        new[] { "btn_octc", "", "SELECT U_BaseEntry || '|' || U_SplitBill || '|' || date(U_LagDeclarationDate) || '|' || (SELECT COUNT(*) FROM [@PELVIVIO_OR_CTC1]) FROM [@PELVIVIO_OR_OCTC]", "1|H200|2026-05-24|2" },
+        new[] { "btn_oarp", "", "SELECT U_BaseEntry || '|' || U_MBLNumber || '|' || U_SBLReceiverName || '|' || U_CargoNumber FROM [@PELVIVIO_OR_OARP]", "1|M200|Acme|14" },
+    };
+
+    /// <summary>Opens the job on its sheet and, step by step, clicks the step's label, runs these commands on the step and closes it.</summary>
+    static string RunOtherSteps(string seed, Func<string[], string[]> onStep)
+    {
+        var commands = new List<string> { "menu PELVIVIO_OR_BusinessOpera", "menu 1291" };
+        foreach (string[] step in OtherSteps)
+            commands.AddRange(new[] { "click " + step[0] }.Concat(onStep(step)).Concat(new[] { "close", "activate PELVIVIO_OR_BusinessOpera_1" }).Where(c => c != ""));
+        return Addon.StartWith(seed, commands.ToArray());
+    }
+
+    [Fact]
+    public void OtherJobStepsOpenFromTheJobAndSaveToTheirTables()
+    {
+        RunOtherSteps(OtherJob, step => new[] { step[1], "click 1" });
+
+        foreach (string[] step in OtherSteps)
+            Assert.Equal(step[3], Addon.Value(step[2]));
+    }
+
+    [Fact]
+    public void OtherJobStepsReopenFromTheirListAsSaved()
+    {
+        string output = RunOtherSteps(OtherJob + @"
+            INSERT INTO [@PELVIVIO_OR_OPUP] (DocEntry, DocNum, U_BaseEntry, U_BaseLine, U_CargoQuantity, U_Weight) VALUES (1, 1, '1', 2, 3, 991);
+            INSERT INTO [@PELVIVIO_OR_OISU] (DocEntry, DocNum, U_BaseEntry, U_CargoValue, U_InsurancePremium, U_AmountInsured) VALUES (1, 1, '1', 23000, 7, 992);
+            INSERT INTO [@PELVIVIO_OR_OATC] (DocEntry, DocNum, U_BaseEntry, U_MainBill) VALUES (1, 1, '1', 'M993');
+            INSERT INTO [@PELVIVIO_OR_OSTG] (DocEntry, DocNum, U_BaseEntry) VALUES (1, 1, '1');
+            INSERT INTO [@PELVIVIO_OR_STG1] (DocEntry, LineId, VisOrder, U_CargoName) VALUES (1, 1, 0, 'Crates994');
+            INSERT INTO [@PELVIVIO_OR_ODLV] (DocEntry, DocNum, U_BaseEntry, U_BaseLine, U_Weight) VALUES (1, 1, '1', 1, 995);
+            INSERT INTO [@PELVIVIO_OR_OCTC] (DocEntry, DocNum, U_BaseEntry, U_SplitBill) VALUES (1, 1, '1', 'H996');
+            INSERT INTO [@PELVIVIO_OR_OARP] (DocEntry, DocNum, U_BaseEntry, U_MBLNumber) VALUES (1, 1, '1', 'M997');",
+            step => new[] { "form" });
+
+        foreach (string saved in new[] { "991", "992", "M993", "Crates994", "995", "H996", "M997" })
+            Assert.Contains("\"" + saved + "\"", output);
+        Assert.DoesNotContain("mode=ADD_MODE", output);
     }
 }
