@@ -512,6 +512,7 @@ namespace SAPbouiCOM
                 case "17": return "ORDR";
                 case "22": return "OPOR";
                 case "37": return "OCRN";
+                case "129": return "OCRY";
                 case "53": return "OSLP";
                 case "171": return "OHEM";
             }
