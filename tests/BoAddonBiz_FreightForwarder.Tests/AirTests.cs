@@ -102,6 +102,22 @@ public class AirTests
     }
 
     [Fact]
+    public void AnAirQuoteBecomesAnOperationSheetThroughItsSalesOrderAndDelegationEachSentOn()
+    {
+        Airlines();
+        string output = Addon.Start(Concat(Quote, "menu PELVIVIO_FF_Quote", "menu 1281", "set 154 1", "click 1", "select 7 R", "click 1",
+            "click btn_Send", "forms", "close", "click btn_tosod", "set cargo_8 120.5", "click 1",
+            "menu 1281", "set 1000003 1", "click 1", "click btn_Send", "forms", "close", "click 139", "click 1", "click 1",
+            "menu 1281", "set 1000005 1", "click 1", "select 7 R", "click 1", "click btn_Send", "forms", "close",
+            "click btn_copyto", "click 1", "set SBL H-001", "click 1"));
+
+        Assert.Equal(3, System.Text.RegularExpressions.Regex.Matches(output, "PELVIVIO_FF_Message_1 ").Count);
+        Assert.Equal("FFC01|1|5|120.5", Addon.Value("SELECT o.U_CardCode || '|' || o.U_BaseEntry || '|' || CAST(l.U_Quantity AS INT) || '|' || l.U_GrossWeight FROM [@PELVIVIO_FF_OSOD] o JOIN [@PELVIVIO_FF_SOD1] l ON l.DocEntry = o.DocEntry"));
+        Assert.Equal("PELVIVIO_FF_SalesOrder|1|C|1|5|120.5", Addon.Value("SELECT d.U_BaseType || '|' || d.U_BaseEntry || '|' || d.U_Status || '|' || d.U_TargetEntry || '|' || CAST(l.U_Quantity AS INT) || '|' || l.U_GrossWeight FROM [@PELVIVIO_FF_ODLG] d JOIN [@PELVIVIO_FF_DLG1] l ON l.DocEntry = d.DocEntry"));
+        Assert.Equal("PELVIVIO_FF_Delegate|1|Beijing Trading|H-001|5|120.5", Addon.Value("SELECT U_BaseType || '|' || U_BaseEntry || '|' || U_CardName || '|' || U_SBLNumber || '|' || CAST(U_Quantity AS INT) || '|' || U_GrossWeight FROM [@PELVIVIO_FF_OBNO]"));
+    }
+
+    [Fact]
     public void AirDelegationIsSavedForItsCustomerWithTheCargoTotals()
     {
         Airlines();

@@ -1,5 +1,6 @@
 using System;
 using System.Linq;
+using System.Text.RegularExpressions;
 using Xunit;
 
 /// <summary>Land transport (LN) and other business (OR) screens, started from their menus.</summary>
@@ -78,6 +79,22 @@ public class LandTests
         Assert.Equal("R", Addon.Value("SELECT U_Status FROM [@PELVIVIO_LN_OSOD]"));
         Assert.Equal("12345678", Addon.Value("SELECT U_OrderNumber FROM [@PELVIVIO_FF_OAOU]"));
         Assert.Equal(1m, Convert.ToDecimal(Addon.Value("SELECT U_UseCount FROM [@PELVIVIO_FF_OAOD]")));
+    }
+
+    [Fact]
+    public void ALandQuoteBecomesAnOperationSheetThroughItsSalesOrderAndDelegationEachSentOn()
+    {
+        string output = Addon.StartWith(Company, "menu PELVIVIO_LN_Quote", "menu 1282", "choose CardCode C001", "set CargoName Machines", "set Quantity 10",
+            "cell mtx_4 col_10 1 Urumqi", "cell mtx_4 col_11 1 Almaty", "click 1", "menu 1281", "set 154 1", "click 1", "select 7 R", "click 1",
+            "click btn_Send", "forms", "close", "click btn_tosod", "set cargo_8 1500.5", "click 1",
+            "menu 1281", "set 1000003 1", "click 1", "click btn_Send", "forms", "close", "click 139", "click 1", "click 1",
+            "menu 1281", "set 1000005 1", "click 1", "select 7 R", "click 1", "click btn_Send", "forms", "close",
+            "click btn_copyto", "click 1", "set SBL H100", "click 1");
+
+        Assert.Equal(3, Regex.Matches(output, "PELVIVIO_FF_Message_1 ").Count);
+        Assert.Equal("C001|1|10|1500.5", Addon.Value("SELECT o.U_CardCode || '|' || o.U_BaseEntry || '|' || CAST(l.U_Quantity AS INT) || '|' || l.U_GrossWeight FROM [@PELVIVIO_LN_OSOD] o JOIN [@PELVIVIO_LN_SOD1] l ON l.DocEntry = o.DocEntry"));
+        Assert.Equal("PELVIVIO_LN_SalesOrder|1|C|1|10|1500.5", Addon.Value("SELECT d.U_BaseType || '|' || d.U_BaseEntry || '|' || d.U_Status || '|' || d.U_TargetEntry || '|' || CAST(l.U_Quantity AS INT) || '|' || l.U_GrossWeight FROM [@PELVIVIO_LN_ODLG] d JOIN [@PELVIVIO_LN_DLG1] l ON l.DocEntry = d.DocEntry"));
+        Assert.Equal("PELVIVIO_LN_Delegate|1|Acme|H100|10|1500.5", Addon.Value("SELECT U_BaseType || '|' || U_BaseEntry || '|' || U_CardName || '|' || U_SBLNumber || '|' || CAST(U_Quantity AS INT) || '|' || U_GrossWeight FROM [@PELVIVIO_LN_OBNO]"));
     }
 
     [Fact]

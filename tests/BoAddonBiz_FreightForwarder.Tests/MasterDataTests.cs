@@ -12,15 +12,15 @@ using Xunit;
 public class MasterDataTests
 {
     [Fact]
-    public void PortsAreNumberedAndAPortWithoutCodeIsRefused()
+    public void PortsAreNumberedWithTheirChosenCountryAndAPortWithoutCodeIsRefused()
     {
-        string output = Addon.Start("menu PELVIVIO_FF_Port",
+        string output = Addon.StartWith("INSERT INTO OCRY (Code, Name, U_ForeignName) VALUES ('CN', '中国', 'China')", "menu PELVIVIO_FF_Port",
             "set PortNameE Shanghai", "click 1",
-            "set 26 CNSHA", "set CountryCode CN", "click 1",
+            "set 26 CNSHA", "choose CountryCode CN", "click 1",
             "set 26 USLAX", "set PortNameE Los Angeles", "set CountryCode US", "click 1");
 
         Assert.Contains("请输入港口代码。", output);
-        Assert.Equal("1", Addon.Value("SELECT Code FROM [@PELVIVIO_FF_PORT] WHERE U_PortCode = 'CNSHA'"));
+        Assert.Equal("1|CN|中国|China", Addon.Value("SELECT Code || '|' || U_CountryCode || '|' || U_CountryNameC || '|' || U_CountryNameE FROM [@PELVIVIO_FF_PORT] WHERE U_PortCode = 'CNSHA'"));
         Assert.Equal("2", Addon.Value("SELECT Code FROM [@PELVIVIO_FF_PORT] WHERE U_PortCode = 'USLAX'"));
     }
 

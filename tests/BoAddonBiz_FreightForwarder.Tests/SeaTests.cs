@@ -234,10 +234,12 @@ public class SeaTests
     }
 
     [Fact]
-    public void AStorageStepWritesItsArrivalBackToTheJob()
+    public void AStorageStepListsItsCargoAndWritesItsArrivalBackToTheJob()
     {
-        AirStep("", "btn_ostg", "set CargoName Valves", "set Quantity 8", "set ATA 20261205", "choose DelCode S001", "click 1");
+        string output = AirStep("", "btn_ostg", "set CargoName Valves", "set Quantity 8", "set ATA 20261205", "choose DelCode S001",
+            "click Survey", "form", "activate PELVIVIO_FF_Storage_1", "click 1");
 
+        Assert.Contains("row 0: Valves |  | 8 |", output);
         Assert.Equal("Valves|8|S001|Harbour Trucking", Addon.Value("SELECT U_CargoName || '|' || CAST(U_Quantity AS INT) || '|' || U_DelCode || '|' || U_delName FROM [@PELVIVIO_FF_STG1]"));
         Assert.Equal(new DateTime(2026, 12, 5), Convert.ToDateTime(Addon.Value("SELECT U_ATA FROM [@PELVIVIO_FF_OBNO]")));
     }
