@@ -108,6 +108,20 @@ public class LandTests
         Assert.Equal("FOB|5|80", Addon.Value("SELECT U_Bargain || '|' || U_Quantity || '|' || U_GrossWeight FROM [@PELVIVIO_OR_OBNO] WHERE U_SBLNumber = 'H100'"));
     }
 
+    [Fact]
+    public void ChoosingTheCustomerFillsContactAndSalespersonOnLandAndOtherSheets()
+    {
+        Addon.StartWith(@"INSERT INTO OSLP (SlpCode, SlpName) VALUES (3, 'Zhang San');
+            INSERT INTO OCRD (CardCode, CardName, CardType, SlpCode, CntctPrsn) VALUES ('C001', 'Acme', 'C', 3, 'Mr Wang');
+            INSERT INTO OCPR (CntctCode, CardCode, Name) VALUES (1, 'C001', 'Mr Wang');",
+            "menu PELVIVIO_LN_Delegate", "menu 1282", "choose CardCode C001", "click 1", "close",
+            "menu PELVIVIO_LN_BusinessOpera", "menu 1282", "choose 45 C001", "set SBL H100", "click 1", "close",
+            "menu PELVIVIO_OR_BusinessOpera", "menu 1282", "choose 45 C001", "set SBL H101", "click 1");
+
+        foreach (string sheet in new[] { "LN_ODLG", "LN_OBNO", "OR_OBNO" })
+            Assert.Equal("Mr Wang|Zhang San|3", Addon.Value("SELECT U_CntctCode || '|' || U_BusinessMan || '|' || U_BnsManCode FROM [@PELVIVIO_" + sheet + "]"));
+    }
+
     /// <summary>A land job with two cargo lines and every step switched on; the steps open from its labels.</summary>
     const string LandJob = Company + @"
         INSERT INTO OCRD (CardCode, CardName, CardType) VALUES ('S002', 'Depot Co', 'S');
