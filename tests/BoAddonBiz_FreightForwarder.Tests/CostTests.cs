@@ -60,6 +60,25 @@ public class CostTests
         Assert.Contains("费用已保存", output);
     }
 
+    /// <summary>A job of each type whose customer has an approved quote: a fee item under a port, a price line under it.</summary>
+    [Theory]
+    [InlineData("SE", "U_Price")]
+    [InlineData("FF", "U_Value")]
+    [InlineData("LN", "U_Value")]
+    public void FeeLinesAreCopiedFromAnApprovedQuoteOfTheJobsType(string type, string price)
+    {
+        Run(string.Format(@"
+            INSERT INTO [@PELVIVIO_{0}_OBNO] (DocEntry, DocNum, UserSign, U_SerialNum, U_Status, U_CardCode, U_CardName, U_Volume, U_ReceApproved, U_PayApproved)
+                VALUES (1, 1, 1, 'J1', 'A', 'C001', 'Ocean Buyer', 2.5, 'N', 'N');
+            UPDATE ONNM SET AutoKey = 2 WHERE ObjectCode = 'PELVIVIO_{0}_BusinessOpera';
+            INSERT INTO [@PELVIVIO_{0}_OQOT] (DocEntry, DocNum, U_SerialNum, U_Status, U_CardCode) VALUES (1, 1, 'Q1', 'R', 'C001');
+            INSERT INTO [@PELVIVIO_{0}_QOT1] (DocEntry, LineId, U_FatherLineId, U_ItemName) VALUES (1, 1, 1, 'Ocean freight');
+            INSERT INTO [@PELVIVIO_{0}_QOT2] (DocEntry, LineId, U_FatherLineId, U_Currency, {1}, U_Condition) VALUES (1, 1, 1, 'USD', 100, 'CBM');", type, price),
+            "menu PELVIVIO_" + type + "_BusinessOpera", "menu 1291", "click btn_Fee", "click 57", "click opt_Q", "set 5 Name", "set 6 Q1", "click 1", "click 1");
+
+        Assert.Equal("FRT|2.5|USD|100", Addon.Value("SELECT ItemCode || '|' || Quantity || '|' || Currency || '|' || CAST(Price AS INT) FROM RDR1"));
+    }
+
     [Fact]
     public void AChangedFeeLineUpdatesItsOrderAndANewOneIsAddedToIt()
     {

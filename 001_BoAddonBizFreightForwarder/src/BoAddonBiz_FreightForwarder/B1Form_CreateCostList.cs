@@ -97,6 +97,7 @@ namespace BoAddonBiz_FreightForwarder
             string OQOT = "PELVIVIO_FF_OQOT";
             string QOT1 = "PELVIVIO_FF_QOT1";
             string QOT2 = "PELVIVIO_FF_QOT2";
+            string Price = "U_Value";
             string OBNO = "@PELVIVIO_FF_OBNO";
             // The grandparent's form type picks the table set. Any type other than the SE and LN
             // ones uses the FF tables.
@@ -105,6 +106,7 @@ namespace BoAddonBiz_FreightForwarder
                 OQOT = "PELVIVIO_SE_OQOT";
                 QOT1 = "PELVIVIO_SE_QOT1";
                 QOT2 = "PELVIVIO_SE_QOT2";
+                Price = "U_Price";
                 OBNO = "@PELVIVIO_SE_OBNO";
             }
             if (oGrandForm.TypeEx == "PELVIVIO_LN_BusinessOpera")
@@ -133,14 +135,15 @@ namespace BoAddonBiz_FreightForwarder
             else
             {
                 // Any other base type reads a quotation, and only a quotation whose status is 'R'.
-                // Currency and price come from the line table. The unit comes from the INNER JOIN
-                // on the third table, so one line appears once per row there.
-                oRecordSet.DoQuery(string.Format(@"SELECT T1.DocEntry,T1.LineId,T1.U_ItemCode,T3.CodeBars U_CodeBars,T1.U_ItemName, T1.U_Currency,T1.U_Price,T2.U_Unit
+                // The fee item is the fee line's name (its item code from OITM by that name);
+                // currency, price and unit (the condition) come from the price lines under each
+                // fee line, so one fee line appears once per price line.
+                oRecordSet.DoQuery(string.Format(@"SELECT T1.DocEntry,T1.LineId,T3.ItemCode U_ItemCode,T3.CodeBars U_CodeBars,T1.U_ItemName, T2.U_Currency,T2.{4} U_Price,T2.U_Condition U_Unit
                                 FROM [@{0}] T0
 	                                INNER JOIN [@{1}] T1 ON T0.DocEntry = T1.DocEntry
-                                    INNER JOIN [@{2}] T2 ON T0.DocEntry = T2.DocEntry
-                                    LEFT JOIN OITM T3 ON T1.U_ItemCode = T3.ItemCode 
-                                Where T0.U_Status = 'R' And T0.DocEntry = {3}", OQOT, QOT1, QOT2, BaseEntry));
+                                    INNER JOIN [@{2}] T2 ON T1.DocEntry = T2.DocEntry And T1.LineId = T2.U_FatherLineId
+                                    LEFT JOIN OITM T3 ON T1.U_ItemName = T3.ItemName 
+                                Where T0.U_Status = 'R' And T0.DocEntry = {3}", OQOT, QOT1, QOT2, BaseEntry, Price));
             }
             #endregion
             string BoEntry = oParentForm.DataSources.UserDataSources.Item("BoEntry").ValueEx.Trim();
