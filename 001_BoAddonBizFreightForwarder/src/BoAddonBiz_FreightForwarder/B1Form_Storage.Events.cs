@@ -1,4 +1,3 @@
-using System;
 using SAPbouiCOM;
 using B1AddonBase = SAPBoAddon.B1AddonBase;
 
@@ -15,28 +14,8 @@ namespace BoAddonBiz_FreightForwarder
         void B1Form_Storage_frm_ItemEvent(B1AddonBase.B1ItemEvent pVal, ref bool BubbleEvent)
         {
             if (pVal.BeforeAction || pVal.EventType != BoEventTypes.et_ITEM_PRESSED) return;
-            try
-            {
-                switch (pVal.ItemUID)
-                {
-                    case "Previous":
-                        CargoCurrentOffset = Utils.Previous(SBOApp, pVal.FormUID, ThisSubTableName);
-                        break;
-                    case "Next":
-                        CargoCurrentOffset = Utils.Next(SBOApp, pVal.FormUID, ThisSubTableName);
-                        break;
-                    case "Survey":
-                        Utils.Survey(SBOApp, SBOCompany, pVal.FormUID, ThisSubTableName);
-                        return;
-                    default:
-                        return;
-                }
-                Utils.ShowDBDSNum(CurrentForm, ThisSubTableName, CargoCurrentOffset, "CargoLine", "CargoTal");
-            }
-            catch (Exception ex)
-            {
-                SBOApp.StatusBar.SetText(ex.Message, BoMessageTime.bmt_Short, BoStatusBarMessageType.smt_Warning);
-            }
+            if (pVal.ItemUID == "Previous" || pVal.ItemUID == "Next" || pVal.ItemUID == "Survey")
+                CargoCurrentOffset = Utils.MoveLine(CurrentForm, pVal.ItemUID, ThisSubTableName, CargoCurrentOffset, "CargoLine", "CargoTal");
         }
 
         /// <summary>

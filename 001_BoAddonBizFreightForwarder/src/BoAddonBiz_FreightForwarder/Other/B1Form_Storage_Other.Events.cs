@@ -1,4 +1,3 @@
-using System;
 using SAPbouiCOM;
 using B1AddonBase = SAPBoAddon.B1AddonBase;
 
@@ -13,18 +12,8 @@ namespace BoAddonBiz_FreightForwarder.Other
         void B1Form_Storage_frm_ItemEvent(B1AddonBase.B1ItemEvent pVal, ref bool BubbleEvent)
         {
             if (pVal.BeforeAction || pVal.EventType != BoEventTypes.et_ITEM_PRESSED) return;
-            if (pVal.ItemUID != "Previous" && pVal.ItemUID != "Next") return;
-            try
-            {
-                CargoCurrentOffset = pVal.ItemUID == "Previous"
-                    ? Utils.Previous(SBOApp, pVal.FormUID, ThisSubTableName)
-                    : Utils.Next(SBOApp, pVal.FormUID, ThisSubTableName);
-                Utils.ShowDBDSNum(CurrentForm, ThisSubTableName, CargoCurrentOffset, "CargoLine", "CargoTal");
-            }
-            catch (Exception ex)
-            {
-                SBOApp.StatusBar.SetText(ex.Message, BoMessageTime.bmt_Short, BoStatusBarMessageType.smt_Warning);
-            }
+            if (pVal.ItemUID == "Previous" || pVal.ItemUID == "Next")
+                CargoCurrentOffset = Utils.MoveLine(CurrentForm, pVal.ItemUID, ThisSubTableName, CargoCurrentOffset, "CargoLine", "CargoTal");
         }
 
         /// <summary>
