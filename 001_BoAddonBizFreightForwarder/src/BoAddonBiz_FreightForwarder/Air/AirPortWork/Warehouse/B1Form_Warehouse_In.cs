@@ -150,7 +150,7 @@ namespace BoAddonBiz_FreightForwarder.Air.AirPortWork.Warehouse
                 // leaves it as it was while U_BaseSerial is still set.
                 if (rs.RecordCount > 0)
                 {
-                    dbds.SetValue("U_BaseEntry", dbds.Offset, rs.Fields.Item("AUTOKEY").Value);
+                    dbds.SetValue("U_BaseEntry", dbds.Offset, Convert.ToString(rs.Fields.Item("AUTOKEY").Value));
                 }
             }
         }
