@@ -256,7 +256,7 @@ namespace BoAddonBiz_FreightForwarder
                 if (!matrix.GetCellSpecific("col_c", i).Checked)
                 {
                     matrix.GetCellSpecific("col_c", i).Checked = true;
-                    matrix.GetCellSpecific("col_o15", i).Value = System.DateTime.Now.ToString("yyyy-MM-dd hh:mm");
+                    matrix.GetCellSpecific("col_o15", i).Value = System.DateTime.Now.ToString("yyyy-MM-dd HH:mm");
                     matrix.GetCellSpecific("col_o16", i).Value = ((dynamic)Utils.GetUserToEmployee(SBOCompany, SBOCompany.UserSignature)).Name;
 
                     BoAddonBiz_FreightForwarder.Cost.Bo.OrderType ordertyp;
@@ -315,7 +315,7 @@ namespace BoAddonBiz_FreightForwarder
                     if (bLineStatus != "C")
                     {
                         dt_Use.SetValue("IsCheck", idx, "Y");
-                        dt_Use.SetValue("CheckDate", idx, System.DateTime.Now.ToString("yyyy-MM-dd hh:mm"));
+                        dt_Use.SetValue("CheckDate", idx, System.DateTime.Now.ToString("yyyy-MM-dd HH:mm"));
                         dt_Use.SetValue("Checker", idx, ((dynamic)Utils.GetUserToEmployee(SBOCompany, SBOCompany.UserSignature)).Name);
                         // The approval values are written to the DataTable row first, and
                         // SetLineData copies that row into matrix row idx + 1, because matrix rows
