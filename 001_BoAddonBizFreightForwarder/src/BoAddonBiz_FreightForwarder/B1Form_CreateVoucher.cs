@@ -170,7 +170,7 @@ namespace BoAddonBiz_FreightForwarder
 
                 dbMain.SetValue("U_AuditorName", dbMain.Offset, ((dynamic)Utils.GetUserToEmployee(SBOCompany, SBOCompany.UserSignature)).Name);
 
-                dbMain.SetValue("U_AuditorDate", dbMain.Offset, DateTime.Now.ToShortDateString());
+                dbMain.SetValue("U_AuditorDate", dbMain.Offset, DateTime.Now.ToString("yyyyMMdd"));
 
                 dbMain.SetValue("U_Status", dbMain.Offset, "R");
             }
