@@ -81,13 +81,18 @@ namespace BoAddonBiz_FreightForwarder
             }
 
             // The first checked transport option picks the charge table. If none is checked, the
-            // table name stays empty and the query below has no table to read from.
+            // method warns and returns before any query runs.
             if (B1Assistant.Item.GetValue(this.CurrentForm, "11").ToString() == "Y")//空运
                 strFeetableName = "[@PELVIVIO_FF_CCTV] ";
             else if (B1Assistant.Item.GetValue(this.CurrentForm, "12").ToString() == "Y")//海运
                 strFeetableName = "[@PELVIVIO_FF_CCT1] ";
             else if (B1Assistant.Item.GetValue(this.CurrentForm, "13").ToString() == "Y")//陆运
                 strFeetableName = "[@PELVIVIO_FF_CCT2] ";
+            else
+            {
+                this.SBOApp.StatusBar.SetText("请选择运输方式.", BoMessageTime.bmt_Medium, BoStatusBarMessageType.smt_Warning);
+                return;
+            }
             // The data table is reused if the form already holds one, because adding a second
             // table with the same ID would fail.
             for (int i = 0; i < this.CurrentForm.DataSources.DataTables.Count; i++)
