@@ -38,6 +38,15 @@ public class MasterDataTests
     }
 
     [Fact]
+    public void CustomsCargoAfterTheTenthTakesTheNextCode()
+    {
+        Addon.StartWith("INSERT INTO [@PELVIVIO_FF_OCUC] (Code, Name) VALUES ('1', '1'), ('2', '2'), ('3', '3'), ('4', '4'), ('5', '5'), ('6', '6'), ('7', '7'), ('8', '8'), ('9', '9'), ('10', '10');",
+            "menu PELVIVIO_FF_CustomsCargo", "set ItemCode 8471", "set ItemName 电脑", "set ItemEName Computer", "set Condition A", "set Factor 1.5", "click 1");
+
+        Assert.Equal("8471", Addon.Value("SELECT U_ItemCode FROM [@PELVIVIO_FF_OCUC] WHERE Code = '11'"));
+    }
+
+    [Fact]
     public void AFeeItemHasOneConditionTemplate()
     {
         string output = Addon.Start("menu PELVIVIO_FF_ConditionTemp",

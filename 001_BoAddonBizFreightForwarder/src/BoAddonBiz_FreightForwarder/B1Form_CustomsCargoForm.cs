@@ -27,7 +27,7 @@ namespace BoAddonBiz_FreightForwarder
             Recordset RecordsetPassFee = SBOCompany.GetBusinessObject(BoObjectTypes.BoRecordset);
             // The next Code is the current maximum plus one, so an empty table gives 1; a max of
             // 41 gives 42.
-            RecordsetPassFee.DoQuery("select isnull(max(Code),0) as MAX from [@PELVIVIO_FF_OCUC]");
+            RecordsetPassFee.DoQuery("select isnull(max(cast(Code as int)),0) as MAX from [@PELVIVIO_FF_OCUC]");
             int intCode = 1;
             // A blank result keeps the default of 1; a non-numeric Code value would make
             // Convert.ToInt32 throw.
@@ -39,7 +39,8 @@ namespace BoAddonBiz_FreightForwarder
             // 设置table中的Code
           
 
-            ((SAPbouiCOM.IForm)CurrentForm).DataSources.DBDataSources.Item("@PELVIVIO_FF_OCUC").SetValue("Code", 0, intCode.ToString());
+            if (CurrentForm.Mode == SAPbouiCOM.BoFormMode.fm_ADD_MODE)
+                ((SAPbouiCOM.IForm)CurrentForm).DataSources.DBDataSources.Item("@PELVIVIO_FF_OCUC").SetValue("Code", 0, intCode.ToString());
 
 
             // Checks run in this order and only the first failing one is reported.
