@@ -93,9 +93,10 @@ namespace BoAddonBiz_FreightForwarder
             base.InitializeForm(InitPar);
             Matrix_AutoAddLine();
 
-            // This runs before the FatherFormUID check below, so this screen is expected to open
-            // only from a parent form.
-            CalculationLagDeclarationDate(InitPar);
+            // This runs only when a parent form is given, before the values below are copied
+            // from it.
+            if (!string.IsNullOrEmpty(InitPar.FatherFormUID))
+                CalculationLagDeclarationDate(InitPar);
 
             if (!string.IsNullOrEmpty(InitPar.FatherFormUID))
             {
