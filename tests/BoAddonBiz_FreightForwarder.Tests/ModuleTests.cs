@@ -26,8 +26,6 @@ public class ModuleTests
         Assert.Equal("2", Addon.Value("SELECT Code FROM [@PELVIVIO_FF_ODCM] WHERE U_DCCode = '2'"));
         Assert.Contains("Code EDIT = \"2\"", output);
         Assert.Contains("DCName EDIT = \"Gases\"", output);
-        // the screen renumbers the record before saving, so the client's update finds no record
-        Assert.Contains("No matching records found", output);
-        Assert.Equal("Gases", Addon.Value("SELECT U_DCName FROM [@PELVIVIO_FF_ODCM] WHERE Code = '2'"));
+        Assert.Equal("Toxic gases", Addon.Value("SELECT U_DCName FROM [@PELVIVIO_FF_ODCM] WHERE Code = '2'"));
     }
 }

@@ -13,6 +13,7 @@ namespace BoAddonBiz_FreightForwarder
         /// </summary>
         protected override bool BeforeSaveCheckFormData()
         {
+            if (CurrentForm.Mode != SAPbouiCOM.BoFormMode.fm_ADD_MODE) return true;
             dynamic 查询 = SBOCompany.GetBusinessObject(BoObjectTypes.BoRecordset);
             // CAST to INT means every existing Code must be an integer string, or the query fails.
             查询.DoQuery("select max(CAST(Code AS INT)) as MAX from [@PELVIVIO_FF_ODCM]");
