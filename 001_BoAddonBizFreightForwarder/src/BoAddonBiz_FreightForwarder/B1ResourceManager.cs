@@ -21,9 +21,9 @@ namespace BoAddonBiz_FreightForwarder
         /// <returns>语言文本</returns>
         public string GetMessageFormat(B1Form form, BoLanguages Language, string key)
         {
-            // The path is relative, so it resolves against the current working directory, not the
-            // add-on's folder.
-            var resxfilename = string.Format("Resource\\{0}_Message.resx", Language);
+            // The path is built from the add-on's startup folder, not the current working
+            // directory.
+            var resxfilename = string.Format("{0}\\Resource\\{1}_Message.resx", System.Windows.Forms.Application.StartupPath, Language);
             // Keys are stored as "<form class name>_<key>", e.g. "B1Form_SurverResult_23";
             // renaming a form class breaks its messages.
             var keyname = string.Format("{0}_{1}", form.GetType().Name, key);
@@ -53,7 +53,7 @@ namespace BoAddonBiz_FreightForwarder
         /// <returns></returns>
         public string GetConfig(B1Form form, string key)
         {
-            var resxfilename = "Resource\\Config.resx";
+            var resxfilename = string.Format("{0}\\Resource\\Config.resx", System.Windows.Forms.Application.StartupPath);
             var keyname = string.Format("{0}_{1}", form.GetType().Name, key);
             using (ResXResourceReader reader = new ResXResourceReader(resxfilename))
             {
