@@ -637,7 +637,7 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
         private List<string> CloseSonForms(bool close = true)
         {
             var closArr = new List<string>();
-            foreach (Form formSon in SBOApp.Forms)
+            foreach (Form formSon in SBOApp.Forms.Cast<Form>().Where(f => CB_LABEL_UDS_DBDS_OBJECT_TABLE_DESC.Any(t => f.UniqueID == CurrentForm.DataSources.UserDataSources.Item(t.Split(':')[2]).Value)).ToList())
             {
                 foreach (string sonTable in CB_LABEL_UDS_DBDS_OBJECT_TABLE_DESC)
                 {
@@ -684,6 +684,7 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
                             // Child forms are closed first and the sub-list form last, so the "DT"
                             // table is still readable while the child forms are closed.
                             formSon.Close();
+                            break;
                         }
                     }
                 }
