@@ -444,7 +444,7 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
                     SelectedRow("", ((Matrix)CurrentForm.Items.Item(mtx_uid).Specific).VisualRowCount, "mtx_4", "mtx_1", PELVIVIO_QOT1, "col_14");
                     SelectedRow("", ((Matrix)CurrentForm.Items.Item(mtx_uid).Specific).VisualRowCount, "mtx_4", "mtx_5", PELVIVIO_QOT5, "col_10");
                     ((Matrix)CurrentForm.Items.Item("mtx_2").Specific).Clear();
-                    ((Matrix)CurrentForm.Items.Item("mtx_5").Specific).Clear();
+                    ((Matrix)CurrentForm.Items.Item("mtx_6").Specific).Clear();
                     break;
                 case "mtx_1":
                     CopyMatrix1Row(matrix_row, new List<string>() { "U_ItemName", "U_CargoType"});
