@@ -171,8 +171,8 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
             updateModeSetting.Status = "A";
             updateModeSetting.itmBrowseModeEnable = new[] { "7" };
 
-            // The status item "7" is added to the navigation buttons, giving the set disabled in
-            // update, "C" and "D" states.
+            // The status item "7" is added to the navigation buttons, giving the set kept out of
+            // what is disabled in update, "C" and "D" states.
             string[] updateMode = new string[GoBtnEnables.Length + 1];
             GoBtnEnables.CopyTo(updateMode, 0);
             // Only the status field stays editable when status is "A", and all items except the
@@ -187,11 +187,11 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
 
             BrowseModeSetting addUpModeSetting = FormSetting.FormModeSetting.BrowseModeSettingList.Add();
             addUpModeSetting.Status = "C";
-            addUpModeSetting.itmBrowseModeDisable = updateMode;
+            addUpModeSetting.itmBrowseModeDisable = Utils.GetFormItems(FormSetting.FormXmlDocument, true, updateMode, null);
 
             BrowseModeSetting findModeSetting = FormSetting.FormModeSetting.BrowseModeSettingList.Add();
             findModeSetting.Status = "D";
-            findModeSetting.itmBrowseModeDisable = updateMode;
+            findModeSetting.itmBrowseModeDisable = Utils.GetFormItems(FormSetting.FormXmlDocument, true, updateMode, null);
 
             var items = Utils.GetFormItems(FormSetting.FormXmlDocument, true, null, null);
             // Find mode enables every item plus the status fields, so the search can be made on
@@ -253,11 +253,12 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
             Dictionary<string, object> hardMapping = new Dictionary<string, object>();
             hardMapping.Add("DocEntry", orderEntry);
             hardMapping.Add("DocNum", orderEntry);
-            // Fixed header values replace the quotation's system fields so the copied row looks
-            // like a fresh, open, non-cancelled order of this form's object type.
-            hardMapping.Add("Period", 9);
+            // Fixed header values, and the order's own period and series, replace the quotation's
+            // system fields so the copied row looks like a fresh, open, non-cancelled order of
+            // this form's object type.
+            hardMapping.Add("Period", osod.GetValue("Period", 0).Trim());
             hardMapping.Add("Instance", 0);
-            hardMapping.Add("Series", 64);
+            hardMapping.Add("Series", osod.GetValue("Series", 0).Trim());
             hardMapping.Add("Handwrtten", "N");
             hardMapping.Add("Canceled", "N");
             hardMapping.Add("Object", CurrentForm.TypeEx);
