@@ -252,7 +252,7 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
                                         // characters from the third. SerNum must therefore match
                                         // the current rule layout, or Substring or ParseExact
                                         // throws.
-                                        DateTime lstDateTime = DateTime.ParseExact(SerNum.Substring(start - 1, end - start + 1), datetimepattern, System.Globalization.CultureInfo.InvariantCulture);
+                                        DateTime lstDateTime = start == 0 ? DateTime.Now : DateTime.ParseExact(SerNum.Substring(start - 1, end - start + 1), datetimepattern, System.Globalization.CultureInfo.InvariantCulture);
                                         // reset holds the value of the last Int rule read, so one
                                         // reset mode applies to every serial part. Month and Day
                                         // compare only that field, not the year, so the same month
