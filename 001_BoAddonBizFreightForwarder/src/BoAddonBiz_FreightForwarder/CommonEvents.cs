@@ -682,8 +682,10 @@ namespace BoAddonBiz_FreightForwarder
                                 from [@PELVIVIO_WTM3] T0
 	                                INNER JOIN [@PELVIVIO_WTM2] T1 ON T0.Code = T1.Code
 	                                INNER JOIN [@PELVIVIO_OWTM] T2 ON T0.Code = T2.Code
-                                Where U_TransType = '{0}' order by cast(T0.code as int) desc";
-            oRecordset.DoQuery(string.Format(sql, EscapeSql(activeForm.TypeEx)));
+                                LEFT JOIN [@PELVIVIO_WTM1] T3 ON T2.Code = T3. Code
+                                INNER JOIN [OUSR] T4 ON T3.U_UserID = T4.USERID
+                                Where U_TransType = '{0}' And T4.USER_CODE = '{1}' order by cast(T0.code as int) desc";
+            oRecordset.DoQuery(string.Format(sql, EscapeSql(activeForm.TypeEx), EscapeSql(SBOCompany.UserName)));
             comboBox = ((ComboBox)oForm.Items.Item("7").Specific);
             comboBox.ValidValues.Add(oRecordset.Fields.Item("Code").Value.ToString(), oRecordset.Fields.Item("U_AppName").Value.ToString());
             oHeaderDS.SetValue("U_WtmCode", oHeaderDS.Offset, oRecordset.Fields.Item("Code").Value.ToString());
@@ -813,7 +815,8 @@ namespace BoAddonBiz_FreightForwarder
                         {
                             // A line set to "Y" on a rule with IsCheckChild = "Y" sends its own
                             // DocEntry on to check the detail records linked through U_BaseEntry.
-                            CheckChildFieldIsEmpty(ref BubbleEvent, Status, FieldName, ChildObjectType, oHeaderDS.GetValue("DocEntry", j).Trim());
+                            if (!CheckChildFieldIsEmpty(ref BubbleEvent, Status, FieldName, ChildObjectType, oHeaderDS.GetValue("DocEntry", j).Trim()))
+                                return false;
 
                         }
                     }
@@ -829,9 +832,9 @@ namespace BoAddonBiz_FreightForwarder
                     }
                     if (string.IsNullOrEmpty(oHeaderDS.GetValue(Field, oHeaderDS.Offset).Trim()) || oHeaderDS.GetValue(Field, oHeaderDS.Offset).Trim() == "N")
                     {
-                        // On a single row only an "N" value fails, and only when the rule has
-                        // IsEmpty = "N"; a blank value passes.
-                        if (oHeaderDS.GetValue(Field, oHeaderDS.Offset).Trim() == "N" && IsEmpty == "N")
+                        // On a single row a blank or "N" value fails, and only when the rule has
+                        // IsEmpty = "N".
+                        if (IsEmpty == "N")
                         {
                             BubbleEvent = false;
                             SBOApp.MessageBox(FieldName + " 数据项不允许为空，请检查！");
@@ -840,9 +843,10 @@ namespace BoAddonBiz_FreightForwarder
                     }
                     else if (IsCheckChild == "Y" && oHeaderDS.GetValue(Field, oHeaderDS.Offset).Trim() == "Y")
                     {
-                        // The result of the child check is not used, so checking goes on to the
-                        // next rule; a failure only shows its message and clears BubbleEvent.
-                        CheckChildFieldIsEmpty(ref BubbleEvent, Status, FieldName, ChildObjectType, oHeaderDS.GetValue("DocEntry", oHeaderDS.Offset).Trim());
+                        // A failed child check shows its message, clears BubbleEvent and stops
+                        // the checking.
+                        if (!CheckChildFieldIsEmpty(ref BubbleEvent, Status, FieldName, ChildObjectType, oHeaderDS.GetValue("DocEntry", oHeaderDS.Offset).Trim()))
+                            return false;
 
                         //如果不存在明细，执行明细是否存在 
                     }
