@@ -337,7 +337,7 @@ namespace BoAddonBiz_FreightForwarder.Cost.Bill_Draft
                 {
                     if (grd.DataTable.GetValue("Choose", i) == "Y")
                     {
-                        this.UIChanged("Grid", "Choose", i, true);
+                        this.UIChanged("Grid", "Choose", GetGridRow(grd, i), true);
                     }
                 }
             }
@@ -488,7 +488,7 @@ namespace BoAddonBiz_FreightForwarder.Cost.Bill_Draft
                                 rs.DoQuery("SELECT LineNum,Rate FROM POR1 Where ObjType = '" + BaseType.Replace("'", "''") + "' And DocEntry = '" + BaseEntry + "'");
                             }
                         }
-                        for (int i = 0; i < rs.RecordCount; i++)
+                        for (int i = 0; i < rs.RecordCount && (BaseType == "15" || BaseType == "20"); i++)
                         {
                             oBillDraft.Lines.DeleteDraftLine(int.Parse(BaseType), BaseEntry, rs.Fields.Item("LineNum").Value);
                             rs.MoveNext();
@@ -549,14 +549,14 @@ namespace BoAddonBiz_FreightForwarder.Cost.Bill_Draft
                 if (grd.DataTable.GetValue("Choose", i)=="N")
                 {
                     grd.DataTable.SetValue("Choose", i, "Y");
-                    this.UIChanged("Grid", "Choose", i);
+                    this.UIChanged("Grid", "Choose", GetGridRow(grd, i));
                     if (CurrentForm.Mode != BoFormMode.fm_UPDATE_MODE)
                         CurrentForm.Mode = BoFormMode.fm_UPDATE_MODE;
                 }
                 else
                 {
                     grd.DataTable.SetValue("Choose", i, "N");
-                    this.UIChanged("Grid", "Choose", i);
+                    this.UIChanged("Grid", "Choose", GetGridRow(grd, i));
                     if (CurrentForm.Mode != BoFormMode.fm_UPDATE_MODE)
                         CurrentForm.Mode = BoFormMode.fm_UPDATE_MODE;
                 }
@@ -576,7 +576,7 @@ namespace BoAddonBiz_FreightForwarder.Cost.Bill_Draft
                     if (grd.DataTable.GetValue("Choose", i) == "N")
                     {
                         grd.DataTable.SetValue("Choose", i, "Y");
-                        this.UIChanged("Grid", "Choose", i);
+                        this.UIChanged("Grid", "Choose", GetGridRow(grd, i));
                         if (CurrentForm.Mode != BoFormMode.fm_UPDATE_MODE)
                             CurrentForm.Mode = BoFormMode.fm_UPDATE_MODE;
                     }
@@ -586,12 +586,21 @@ namespace BoAddonBiz_FreightForwarder.Cost.Bill_Draft
                     if (grd.DataTable.GetValue("Choose", i) == "Y")
                     {
                         grd.DataTable.SetValue("Choose", i, "N");
-                        this.UIChanged("Grid", "Choose", i);
+                        this.UIChanged("Grid", "Choose", GetGridRow(grd, i));
                         if (CurrentForm.Mode != BoFormMode.fm_UPDATE_MODE)
                             CurrentForm.Mode = BoFormMode.fm_UPDATE_MODE;
                     }
                 }
             }
+        }
+        private int GetGridRow(SAPbouiCOM.Grid grd, int dtRow)
+        {
+            for (int r = 0; r < grd.Rows.Count; r++)
+            {
+                if (grd.GetDataTableRowIndex(r) == dtRow)
+                    return r;
+            }
+            return dtRow;
         }
         #endregion
     }
