@@ -79,17 +79,15 @@ namespace BoAddonBiz_FreightForwarder.Cost
                     }
                     else
                     {
-                        // Escaping writes the result back into the condition, so each call doubles
-                        // the quotes again: a value a'b becomes a''b, then a''''b on the next
-                        // call.
-                        item.CondVal = item.CondVal.Replace(strChar, strChars);
+                        // Escaping works on a copy, so the condition itself is not changed.
+                        string strCondVal = item.CondVal.Replace(strChar, strChars);
                         if (item.Operation == ConditionOperation.co_LIKE)
                         {
-                            strTempSQLWhere += @"N'%" + item.CondVal + @"%'";
+                            strTempSQLWhere += @"N'%" + strCondVal + @"%'";
                         }
                         else
                         {
-                            strTempSQLWhere += @"N'" + item.CondVal + @"'";
+                            strTempSQLWhere += @"N'" + strCondVal + @"'";
                         }
                     }
                     if (item.BracketCloseNum) strTempSQLWhere += " ) ";
