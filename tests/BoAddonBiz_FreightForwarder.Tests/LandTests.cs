@@ -122,6 +122,16 @@ public class LandTests
             Assert.Equal("Mr Wang|Zhang San|3", Addon.Value("SELECT U_CntctCode || '|' || U_BusinessMan || '|' || U_BnsManCode FROM [@PELVIVIO_" + sheet + "]"));
     }
 
+    [Fact]
+    public void TheShipperListOfALandSheetLeavesOutInactivePartners()
+    {
+        string output = Addon.StartWith(@"INSERT INTO OCRD (CardCode, CardName, CardType, QryGroup5, validFor) VALUES ('P1', 'Old Lines', 'S', 'Y', 'N'), ('P2', 'New Lines', 'S', 'Y', 'Y');",
+            "menu PELVIVIO_LN_BusinessOpera", "menu 1282", "choose Shipper P1", "choose Shipper P2", "form");
+
+        Assert.Contains("No matching records found in OCRD", output);
+        Assert.Contains("Shipper EDIT = \"P2\"", output);
+    }
+
     /// <summary>A land job with two cargo lines and every step switched on; the steps open from its labels.</summary>
     const string LandJob = Company + @"
         INSERT INTO OCRD (CardCode, CardName, CardType) VALUES ('S002', 'Depot Co', 'S');

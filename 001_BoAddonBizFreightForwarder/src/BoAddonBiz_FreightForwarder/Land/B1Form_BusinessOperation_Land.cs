@@ -101,6 +101,7 @@ namespace BoAddonBiz_FreightForwarder.Land
                         {
                             Conditions oCons = new Conditions();
                             Condition oCon = oCons.Add();
+                            oCon.BracketOpenNum = 1;
                             oCon.Alias = "QryGroup5";
                             oCon.CondVal = "Y";
                             oCon.Operation = BoConditionOperation.co_EQUAL;
@@ -117,6 +118,7 @@ namespace BoAddonBiz_FreightForwarder.Land
                             oCon.Alias = "QryGroup7";
                             oCon.CondVal = "Y";
                             oCon.Operation = BoConditionOperation.co_EQUAL;
+                            oCon.BracketCloseNum = 1;
                             // This AND ties the group check to validFor, so only active partners
                             // flagged in group 5, 6 or 7 are listed.
                             oCon.Relationship = BoConditionRelationship.cr_AND;
