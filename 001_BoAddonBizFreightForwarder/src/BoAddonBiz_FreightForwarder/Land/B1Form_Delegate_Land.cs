@@ -191,11 +191,9 @@ namespace BoAddonBiz_FreightForwarder.Land
                             con.Alias = "QryGroup5";
                             con.CondVal = "Y";
                             con.Operation = SAPbouiCOM.BoConditionOperation.co_EQUAL;
-                            // Conditions chain from left to right with no brackets, so this reads
-                            // as QryGroup5 OR QryGroup6 OR (QryGroup7 AND validFor) in list order.
-                            // If the UI API groups them strictly left to right, it becomes ((5 OR
-                            // 6 OR 7) AND validFor). Reordering these blocks changes which
-                            // partners appear.
+                            con.BracketOpenNum = 1;
+                            // Brackets group the property conditions, so this reads as
+                            // (QryGroup5 OR QryGroup6 OR QryGroup7) AND validFor.
                             con.Relationship = SAPbouiCOM.BoConditionRelationship.cr_OR;
 
 
@@ -210,6 +208,7 @@ namespace BoAddonBiz_FreightForwarder.Land
                             con.Alias = "QryGroup7";
                             con.CondVal = "Y";
                             con.Operation = SAPbouiCOM.BoConditionOperation.co_EQUAL;
+                            con.BracketCloseNum = 1;
                             con.Relationship = SAPbouiCOM.BoConditionRelationship.cr_AND;
 
                             con = cons.Add();
