@@ -132,12 +132,13 @@ namespace BoAddonBiz_FreightForwarder.Land
                         break;
                     #endregion
                     #region // 货运代理商
-                    // The chain is QryGroup5 OR QryGroup6 OR QryGroup7, then AND validFor. No
-                    // brackets are set, so the chain is evaluated in the order written.
+                    // The chain is QryGroup5 OR QryGroup6 OR QryGroup7, then AND validFor. The
+                    // three OR conditions are bracketed, so validFor applies to all of them.
                     case "CFL_CarrierNameCardCode":
                         {
                             SAPbouiCOM.Conditions CFLCons = new SAPbouiCOM.Conditions();
                             Condition CFLCon = CFLCons.Add();
+                            CFLCon.BracketOpenNum = 1;
                             CFLCon.Alias = "QryGroup5";
                             CFLCon.CondVal = "Y";
                             CFLCon.Operation = BoConditionOperation.co_EQUAL;
@@ -149,6 +150,7 @@ namespace BoAddonBiz_FreightForwarder.Land
                             CFLCon.Relationship = BoConditionRelationship.cr_OR;
                             CFLCon = CFLCons.Add();
                             CFLCon.Alias = "QryGroup7";
+                            CFLCon.BracketCloseNum = 1;
                             CFLCon.CondVal = "Y";
                             CFLCon.Operation = BoConditionOperation.co_EQUAL;
                             CFLCon.Relationship = BoConditionRelationship.cr_AND;
