@@ -1,4 +1,5 @@
 using System;
+using System.Linq;
 using System.Threading;
 using System.Windows.Forms;
 
@@ -295,7 +296,7 @@ namespace BoAddonBiz_FreightForwarder.ObjectFind
             System.Xml.XmlNode node2 = doc.SelectSingleNode(@"//items/action");
             // Only items under an 'add' action are removed, and new items are appended to the
             // first action node found. This relies on that first node being the add action.
-            foreach (System.Xml.XmlNode node in doc.SelectNodes(@"//items/action[@type='add']/item"))
+            foreach (System.Xml.XmlNode node in doc.SelectNodes(@"//items/action[@type='add']/item").Cast<System.Xml.XmlNode>().ToList())
             {
                 node2.RemoveChild(node);
             }
@@ -384,7 +385,7 @@ namespace BoAddonBiz_FreightForwarder.ObjectFind
             {
                 System.Xml.XmlNode n = cmb.SelectSingleNode("specific/ValidValues/action");
                 string s = n.InnerXml;
-                n.InnerXml = s + @"<ValidValue value=""" + item.Value + @""" description=""" + item.Descr + @""" />";
+                n.InnerXml = s + @"<ValidValue value=""" + System.Security.SecurityElement.Escape(item.Value) + @""" description=""" + System.Security.SecurityElement.Escape(item.Descr) + @""" />";
             }
 
             string str = cmb.OuterXml;
@@ -461,15 +462,15 @@ namespace BoAddonBiz_FreightForwarder.ObjectFind
                     foreach (ObjectFindLine item in this.oFind.Lines)
                     {
                         sql = @"SELECT COUNT('A') FROM [@PELVIVIO_FIND1] Where U_TableName = '" + SqlText(item.TableName) + @"' And U_Field = '" +
-                                        SqlText(item.Field) + @"'";
+                                        SqlText(item.Field) + @"' And DocEntry = " + DocEntry;
 
                         rs.DoQuery(sql);
 
                         if (rs.Fields.Item(0).Value > 0)
                         {
-                            sql = @"UPDATE [@PELVIVIO_FIND1] SET U_IsFind = '{0}',U_IsDisplay = '{1}',U_IsMaster = '{2}' Where U_TableName = '{3}' And U_Field = '{4}'";
+                            sql = @"UPDATE [@PELVIVIO_FIND1] SET U_IsFind = '{0}',U_IsDisplay = '{1}',U_IsMaster = '{2}' Where U_TableName = '{3}' And U_Field = '{4}' And DocEntry = {5}";
                             rs.DoQuery(
-                                string.Format(sql, item.IsFind ? "Y" : "N", item.IsDisplay ? "Y" : "N", item.Master ? "Y" : "N", SqlText(item.TableName), SqlText(item.Field))
+                                string.Format(sql, item.IsFind ? "Y" : "N", item.IsDisplay ? "Y" : "N", item.Master ? "Y" : "N", SqlText(item.TableName), SqlText(item.Field), DocEntry)
                             );
                         }
                         else
