@@ -370,6 +370,10 @@ namespace BoAddonBiz_FreightForwarder.ObjectFind
             {
                 _fields.Remove(_Field);
             }
+            if (oLine.IsFind && _Wherefields.Exists(oLine.TableName, oLine.Field))
+            {
+                _Wherefields.Remove(oLine.TableName, oLine.Field);
+            }
             if (oLine.IsFind || oLine.IsDisplay)
             {
                 // A table is dropped only when no display field or where field still refers to it.
@@ -377,10 +381,6 @@ namespace BoAddonBiz_FreightForwarder.ObjectFind
                 {
                     _tables.Remove(oLine.TableName);
                 }
-            }
-            if (oLine.IsFind && _Wherefields.Exists(oLine.TableName, oLine.Field))
-            {
-                _Wherefields.Remove(oLine.TableName, oLine.Field);
             }
         }
 
