@@ -124,18 +124,16 @@ namespace BoAddonBiz_FreightForwarder.Sea
 
                 SAPbouiCOM.DBDataSource ArrPortDS = CurrentForm.DataSources.DBDataSources.Item(ThisTableName);
 
-                // The SBL receiver is copied on every open, including browse mode, and row 0 of
-                // BNO4 is used.
-                CurrentForm.DataSources.DBDataSources.Item("@PELVIVIO_SE_OARP").SetValue("U_SBLReceiverCode", 0,
-                    BNOForm.DataSources.DBDataSources.Item("@PELVIVIO_SE_BNO4").GetValue("U_ReceiverCode", 0));
-
-                CurrentForm.DataSources.DBDataSources.Item("@PELVIVIO_SE_OARP").SetValue("U_SBLReceiverName", 0,
-                    BNOForm.DataSources.DBDataSources.Item("@PELVIVIO_SE_BNO4").GetValue("U_Receiver", 0));
-
-                // The other copied fields are filled only in add mode, so saved records keep their
-                // own values.
+                // The copied fields, the SBL receiver from row 0 of BNO4 among them, are filled
+                // only in add mode, so saved records keep their own values.
                 if (this.CurrentForm.Mode == BoFormMode.fm_ADD_MODE)
                 {
+                    CurrentForm.DataSources.DBDataSources.Item("@PELVIVIO_SE_OARP").SetValue("U_SBLReceiverCode", 0,
+                        BNOForm.DataSources.DBDataSources.Item("@PELVIVIO_SE_BNO4").GetValue("U_ReceiverCode", 0));
+
+                    CurrentForm.DataSources.DBDataSources.Item("@PELVIVIO_SE_OARP").SetValue("U_SBLReceiverName", 0,
+                        BNOForm.DataSources.DBDataSources.Item("@PELVIVIO_SE_BNO4").GetValue("U_Receiver", 0));
+
                     ArrPortDS.SetValue("U_MBLEntry", 0, MBLDS.GetValue("U_MBLEntry", 0));
                     ArrPortDS.SetValue("U_MBLNumber", 0, MBLDS.GetValue("U_MBLNumber", 0));
                     ArrPortDS.SetValue("U_SBLNumber", 0, MBLDS.GetValue("U_SBLNumber", 0));
