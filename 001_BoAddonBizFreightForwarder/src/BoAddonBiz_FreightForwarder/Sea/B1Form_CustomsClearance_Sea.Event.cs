@@ -89,9 +89,10 @@ namespace BoAddonBiz_FreightForwarder.Sea
 
             //载入增行事件
             Matrix_AutoAddLine();
-            // Runs before the FatherFormUID check and reads FatherFormUID straight away, so it
-            // assumes the form was always opened from a parent.
-            CalculationLagDeclarationDate(InitPar);
+            // Reads FatherFormUID straight away, so it runs only when the form was opened from
+            // a parent.
+            if (!string.IsNullOrEmpty(InitPar.FatherFormUID))
+                CalculationLagDeclarationDate(InitPar);
             //如果是从单据新增,则设置预先选择额值
             if (!string.IsNullOrEmpty(InitPar.FatherFormUID))
             {
