@@ -355,6 +355,7 @@ namespace BoAddonBiz_FreightForwarder.SystemForm
                     sql = @"
 									SELECT TOP 1 * 
 									FROM (
+                                    SELECT * FROM (
                                     SELECT Top 1 T0.CardCode,T0.SlpCode
                                     FROM OCRD T0
                                     Where T0.DocEntry > (
@@ -362,6 +363,8 @@ namespace BoAddonBiz_FreightForwarder.SystemForm
 					                                    FROM OCRD T0
 					                                    Where T0.CardCode = '{0}'
 					                                    )  And T0.SlpCode in ({1})
+                                    Order By T0.DocEntry Asc
+                                    ) T1
 									UNION ALL
                                     SELECT Top 1 T0.CardCode,T0.SlpCode
                                     FROM OCRD T0
@@ -376,6 +379,7 @@ namespace BoAddonBiz_FreightForwarder.SystemForm
                     sql = @"
 										SELECT Top 1 * 
 										FROM ( 
+											SELECT * FROM (
 											SELECT Top 1 T0.CardCode ,T0.SlpCode
 											FROM OCRD T0
 											Where T0.DocEntry < (
@@ -383,6 +387,8 @@ namespace BoAddonBiz_FreightForwarder.SystemForm
 																	FROM OCRD T0
 																	Where T0.CardCode = '{0}'
 																)  And T0.SlpCode in ({1})
+											Order By T0.DocEntry Desc
+											) T1
 											UNION ALL
 											SELECT Top 1 T0.CardCode ,T0.SlpCode
 											FROM OCRD T0
@@ -458,6 +464,7 @@ namespace BoAddonBiz_FreightForwarder.SystemForm
 					                                    FROM OCRD T0
 					                                    Where T0.CardCode = '{0}'
 					                                    )
+                                    Order By T0.DocEntry Asc
 
                                     ";
                     break;
@@ -472,6 +479,7 @@ namespace BoAddonBiz_FreightForwarder.SystemForm
 					                                    FROM OCRD T0
 					                                    Where T0.CardCode = '{0}'
 					                                    ) 
+                                    Order By T0.DocEntry Desc
 
                                     ";
                     break;
