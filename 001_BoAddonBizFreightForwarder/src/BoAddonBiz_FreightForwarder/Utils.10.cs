@@ -25,8 +25,7 @@ namespace BoAddonBiz_FreightForwarder
                     // untouched.
                     return;
                 }
-                // Every read and write below uses the caller's Offset row, except U_Quantity,
-                // which is written at datasource.Offset.
+                // Every read and write below uses the caller's Offset row.
                 datasource = oForm.DataSources.DBDataSources.Item(DataTable);
                 double VL = 0;
                 double SL = 0;
@@ -141,7 +140,7 @@ namespace BoAddonBiz_FreightForwarder
                     Quantity = Regex.Split(CargoSize, @"[\s\r;]+").Where(item => { return Regex.Split(item, @"[\*×xX]").Length == 4 || Regex.Split(item, @"[\*×xX]").Length == 5; })
                         .Select(item => double.Parse(Regex.Split(item, @"[\*×xX]")[3])).Aggregate((i, j) => i + j);
 
-                    datasource.SetValue("U_Quantity", datasource.Offset, Quantity.ToString());
+                    datasource.SetValue("U_Quantity", Offset, Quantity.ToString());
                 }
             }
             catch (Exception ex)
