@@ -192,9 +192,9 @@ namespace BoAddonBiz_FreightForwarder
                     string DocEntry = dt.GetValue("DocEntry", i).ToString().Trim();
                     string formUID = dt.GetValue("FormUID", i).ToString().Trim();
 
-                    // Unlike the count method, an empty FormUID alone picks the database path; the
-                    // form is not checked to be still open.
-                    if (string.IsNullOrEmpty(formUID))
+                    // As in the count method, an empty FormUID or a form that is no longer open
+                    // picks the database path.
+                    if (string.IsNullOrEmpty(formUID) || GetForm(SBOApp, formUID) == null)
                     {
                         int pckDocEntry;
                         int.TryParse(DocEntry, out pckDocEntry);
