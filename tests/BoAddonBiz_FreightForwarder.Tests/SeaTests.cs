@@ -253,4 +253,12 @@ public class SeaTests
         Assert.Equal("999-12345675|H-1|C001", Addon.Value("SELECT U_MBLNumber || '|' || U_SBLNumber || '|' || U_SBLReceiverCode FROM [@PELVIVIO_FF_OARP]"));
         Assert.Equal(new DateTime(2026, 12, 3), Convert.ToDateTime(Addon.Value("SELECT U_ATA FROM [@PELVIVIO_FF_OBNO]")));
     }
+
+    [Fact]
+    public void AContainerNumberGetsItsCheckDigit()
+    {
+        string output = Addon.Start("menu PELVIVIO_SE_Container", "set 4 zimu", "set 5 123456", "click 1");
+
+        Assert.Contains("箱号：ZIMU1234569", output);
+    }
 }

@@ -17,9 +17,9 @@ namespace BoAddonBiz_FreightForwarder
             {
                 // Each character is mapped through the lookup string to its value, weighted by 2^i
                 // (position 0 has weight 1, position 9 has weight 512), and the weighted sum is
-                // taken mod 11. The pattern only matches a value followed by "/", so the last
-                // entry in the string never matches and gives an empty value.
-                double sum = (OwnerCode + RegistrationCode).ToCharArray().Select((x, i) => Convert.ToInt32(new Regex(string.Format("(?<={0}=)\\d+(?=/)", x.ToString().ToUpper()), RegexOptions.None).Match("0=0/1=1/2=2/3=3/4=4/5=5/6=6/7=7/8=8/9=9/A=10/B=12/C=13/D=14/E=15/F=16/G=17/H=18/I=19/J=20/K=21/L=23/M=24/N=25/O=26/P=27/Q=28/R=29/S=30/T=31/U=32/V=34/W=35/X=36/Y=37/Z=38").Value) * Math.Pow(2, i + 1 - 1)).Aggregate((i, j) => i + j) % 11;
+                // taken mod 11. The pattern only matches a value followed by "/", so every
+                // entry in the string, the last included, ends with "/".
+                double sum = (OwnerCode + RegistrationCode).ToCharArray().Select((x, i) => Convert.ToInt32(new Regex(string.Format("(?<={0}=)\\d+(?=/)", x.ToString().ToUpper()), RegexOptions.None).Match("0=0/1=1/2=2/3=3/4=4/5=5/6=6/7=7/8=8/9=9/A=10/B=12/C=13/D=14/E=15/F=16/G=17/H=18/I=19/J=20/K=21/L=23/M=24/N=25/O=26/P=27/Q=28/R=29/S=30/T=31/U=32/V=34/W=35/X=36/Y=37/Z=38/").Value) * Math.Pow(2, i + 1 - 1)).Aggregate((i, j) => i + j) % 11;
                 // A remainder of 10 is returned as "0", so the result is always a single digit
                 // from 0 to 9.
                 return (Convert.ToInt32(sum) == 10 ? 0 : sum).ToString();
