@@ -26,13 +26,19 @@ namespace BoAddonBiz_FreightForwarder
                     sql = @"
 							SELECT TOP 1 * 
 							FROM (
-                                    SELECT Top 1 T0.DocEntry,T0.UserSign,1 OrderID
-                                    FROM {0} T0
-                                    Where T0.DocEntry >{1} And T0.UserSign in ({2})
+                                    SELECT * FROM (
+                                        SELECT Top 1 T0.DocEntry,T0.UserSign,1 OrderID
+                                        FROM {0} T0
+                                        Where T0.DocEntry >{1} And T0.UserSign in ({2})
+                                        Order By DocEntry asc
+                                    ) T0
 									UNION ALL
-                                    SELECT Top 1 T0.DocEntry,T0.UserSign,2 OrderID
-                                    FROM {0} T0
-                                    Where T0.UserSign in ({2})			
+                                    SELECT * FROM (
+                                        SELECT Top 1 T0.DocEntry,T0.UserSign,2 OrderID
+                                        FROM {0} T0
+                                        Where T0.UserSign in ({2})
+                                        Order By DocEntry asc
+                                    ) T1
 							) T0 
                             Order By OrderID";
                     break;
@@ -117,13 +123,15 @@ namespace BoAddonBiz_FreightForwarder
                     sql = @"
                                     SELECT Top 1 T0.DocEntry,T0.UserSign
                                     FROM {0} T0
-                                    Where T0.DocEntry > {1}";
+                                    Where T0.DocEntry > {1}
+                                    Order By T0.DocEntry Asc";
                     break;
                 case "1289":
                     sql = @"
                                     SELECT Top 1 T0.DocEntry ,T0.UserSign
                                     FROM {0} T0
-                                    Where T0.DocEntry < {1}";
+                                    Where T0.DocEntry < {1}
+                                    Order By T0.DocEntry Desc";
                     break;
                 case "1290":
                     sql = @"
