@@ -21,9 +21,9 @@ namespace BoAddonBiz_FreightForwarder
             if (mtx.VisualRowCount < row) return;
 
             List<int> actions = new List<int>();
-            // The loop runs up to and including VisualRowCount, so it also visits index 0; grid
-            // rows start at 1 in the UI API.
-            if (row <= 0) { for (int i = 0; i <= mtx.VisualRowCount; i++) actions.Add(i); }
+            // The loop runs from 1 up to and including VisualRowCount, since grid rows start at 1
+            // in the UI API.
+            if (row <= 0) { for (int i = 1; i <= mtx.VisualRowCount; i++) actions.Add(i); }
             else actions.Add(row);
 
             foreach (int row_value in actions)
@@ -105,7 +105,7 @@ namespace BoAddonBiz_FreightForwarder
                     for (int j = 0; j < dbds_material.Size; j++)
                     {
                         // Every detail value must parse as a decimal; an empty or non-numeric
-                        // value throws, and the form then stays frozen.
+                        // value throws, and the form is unfrozen before the exception is rethrown.
                         totale = totale + decimal.Parse(dbds_material.GetValue(s.Split(':')[1], j).Trim());
                     }
                     dbds.SetValue(s.Split(':')[0], dbds.Offset, totale.ToString());
@@ -114,6 +114,7 @@ namespace BoAddonBiz_FreightForwarder
             }
             catch (Exception ex)
             {
+                form.Freeze(false);
                 throw ex;
             }
         }
@@ -133,8 +134,8 @@ namespace BoAddonBiz_FreightForwarder
                 dbds_material = form.DataSources.DBDataSources.Item(MaterialTableName);
                 for (int j = 0; j < dbds_material.Size; j++)
                 {
-                    // As in the other overload, a blank value throws and the Freeze(false) below
-                    // is skipped.
+                    // As in the other overload, a blank value throws and the form is unfrozen
+                    // in the catch block.
                     totalq = totalq + decimal.Parse(dbds_material.GetValue("U_Quantity", j).Trim());
                     totalgw = totalgw + decimal.Parse(dbds_material.GetValue("U_GrossWeight", j).Trim());
                     totalbw = totalbw + decimal.Parse(dbds_material.GetValue("U_BillingWeight", j).Trim());
@@ -150,6 +151,7 @@ namespace BoAddonBiz_FreightForwarder
             }
             catch (Exception ex)
             {
+                form.Freeze(false);
                 throw ex;
             }
         }
