@@ -162,6 +162,13 @@ namespace BoAddonBiz_FreightForwarder
                 if (!string.IsNullOrEmpty(strValue) && strValue.Equals(DataTable)) //  根据输入的表来取
                 {
                     strUseValue = oItem.Specific.DataBind.Alias;
+                    // Non-user fields are not in CUFD, so their type and size come from the data source.
+                    if (!strUseValue.StartsWith("U_"))
+                    {
+                        SAPbouiCOM.Field oSysField = oDBDS.Fields.Item(strUseValue);
+                        ossDT.Columns.Add(strUseValue, oSysField.Type, oSysField.Size);
+                        continue;
+                    }
                     // The bound alias carries the "U_" prefix, but CUFD stores AliasID without it,
                     // so the first two characters are cut (e.g. "U_Currency" becomes "Currency").
                     // An alias shorter than two characters makes Substring throw.
