@@ -39,10 +39,10 @@ namespace SAPbouiCOM
 	public enum BoStatusBarMessageType
 	{
 		/// <summary>
-		/// Values are passed to the host as integers, so the explicit numbers matter: None is -1,
+		/// Values are passed to the host as integers, so the explicit numbers matter: None is 0,
 		/// then Warning 1, Error 2, Success 3.
 		/// </summary>
-		smt_None = -1,
+		smt_None = 0,
 		smt_Warning = 1,
 		smt_Error,
 		smt_Success
