@@ -10,10 +10,10 @@ namespace CrystalReportPrintLibrary
     {
         public void CrystalReportPrint(OperateType oOperateType, string FileName, IList<Parameter> oParameters, string PrinterName=null)
         {
+            //新建报表文档
+            ReportDocument orpt = new ReportDocument();
             try
             {
-                //新建报表文档
-                ReportDocument orpt = new ReportDocument();
                 #region 读取报表模板
                 // Checked before Load so a missing path gives its own message rather than an
                 // engine error.
@@ -88,6 +88,11 @@ namespace CrystalReportPrintLibrary
             {
                 // Rethrowing with throw err resets the stack trace to this line.
                 throw err;
+            }
+            finally
+            {
+                orpt.Close();
+                orpt.Dispose();
             }
         }
         private ReportDocument ConnectLogon(ReportDocument Report, LogonInfo oLogonInfo)

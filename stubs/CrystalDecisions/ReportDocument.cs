@@ -59,6 +59,17 @@ namespace CrystalDecisions.CrystalReports.Engine
                 File.AppendAllText(Path.Combine(string.IsNullOrEmpty(folder) ? "." : folder, printer + ".txt"), text, Encoding.UTF8);
         }
 
+        public void Close()
+        {
+            definition = null;
+            values.Clear();
+        }
+
+        public void Dispose()
+        {
+            Close();
+        }
+
         internal string Render()
         {
             StringBuilder text = new StringBuilder();
