@@ -296,11 +296,13 @@ namespace SAPBoAddonUI
                     }
                 }
             }
-            // The lookup matches the first element anywhere in the document whose attribute named
-            // by the last [Key] property equals that value. If no property carries [Key], key
+            // The lookup matches the first element of the object's kind ("column" for a Column,
+            // "item" for an Item, any element otherwise) anywhere in the document whose attribute
+            // named by the last [Key] property equals that value. If no property carries [Key], key
             // stays empty and the XPath is malformed. A value containing a single quote also
             // breaks the expression.
-            XmlNode node = xml.SelectSingleNode(string.Format("//*[@{0}='{1}']",key,value));
+            string elementName = obj is Column ? "column" : (obj is Item ? "item" : "*");
+            XmlNode node = xml.SelectSingleNode(string.Format("//{0}[@{1}='{2}']",elementName,key,value));
             // The event is raised with the key and value that failed to match, and that object is
             // then skipped. Its children were already handled in the property loop above.
             if (node == null && _ElementNoFoundHandlerList != null)
