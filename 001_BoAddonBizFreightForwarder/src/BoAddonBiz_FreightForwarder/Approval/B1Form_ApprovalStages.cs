@@ -106,8 +106,8 @@ namespace BoAddonBiz_FreightForwarder.Approval
 
             //设置单号
             oRst.DoQuery(@"SELECT Autokey FROM ONNM  Where ObjectCode = 'PELVIVIO_ApprovalStages'");
-            oHeader.SetValue("Code", oHeader.Offset, oRst.Fields.Item("Autokey").Value);
-            oHeader.SetValue("Name", oHeader.Offset, oRst.Fields.Item("Autokey").Value);
+            oHeader.SetValue("Code", oHeader.Offset, Convert.ToString(oRst.Fields.Item("Autokey").Value));
+            oHeader.SetValue("Name", oHeader.Offset, Convert.ToString(oRst.Fields.Item("Autokey").Value));
 
         }
         private void GetDepartment(int row)

@@ -178,9 +178,9 @@ namespace BoAddonBiz_FreightForwarder.Approval
             // The code comes from the numbering series row for this object, because the form is
             // set not to fetch its next number itself.
             oRec.DoQuery("SELECT Autokey FROM ONNM  Where ObjectCode = 'PELVIVIO_ApprovalTem'");
-            drvDataTemp.SetValue("Code", drvDataTemp.Offset, oRec.Fields.Item("Autokey").Value);
+            drvDataTemp.SetValue("Code", drvDataTemp.Offset, Convert.ToString(oRec.Fields.Item("Autokey").Value));
             // Name gets the same value as Code, so both always match for a template saved here.
-            drvDataTemp.SetValue("Name", drvDataTemp.Offset, oRec.Fields.Item("Autokey").Value);
+            drvDataTemp.SetValue("Name", drvDataTemp.Offset, Convert.ToString(oRec.Fields.Item("Autokey").Value));
 
             #region 判断是否有选择审核单据
 
