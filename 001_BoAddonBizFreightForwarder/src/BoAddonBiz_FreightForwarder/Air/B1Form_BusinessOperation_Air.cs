@@ -118,12 +118,12 @@ namespace BoAddonBiz_FreightForwarder.Air
                         // interop type has no public constructor.
                         oConditions = new SAPbouiCOM.Conditions();
                         oCondition = oConditions.Add();
+                        oCondition.BracketOpenNum = 1;
                         oCondition.Alias = "QryGroup5";
                         oCondition.CondVal = "Y";
                         oCondition.Operation = SAPbouiCOM.BoConditionOperation.co_EQUAL;
                         // In this API, Relationship joins a condition to the one added after it.
-                        // The chain reads as QryGroup5 OR QryGroup6 OR QryGroup7 AND validFor, and
-                        // there are no brackets.
+                        // The chain reads as (QryGroup5 OR QryGroup6 OR QryGroup7) AND validFor.
                         oCondition.Relationship = SAPbouiCOM.BoConditionRelationship.cr_OR;
                         oCondition = oConditions.Add();
                         oCondition.Alias = "QryGroup6";
@@ -134,6 +134,7 @@ namespace BoAddonBiz_FreightForwarder.Air
                         oCondition.Alias = "QryGroup7";
                         oCondition.CondVal = "Y";
                         oCondition.Operation = SAPbouiCOM.BoConditionOperation.co_EQUAL;
+                        oCondition.BracketCloseNum = 1;
                         oCondition.Relationship = SAPbouiCOM.BoConditionRelationship.cr_AND;
                         oCondition = oConditions.Add();
                         oCondition.Alias = "validFor";
@@ -176,6 +177,7 @@ namespace BoAddonBiz_FreightForwarder.Air
                     case "CFL_OCRD_F":  //承运商
                         oConditions = new SAPbouiCOM.Conditions();
                         oCondition = oConditions.Add();
+                        oCondition.BracketOpenNum = 1;
                         oCondition.Alias = "QryGroup5";
                         oCondition.CondVal = "Y";
                         oCondition.Operation = SAPbouiCOM.BoConditionOperation.co_EQUAL;
@@ -189,6 +191,7 @@ namespace BoAddonBiz_FreightForwarder.Air
                         oCondition.Alias = "QryGroup7";
                         oCondition.CondVal = "Y";
                         oCondition.Operation = SAPbouiCOM.BoConditionOperation.co_EQUAL;
+                        oCondition.BracketCloseNum = 1;
                         oCondition.Relationship = SAPbouiCOM.BoConditionRelationship.cr_AND;
                         oCondition = oConditions.Add();
                         oCondition.Alias = "validFor";

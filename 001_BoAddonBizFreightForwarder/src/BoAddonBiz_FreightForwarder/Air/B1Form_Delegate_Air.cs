@@ -168,9 +168,9 @@ namespace BoAddonBiz_FreightForwarder.Air
                         Conditions blzsp = new Conditions();//创建条件类型实例
                         //创建条件参数
                         Condition blzsp1 = blzsp.Add();
-                        // QryGroup5, QryGroup6 and QryGroup7 are chained with OR, and QryGroup7 is
-                        // joined to validFor by AND. Grouping follows the order added, so moving a
-                        // condition changes which partners appear.
+                        // QryGroup5, QryGroup6 and QryGroup7 are chained with OR inside brackets, and
+                        // the bracket is joined to validFor by AND.
+                        blzsp1.BracketOpenNum = 1;
                         blzsp1.Alias = "QryGroup5";
                         blzsp1.CondVal = "Y";
                         blzsp1.Operation = SAPbouiCOM.BoConditionOperation.co_EQUAL;
@@ -184,6 +184,7 @@ namespace BoAddonBiz_FreightForwarder.Air
                         blzsp3.Alias = "QryGroup7";
                         blzsp3.CondVal = "Y";
                         blzsp3.Operation = SAPbouiCOM.BoConditionOperation.co_EQUAL;
+                        blzsp3.BracketCloseNum = 1;
                         blzsp3.Relationship = SAPbouiCOM.BoConditionRelationship.cr_AND;
                         Condition blzsp4 = blzsp.Add();
                         blzsp4.Alias = "validFor";

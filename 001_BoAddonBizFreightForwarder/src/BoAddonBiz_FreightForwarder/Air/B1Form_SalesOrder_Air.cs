@@ -149,12 +149,13 @@ namespace BoAddonBiz_FreightForwarder.Air
                         oCFL.SetConditions(oCond_1);
                         return;
                     // A condition's Relationship links it to the next condition. So this chain
-                    // reads QryGroup5 OR QryGroup6 OR QryGroup7, then AND validFor. No brackets
-                    // are set, so grouping follows the UI API's own order of evaluation.
+                    // reads QryGroup5 OR QryGroup6 OR QryGroup7, then AND validFor. The three OR
+                    // conditions are bracketed, so validFor applies to all of them.
                     case "CFL_CarrierNameCardCode":
                         Conditions oCond_2 = new Conditions();
                         Condition oC_2;
                         oC_2 = oCond_2.Add();
+                        oC_2.BracketOpenNum = 1;
                         oC_2.Alias = "QryGroup5";
                         oC_2.CondVal = "Y";
                         oC_2.Operation = BoConditionOperation.co_EQUAL;
@@ -168,6 +169,7 @@ namespace BoAddonBiz_FreightForwarder.Air
                         oC_2.Alias = "QryGroup7";
                         oC_2.CondVal = "Y";
                         oC_2.Operation = BoConditionOperation.co_EQUAL;
+                        oC_2.BracketCloseNum = 1;
                         oC_2.Relationship = BoConditionRelationship.cr_AND;
                         oC_2 = oCond_2.Add();
                         oC_2.Alias = "validFor";

@@ -313,10 +313,10 @@ namespace BoAddonBiz_FreightForwarder.Sea
                     case "CFL_BookingAgentCardCode":
                         Conditions oCond_BookingAgent = new Conditions();
                         // SetConditions applies each condition's Relationship to the next one in
-                        // order, with no grouping. Here that reads QryGroup4 OR QryGroup5 OR
-                        // QryGroup7 OR QryGroup13 AND validFor = Y. Reordering these entries or
-                        // changing any single Relationship changes which partners are listed.
+                        // order, and the brackets group the flags. Here that reads (QryGroup4 OR
+                        // QryGroup5 OR QryGroup7 OR QryGroup13) AND validFor = Y.
                         Condition oCond_BookingAgent_item = oCond_BookingAgent.Add();
+                        oCond_BookingAgent_item.BracketOpenNum = 1;
                         oCond_BookingAgent_item.Alias = "QryGroup4";
                         oCond_BookingAgent_item.CondVal = "Y";
                         oCond_BookingAgent_item.Operation = BoConditionOperation.co_EQUAL;
@@ -341,6 +341,7 @@ namespace BoAddonBiz_FreightForwarder.Sea
                         // The last group flag uses AND so that the active-partner check on
                         // validFor is chained on. The final condition has no Relationship because
                         // nothing follows it.
+                        oCond_BookingAgent_item.BracketCloseNum = 1;
                         oCond_BookingAgent_item.Relationship = BoConditionRelationship.cr_AND;
 
                         oCond_BookingAgent_item = oCond_BookingAgent.Add();
@@ -370,6 +371,7 @@ namespace BoAddonBiz_FreightForwarder.Sea
                     case "CFL_OCRD_TP":
                         Conditions oCond_OCRD_TP = new Conditions();
                         Condition oCond_OCRD_TP_item = oCond_OCRD_TP.Add();
+                        oCond_OCRD_TP_item.BracketOpenNum = 1;
                         oCond_OCRD_TP_item.Alias = "QryGroup7";
                         oCond_OCRD_TP_item.CondVal ="Y";
                         oCond_OCRD_TP_item.Operation = BoConditionOperation.co_EQUAL;
@@ -379,6 +381,7 @@ namespace BoAddonBiz_FreightForwarder.Sea
                         oCond_OCRD_TP_item.Alias = "QryGroup13";
                         oCond_OCRD_TP_item.CondVal = "Y";
                         oCond_OCRD_TP_item.Operation = BoConditionOperation.co_EQUAL;
+                        oCond_OCRD_TP_item.BracketCloseNum = 1;
                         oCond_OCRD_TP_item.Relationship = BoConditionRelationship.cr_AND;
 
                         oCond_OCRD_TP_item = oCond_OCRD_TP.Add();
@@ -393,6 +396,7 @@ namespace BoAddonBiz_FreightForwarder.Sea
                     case "CFL_OCRD_T":
                         Conditions oCond_OCRD_T = new Conditions();
                         Condition oCond_OCRD_T_item = oCond_OCRD_T.Add();
+                        oCond_OCRD_T_item.BracketOpenNum = 1;
                         oCond_OCRD_T_item.Alias = "QryGroup7";
                         oCond_OCRD_T_item.CondVal = "Y";
                         oCond_OCRD_T_item.Operation = BoConditionOperation.co_EQUAL;
@@ -402,6 +406,7 @@ namespace BoAddonBiz_FreightForwarder.Sea
                         oCond_OCRD_T_item.Alias = "QryGroup13";
                         oCond_OCRD_T_item.CondVal =  "Y" ;
                         oCond_OCRD_T_item.Operation = BoConditionOperation.co_EQUAL;
+                        oCond_OCRD_T_item.BracketCloseNum = 1;
                         oCond_OCRD_T_item.Relationship = BoConditionRelationship.cr_AND;
 
                         oCond_OCRD_T_item = oCond_OCRD_T.Add();
@@ -416,6 +421,7 @@ namespace BoAddonBiz_FreightForwarder.Sea
                         Condition oCond_OCRD_ED_item = oCond_OCRD_ED.Add();
                         // The ED and SD lists use the same four partner groups, 7, 11, 12 and 13;
                         // keep them in step if the groups change.
+                        oCond_OCRD_ED_item.BracketOpenNum = 1;
                         oCond_OCRD_ED_item.Alias = "QryGroup7";
                         oCond_OCRD_ED_item.CondVal =  "Y" ;
                         oCond_OCRD_ED_item.Operation = BoConditionOperation.co_EQUAL;
@@ -437,6 +443,7 @@ namespace BoAddonBiz_FreightForwarder.Sea
                         oCond_OCRD_ED_item.Alias = "QryGroup13";
                         oCond_OCRD_ED_item.CondVal ="Y" ;
                         oCond_OCRD_ED_item.Operation = BoConditionOperation.co_EQUAL;
+                        oCond_OCRD_ED_item.BracketCloseNum = 1;
                         oCond_OCRD_ED_item.Relationship = BoConditionRelationship.cr_AND;
 
                         oCond_OCRD_ED_item = oCond_OCRD_ED.Add();
@@ -450,6 +457,7 @@ namespace BoAddonBiz_FreightForwarder.Sea
                     case "CFL_OCRD_SD":
                         Conditions oCond_OCRD_SD = new Conditions();
                         Condition oCond_OCRD_SD_item = oCond_OCRD_SD.Add();
+                        oCond_OCRD_SD_item.BracketOpenNum = 1;
                         oCond_OCRD_SD_item.Alias = "QryGroup7";
                         oCond_OCRD_SD_item.CondVal =  "Y" ;
                         oCond_OCRD_SD_item.Operation = BoConditionOperation.co_EQUAL;
@@ -471,6 +479,7 @@ namespace BoAddonBiz_FreightForwarder.Sea
                         oCond_OCRD_SD_item.Alias = "QryGroup13";
                         oCond_OCRD_SD_item.CondVal =  "Y" ;
                         oCond_OCRD_SD_item.Operation = BoConditionOperation.co_EQUAL;
+                        oCond_OCRD_SD_item.BracketCloseNum = 1;
                         oCond_OCRD_SD_item.Relationship = BoConditionRelationship.cr_AND;
 
                         oCond_OCRD_SD_item = oCond_OCRD_SD.Add();
@@ -486,6 +495,7 @@ namespace BoAddonBiz_FreightForwarder.Sea
                         // The S and R lists share the same filter, partner groups 11 or 12
                         // together with validFor = Y.
                         Condition oCond_OCRD_S_item = oCond_OCRD_S.Add();
+                        oCond_OCRD_S_item.BracketOpenNum = 1;
                         oCond_OCRD_S_item.Alias = "QryGroup11";
                         oCond_OCRD_S_item.CondVal = "Y";
                         oCond_OCRD_S_item.Operation = BoConditionOperation.co_EQUAL;
@@ -495,6 +505,7 @@ namespace BoAddonBiz_FreightForwarder.Sea
                         oCond_OCRD_S_item.Alias = "QryGroup12";
                         oCond_OCRD_S_item.CondVal =  "Y" ;
                         oCond_OCRD_S_item.Operation = BoConditionOperation.co_EQUAL;
+                        oCond_OCRD_S_item.BracketCloseNum = 1;
                         oCond_OCRD_S_item.Relationship = BoConditionRelationship.cr_AND;
 
                         oCond_OCRD_S_item = oCond_OCRD_S.Add();
@@ -508,6 +519,7 @@ namespace BoAddonBiz_FreightForwarder.Sea
 
                         Conditions oCond_OCRD_R = new Conditions();
                         Condition oCond_OCRD_R_item = oCond_OCRD_R.Add();
+                        oCond_OCRD_R_item.BracketOpenNum = 1;
                         oCond_OCRD_R_item.Alias = "QryGroup11";
                         oCond_OCRD_R_item.CondVal =  "Y" ;
                         oCond_OCRD_R_item.Operation = BoConditionOperation.co_EQUAL;
@@ -517,6 +529,7 @@ namespace BoAddonBiz_FreightForwarder.Sea
                         oCond_OCRD_R_item.Alias = "QryGroup12";
                         oCond_OCRD_R_item.CondVal =  "Y" ;
                         oCond_OCRD_R_item.Operation = BoConditionOperation.co_EQUAL;
+                        oCond_OCRD_R_item.BracketCloseNum = 1;
                         oCond_OCRD_R_item.Relationship = BoConditionRelationship.cr_AND;
 
                         oCond_OCRD_R_item = oCond_OCRD_R.Add();

@@ -193,6 +193,7 @@ namespace BoAddonBiz_FreightForwarder.Sea
                         // built each time the picker opens, so earlier filters never build up.
                         Conditions oConditions = (Conditions)Activator.CreateInstance(Type.GetTypeFromCLSID(Guid.Parse("2BF953B9-745C-4CFE-8337-094653DE508B")));
                         SAPbouiCOM.Condition oCondition = oConditions.Add();
+                        oCondition.BracketOpenNum = 1;
                         oCondition.Alias = "QryGroup7";
                         oCondition.CondVal = "Y";
                         oCondition.Operation = BoConditionOperation.co_EQUAL;
@@ -214,6 +215,7 @@ namespace BoAddonBiz_FreightForwarder.Sea
                         oCondition.Alias = "QryGroup13";
                         oCondition.CondVal = "Y";
                         oCondition.Operation = BoConditionOperation.co_EQUAL;
+                        oCondition.BracketCloseNum = 1;
                         oCondition.Relationship = SAPbouiCOM.BoConditionRelationship.cr_AND;
                         oCondition = oConditions.Add();
                         oCondition.Alias = "validFor";
@@ -229,6 +231,7 @@ namespace BoAddonBiz_FreightForwarder.Sea
                     case "CFL_TPAgencyNameCardCode":
                         oConditions = (Conditions)Activator.CreateInstance(Type.GetTypeFromCLSID(Guid.Parse("2BF953B9-745C-4CFE-8337-094653DE508B")));
                         oCondition = oConditions.Add();
+                        oCondition.BracketOpenNum = 1;
                         oCondition.Alias = "QryGroup7";
                         oCondition.CondVal = "Y";
                         oCondition.Operation = BoConditionOperation.co_EQUAL;
@@ -237,6 +240,7 @@ namespace BoAddonBiz_FreightForwarder.Sea
                         oCondition.Alias = "QryGroup13";
                         oCondition.CondVal = "Y";
                         oCondition.Operation = BoConditionOperation.co_EQUAL;
+                        oCondition.BracketCloseNum = 1;
                         oCondition.Relationship = SAPbouiCOM.BoConditionRelationship.cr_AND;
                         oCondition = oConditions.Add();
                         oCondition.Alias = "validFor";
@@ -263,6 +267,7 @@ namespace BoAddonBiz_FreightForwarder.Sea
                     case "CFL_BookingAgentCardCode":
                         oConditions = (Conditions)Activator.CreateInstance(Type.GetTypeFromCLSID(Guid.Parse("2BF953B9-745C-4CFE-8337-094653DE508B")));
                         oCondition = oConditions.Add();
+                        oCondition.BracketOpenNum = 1;
                         oCondition.Alias = "QryGroup4";
                         oCondition.CondVal = "Y";
                         oCondition.Operation = BoConditionOperation.co_EQUAL;
@@ -284,6 +289,7 @@ namespace BoAddonBiz_FreightForwarder.Sea
                         oCondition.Alias = "QryGroup13";
                         oCondition.CondVal = "Y";
                         oCondition.Operation = BoConditionOperation.co_EQUAL;
+                        oCondition.BracketCloseNum = 1;
                         oCondition.Relationship = SAPbouiCOM.BoConditionRelationship.cr_AND;
 
                         oCondition = oConditions.Add();
