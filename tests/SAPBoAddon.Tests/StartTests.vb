@@ -54,6 +54,10 @@ Public Class StartTests
     Public Sub HelpersSendAQueryAsAMessageAndReadAUserTable()
         ' B1Assistant.SendMessage and B1Data.B1DataTable, which no screen calls, on the add-on's connection.
         Dim database = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "inprocess.db")
+        ' a journal left by an earlier run would be replayed onto the new copy
+        For Each f In Directory.GetFiles(AppDomain.CurrentDomain.BaseDirectory, "inprocess.db-*")
+            File.Delete(f)
+        Next
         File.Copy(Addon.SchemaFile(), database, True)
         Dim connection = B1Connections.CreateInstance()
         Assert.Equal(0, connection.Init("ClientConnection", "", B1Connections.ConnectionType.SingleSignOn))
