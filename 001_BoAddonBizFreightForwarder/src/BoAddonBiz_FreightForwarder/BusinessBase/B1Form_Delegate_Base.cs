@@ -195,24 +195,24 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
             // The next document number is fetched automatically when the form enters add mode.
             FormSetting.AutoGetObjectNextNumber = true;
 
-            // 新增模式下不可用的Items名称集合
-            string[] itemNames_New_Disable = new string[] { "CaPrevious", "CargoNext", "CarSurvey", "CoPrevious"
+            // 浏览时可用的按钮名称集合
+            string[] itemNames_Buttons = new string[] { "CaPrevious", "CargoNext", "CarSurvey", "CoPrevious"
                                                             , "ComNext" , "ComSurvey" , "FlPrevious", "FileNext",  "FleSurvey"
                                                             , "btn_Send" , "btn_copyto" };
-            // 新增模式下可用的Items的名称集合
-            string[] itemNames_New_Enable = new string[] { "3", "7", "1000005", "35" };
+            // 新增模式下不可用的Items名称集合
+            string[] itemNames_New_Disable = new string[] { "3", "7", "1000005", "35" };
 
             #region 配置FormEditMode
-            // Items listed here are resolved against the form XML before they are used as the
-            // enabled set in new mode.
-            FormSetting.FormModeSetting.itmNewModeEnable = Utils.GetFormItems(FormSetting.FormXmlDocument, true, itemNames_New_Enable);
-            FormSetting.FormModeSetting.itmNewModeDisable = itemNames_New_Enable;
+            // In new mode every item of the form XML except the listed ones is enabled, and the
+            // listed ones are disabled.
+            FormSetting.FormModeSetting.itmNewModeEnable = Utils.GetFormItems(FormSetting.FormXmlDocument, true, itemNames_New_Disable);
+            FormSetting.FormModeSetting.itmNewModeDisable = itemNames_New_Disable;
 
             FormSetting.FormModeSetting.StatusItemUID = "7";
             #endregion
 
             #region 配置FormBrowseMode
-            string[] itemNames_BrowseMode_SOORDR = Utils.GetFormItems(FormSetting.FormXmlDocument, true, itemNames_New_Disable);
+            string[] itemNames_BrowseMode_SOORDR = Utils.GetFormItems(FormSetting.FormXmlDocument, true, itemNames_Buttons);
             // Each status gets its own array copy, so the entries built here do not share one
             // array instance.
             string[] itemNames_BrowseMode_SOPEN = new string[itemNames_BrowseMode_SOORDR.Length];
