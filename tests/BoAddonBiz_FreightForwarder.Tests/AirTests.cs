@@ -1,7 +1,7 @@
 using Xunit;
 
 /// <summary>
-/// Air freight and the master air waybill stock (issue 10): each job through the add-on's start.
+/// Air freight and the master air waybill stock: each job through the add-on's start.
 /// </summary>
 public class AirTests
 {

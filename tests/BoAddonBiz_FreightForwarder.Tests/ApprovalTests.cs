@@ -2,7 +2,7 @@ using System.Linq;
 using Xunit;
 
 /// <summary>
-/// Approval stages, templates and requests (issue 12): each job through the add-on's start.
+/// Approval stages, templates and requests: each job through the add-on's start.
 /// </summary>
 public class ApprovalTests
 {

@@ -6,7 +6,7 @@ using System.Net.Sockets;
 using Xunit;
 
 /// <summary>
-/// Costs, billing, invoices and approval (issue 12): each job through the add-on's start.
+/// Costs, billing, invoices and approval: each job through the add-on's start.
 /// </summary>
 public class CostTests
 {
