@@ -384,19 +384,19 @@ namespace BoAddonBiz_FreightForwarder.BusinessBase
             BrowseModeSetting.itmBrowseModeDisable = itmNoHavingStatusItems;
 
             //查找模式配置
-            string[] itmN0internshipFindModeDisable = Utils.GetFormItems(FormSetting.FormXmlDocument, true);
+            string[] itmAllItems = Utils.GetFormItems(FormSetting.FormXmlDocument, true);
 
             // Find mode enables every form item followed by the four items that new mode disables.
             // For example, 50 items plus "3", "7", "154" and "35" give a 54-long array, with the
             // four codes starting at index 50.
-            string[] itmFindModeDisable = new string[itmNewModeDisable.Length + itmN0internshipFindModeDisable.Length];
-            itmN0internshipFindModeDisable.CopyTo(itmFindModeDisable, 0);
+            string[] itmFindModeEnable = new string[itmNewModeDisable.Length + itmAllItems.Length];
+            itmAllItems.CopyTo(itmFindModeEnable, 0);
 
-            // Copying at offset itmN0internshipFindModeDisable.Length appends after the first
+            // Copying at offset itmAllItems.Length appends after the first
             // block, so neither block overwrites the other.
-            itmNewModeDisable.CopyTo(itmFindModeDisable, itmN0internshipFindModeDisable.Length);
+            itmNewModeDisable.CopyTo(itmFindModeEnable, itmAllItems.Length);
 
-            FormSetting.FormModeSetting.itmFindModeEnable = itmFindModeDisable;
+            FormSetting.FormModeSetting.itmFindModeEnable = itmFindModeEnable;
         }
 
         /// <summary>
