@@ -40,7 +40,7 @@ namespace BoAddonBiz_FreightForwarder
           
 
             if (CurrentForm.Mode == SAPbouiCOM.BoFormMode.fm_ADD_MODE)
-                ((SAPbouiCOM.IForm)CurrentForm).DataSources.DBDataSources.Item("@PELVIVIO_FF_OCUC").SetValue("Code", 0, intCode.ToString());
+                CurrentForm.DataSources.DBDataSources.Item("@PELVIVIO_FF_OCUC").SetValue("Code", 0, intCode.ToString());
 
 
             // Checks run in this order and only the first failing one is reported.
