@@ -177,7 +177,7 @@ namespace BoAddonBiz_FreightForwarder
                 {
                     // U_BaseEntry gets the next AUTOKEY of the business-operation object and not
                     // the parent's current DocEntry.
-                    OperaDbDS.SetValue("U_BaseEntry", OperaDbDS.Offset, oRec2.Fields.Item("AUTOKEY").Value);
+                    OperaDbDS.SetValue("U_BaseEntry", OperaDbDS.Offset, Convert.ToString(oRec2.Fields.Item("AUTOKEY").Value));
                 }
             }
 

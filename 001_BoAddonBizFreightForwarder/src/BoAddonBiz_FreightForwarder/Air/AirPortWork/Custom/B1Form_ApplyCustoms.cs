@@ -120,7 +120,7 @@ namespace BoAddonBiz_FreightForwarder.Air.AirPortWork.Custom
 
                 if (objRs.RecordCount > 0)
                 {
-                    BaseDBDataSource.SetValue("U_BaseEntry", BaseDBDataSource.Offset, objRs.Fields.Item("AUTOKEY").Value);
+                    BaseDBDataSource.SetValue("U_BaseEntry", BaseDBDataSource.Offset, Convert.ToString(objRs.Fields.Item("AUTOKEY").Value));
                 }
             }
         }

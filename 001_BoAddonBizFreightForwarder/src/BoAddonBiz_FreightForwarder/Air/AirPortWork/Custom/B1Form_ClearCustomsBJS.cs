@@ -66,7 +66,7 @@ namespace BoAddonBiz_FreightForwarder.Air.AirPortWork.Custom
                 rs.DoQuery(@"SELECT AUTOKEY FROM [ONNM] WHERE ObjectCode = 'PELVIVIO_FF_BusinessOpera'");
                 if (rs.RecordCount > 0)
                 {
-                    dbs.SetValue("U_BaseEntry", dbs.Offset, rs.Fields.Item("AUTOKEY").Value);
+                    dbs.SetValue("U_BaseEntry", dbs.Offset, Convert.ToString(rs.Fields.Item("AUTOKEY").Value));
                 }
             }
         }
