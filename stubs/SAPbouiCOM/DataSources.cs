@@ -158,7 +158,6 @@ namespace SAPbouiCOM
         /// <summary>As the client holds it: "" in a numeric user field is 0.</summary>
         public void SetValue(object Index, int RecordNumber, string newVal) { int i = Fields.IndexOf(Index); Row(RecordNumber)[i] = string.IsNullOrEmpty(newVal) && numbers.Contains(i) && !finding ? "0" : newVal ?? string.Empty; }
         /// <summary>Any other value (a recordset field's) as the client's COM call coerces it: its text (numbers invariant, dates yyyyMMdd).</summary>
-        public void SetValue(object Index, int RecordNumber, object newVal) { SetValue(Index, RecordNumber, Db.Text(newVal)); }
         public string GetValue(object Index, int RecordNumber) { return Row(RecordNumber)[Fields.IndexOf(Index)]; }
 
         private string[] Row(int record)
