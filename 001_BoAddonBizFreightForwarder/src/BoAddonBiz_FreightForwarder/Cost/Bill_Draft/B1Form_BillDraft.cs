@@ -472,10 +472,6 @@ namespace BoAddonBiz_FreightForwarder.Cost.Bill_Draft
                             {
                                 rs.DoQuery("SELECT LineNum,Rate FROM DLN1 Where ObjType = '" + BaseType + "' And DocEntry = '" + BaseEntry + "'");
                             }
-                            else
-                            {
-                                rs.DoQuery("SELECT LineNum,Rate FROM RDR1 Where ObjType = '" + BaseType.Replace("'", "''") + "' And DocEntry = '" + BaseEntry + "'");
-                            }
                         }
                         else
                         {
@@ -483,12 +479,8 @@ namespace BoAddonBiz_FreightForwarder.Cost.Bill_Draft
                             {
                                 rs.DoQuery("SELECT LineNum,Rate FROM PDN1 Where ObjType = '" + BaseType + "' And DocEntry = '" + BaseEntry + "'");
                             }
-                            else
-                            {
-                                rs.DoQuery("SELECT LineNum,Rate FROM POR1 Where ObjType = '" + BaseType.Replace("'", "''") + "' And DocEntry = '" + BaseEntry + "'");
-                            }
                         }
-                        for (int i = 0; i < rs.RecordCount && (BaseType == "15" || BaseType == "20"); i++)
+                        for (int i = 0; i < rs.RecordCount; i++)
                         {
                             oBillDraft.Lines.DeleteDraftLine(int.Parse(BaseType), BaseEntry, rs.Fields.Item("LineNum").Value);
                             rs.MoveNext();
