@@ -76,7 +76,7 @@ Namespace B1Assistant
             If B1Connections.CreateInstance.SBOApp Is Nothing Then
                 Throw New Exception("Sbo Application Object is not initialized.")
             End If
-            If B1Connections.CreateInstance.SBOApp Is Nothing Then
+            If B1Connections.CreateInstance.SBOCompany Is Nothing Then
                 Throw New Exception("Sbo Company Object is not initialized.")
             End If
             ActiveX.SBOApp = B1Connections.CreateInstance.SBOApp
