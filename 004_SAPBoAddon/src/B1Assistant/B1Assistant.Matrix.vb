@@ -699,6 +699,7 @@ Public Class Matrix
                     Else ''这里忽略CurRow,当所有都有值时,才新增行
                         If oCellValue = "" Then
                             NewLine = False
+                            Exit For
                         Else
                             NewLine = True
                         End If
@@ -1258,6 +1259,7 @@ Public Class Matrix
             oform.Freeze(False)
             Throw New Exception("读取文件失败。错误：" & ex.Message)
         Finally
+            If stm IsNot Nothing Then stm.Close()
             stm = Nothing
         End Try
     End Sub
