@@ -110,7 +110,7 @@ Namespace B1Assistant
         ''' </summary>
         Public Shared Function GetAutoKey(ByVal BusinessObjectType As String)
             Dim QueryString As String = "Select AutoKey from [ONNM] where ObjectCode = '[%ObjectCode]'"
-            Dim oRecord As SAPbobsCOM.Recordset
+            Dim oRecord As SAPbobsCOM.Recordset = Nothing
             Try
                 oRecord = SBOCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
                 ' Single quotes in the code are doubled so the code stays one SQL string literal.
@@ -118,6 +118,10 @@ Namespace B1Assistant
                 Return oRecord.Fields.Item(0).Value
             Catch ex As Exception
                 Throw ex
+            Finally
+                If oRecord IsNot Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject(oRecord) Then
+                    System.Runtime.InteropServices.Marshal.ReleaseComObject(oRecord)
+                End If
             End Try
         End Function
 
