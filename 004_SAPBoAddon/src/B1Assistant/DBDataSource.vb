@@ -463,10 +463,10 @@ Namespace B1Assistant
                         Month = Values.ToString.TrimEnd.Substring(4, 2)
                         Day = Values.ToString.TrimEnd.Substring(6, 2)
                         Return "'" + Year + "-" + Month + "-" + Day + "'"
-                    ' Float values pass through CDec, so a non-numeric value throws and is wrapped
-                    ' below.
+                    ' Float values pass through Convert.ToDecimal with the invariant culture, so a
+                    ' non-numeric value throws and is wrapped below.
                     Case SAPbouiCOM.BoFieldsType.ft_Float
-                        Return CDec(Values)
+                        Return Convert.ToDecimal(Values, System.Globalization.CultureInfo.InvariantCulture).ToString(System.Globalization.CultureInfo.InvariantCulture)
                     Case SAPbouiCOM.BoFieldsType.ft_NotDefined
                         'Because of unicode converting in server , we have to add 'N' in the sql string .2011-4-29
                         Return "N'" + Values.ToString.TrimEnd.Replace("'", "''") + "'"
