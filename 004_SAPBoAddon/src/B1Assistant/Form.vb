@@ -243,6 +243,7 @@ Public Class Form
     End Function
 
     Public Shared Sub SetNextObjectKey(ByVal oform As SAPbouiCOM.Form, ByVal formTypeEx As String)
+        Dim frozen As Boolean = False
         Dim otxt As SAPbouiCOM.EditText
         Dim orecords As SAPbobsCOM.Recordset
         ' AutoKey in ONNM holds the next number for the object code. Single quotes in the type are
@@ -254,6 +255,7 @@ Public Class Form
                 ' modes leave the key untouched.
                 If oform.Mode = 3 And Not oform.IsSystem Then
                     oform.Freeze(True)
+                    frozen = True
                     otxt = oform.Items.Item(oform.DataBrowser.BrowseBy).Specific
                     orecords = SBOCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
                     orecords.DoQuery(Replace(sqlstr, "[%ObjectCode]", Replace(oform.BusinessObject.Type, "'", "''")))
@@ -263,14 +265,17 @@ Public Class Form
                     oform.ActiveItem = "1"
                     oform.Items.Item(oform.DataBrowser.BrowseBy).Enabled = False
                     oform.Freeze(False)
+                    frozen = False
                 End If
             End If
         Catch ex As Exception
+            If frozen Then oform.Freeze(False)
             Throw New Exception("Get next objectkey faild.")
         End Try
     End Sub
     Public Shared Sub SetNextObjectKey(ByVal oform As SAPbouiCOM.Form, ByVal formTypeEx As String, ByVal Msg As Boolean, ByVal DocumentOnly As Boolean)
         Dim bound As Boolean = False
+        Dim frozen As Boolean = False
         Dim otxt As SAPbouiCOM.EditText
         Dim orecords As SAPbobsCOM.Recordset
         Dim sqlstr As String = "Select AutoKey from [ONNM] where ObjectCode = '[%ObjectCode]'"
@@ -282,6 +287,7 @@ Public Class Form
                     ' field are left alone.
                     If otxt.DataBind.Alias = "DocEntry" Then
                         oform.Freeze(True)
+                        frozen = True
                         orecords = SBOCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
                         orecords.DoQuery(Replace(sqlstr, "[%ObjectCode]", Replace(oform.BusinessObject.Type, "'", "''")))
 
@@ -315,10 +321,12 @@ Public Class Form
                         End If
                         oform.Items.Item(oform.DataBrowser.BrowseBy).Enabled = False
                         oform.Freeze(False)
+                        frozen = False
                     End If
                 End If
             End If
         Catch ex As Exception
+            If frozen Then oform.Freeze(False)
             Throw New Exception("Get next objectkey faild.")
         End Try
     End Sub
@@ -357,9 +365,11 @@ Public Class Form
     End Sub
 
     Public Shared Sub FormModeChange(ByVal oform As SAPbouiCOM.Form, ByVal formType As String)
+        Dim frozen As Boolean = False
         Try
             If oform.TypeEx = formType Then
                 oform.Freeze(True)
+                frozen = True
                 Dim urs As SAPbobsCOM.Recordset = SBOCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
                 Select Case oform.Mode
                     Case SAPbouiCOM.BoFormMode.fm_ADD_MODE
@@ -377,8 +387,10 @@ Public Class Form
                         oform.Items.Item(oform.DataBrowser.BrowseBy).Enabled = False
                 End Select
                 oform.Freeze(False)
+                frozen = False
             End If
         Catch ex As Exception
+            If frozen Then oform.Freeze(False)
             Throw New Exception("change form mode faild. --" & formType)
         End Try
     End Sub
