@@ -15,7 +15,7 @@ Namespace B1Assistant
             SBOCompany = B1Connections.CreateInstance.SBOCompany
         End Sub
         ''' <summary>
-        ''' Returns the first selected index found while scanning 1 to Rows.Count. Returns -1 when
+        ''' Returns the first selected index found while scanning 0 to Rows.Count - 1. Returns -1 when
         ''' itm is not a grid or no row is selected.
         ''' </summary>
         Public Shared Function GetGridSelectedRow(ByVal itm As Object) As Int64
@@ -23,7 +23,7 @@ Namespace B1Assistant
             Try
                 If TypeName(itm) = "IGrid" Then
                     ogrid = itm
-                    For i As Integer = 1 To ogrid.Rows.Count
+                    For i As Integer = 0 To ogrid.Rows.Count - 1
                         If ogrid.Rows.IsSelected(i) Then
                             Return i
                         End If
