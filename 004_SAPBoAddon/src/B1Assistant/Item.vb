@@ -389,7 +389,7 @@ Namespace B1Assistant
                             Dim pItem As SAPbouiCOM.Item
                             For p As Integer = 0 To oform.Items.Count - 1
                                 pItem = oform.Items.Item(p)
-                                If pItem.Type = SAPbouiCOM.BoFormItemTypes.it_CHECK_BOX Or pItem.Type = SAPbouiCOM.BoFormItemTypes.it_EDIT Or pItem.Type = SAPbouiCOM.BoFormItemTypes.it_EXTEDIT Or pItem.Type = SAPbouiCOM.BoFormItemTypes.it_COMBO_BOX Then
+                                If pItem.UniqueID <> Item.UniqueID AndAlso (pItem.Type = SAPbouiCOM.BoFormItemTypes.it_CHECK_BOX Or pItem.Type = SAPbouiCOM.BoFormItemTypes.it_EDIT Or pItem.Type = SAPbouiCOM.BoFormItemTypes.it_EXTEDIT Or pItem.Type = SAPbouiCOM.BoFormItemTypes.it_COMBO_BOX) Then
                                     oform.ActiveItem = pItem.UniqueID
                                     Exit For
                                 End If
@@ -459,16 +459,19 @@ Namespace B1Assistant
                 oform.AutoManaged = False
                 Dim mode As SAPbouiCOM.BoFormMode = oform.Mode
                 oform.Mode = SAPbouiCOM.BoFormMode.fm_VIEW_MODE
-                ' enableItems must not be Nothing, because this loop has no guard for it.
-                For Each segid As String In enableItems
-                    oform.Items.Item(segid).Enabled = True
-                Next
-                ' Items "1" and "2" are enabled on every call and must exist on the form.
-                oform.Items.Item("1").Enabled = True
-                oform.Items.Item("2").Enabled = True
-                oform.Mode = mode
-                oform.AutoManaged = ssu
-                oform.Freeze(False)
+                Try
+                    ' enableItems must not be Nothing, because this loop has no guard for it.
+                    For Each segid As String In enableItems
+                        oform.Items.Item(segid).Enabled = True
+                    Next
+                    ' Items "1" and "2" are enabled on every call and must exist on the form.
+                    oform.Items.Item("1").Enabled = True
+                    oform.Items.Item("2").Enabled = True
+                Finally
+                    oform.Mode = mode
+                    oform.AutoManaged = ssu
+                    oform.Freeze(False)
+                End Try
             Catch ex As Exception
                 Throw New Exception(ex.Message)
             End Try
