@@ -120,12 +120,12 @@ Public Class RecordSet
                 Case SAPbouiCOM.BoFieldsType.ft_Float
 
                     ' Blank input gives 0. Otherwise the value goes through Decimal, so the string
-                    ' has no exponent form and uses the current culture's decimal separator.
+                    ' has no exponent form and uses the invariant culture's decimal separator.
                     If Values.ToString.TrimEnd = "" Then
                         Return 0
                     Else
 
-                        Return CDec(Values).ToString
+                        Return CDec(Values).ToString(System.Globalization.CultureInfo.InvariantCulture)
                     End If
                 Case SAPbouiCOM.BoFieldsType.ft_NotDefined
                     Return Values.ToString.TrimEnd
@@ -264,10 +264,14 @@ Public Class RecordSet
                     ' Child nodes are matched to columns by position, so the XML must list fields
                     ' in the same order as oRs.Fields.
                     For colNo = 0 To itemRow.ChildNodes.Count - 1
-                        If dt.Columns(colNo).DataType.FullName = "System.DateTime" Then
-                            ' Date columns expect 8-digit yyyyMMdd text. Empty text or any other
+                        If itemRow.ChildNodes(colNo).InnerText = "" AndAlso dt.Columns(colNo).DataType IsNot GetType(String) Then
+                            row.Item(colNo) = DBNull.Value
+                        ElseIf dt.Columns(colNo).DataType.FullName = "System.DateTime" Then
+                            ' Date columns expect 8-digit yyyyMMdd text. Any other non-empty
                             ' format throws, and the error is rewrapped below.
                             row.Item(colNo) = DateTime.ParseExact(itemRow.ChildNodes(colNo).InnerText, "yyyyMMdd", Nothing)
+                        ElseIf dt.Columns(colNo).DataType Is GetType(System.Decimal) Then
+                            row.Item(colNo) = System.Decimal.Parse(itemRow.ChildNodes(colNo).InnerText, System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture)
                         Else
                             ' Values are assigned as strings, and DataRow converts each one to the
                             ' column's type.
