@@ -74,6 +74,7 @@ Public Class WinForm
             Dim sboForm As SAPbouiCOM.Form = SBOApp.Forms.Item(formUID)
             Dim sboText As SAPbouiCOM.EditText
             Dim newThread As New Threading.Thread(AddressOf WinForm_ShowOpenFileDialog)
+            WinFormDialogSetting.FileName = ""
 
             If newThread.IsAlive Then
             Else
@@ -84,8 +85,11 @@ Public Class WinForm
                 ' rewrapped below.
                 sboText = CType(sboForm.Items.Item(itemUid).Specific, SAPbouiCOM.EditText)
                 sboForm.Freeze(True)
-                sboText.Value = WinFormDialogSetting.FileName
-                sboForm.Freeze(False)
+                Try
+                    sboText.Value = WinFormDialogSetting.FileName
+                Finally
+                    sboForm.Freeze(False)
+                End Try
             End If
 
         Catch ex As Exception
@@ -148,8 +152,8 @@ Public Class WinForm
             ' session, so it opens over the client window.
             openProcess = Process.GetProcessesByName("SAP Business One")
             If openProcess.Length <> 0 Then
-                ' If several client processes share this session, the dialog is shown once for
-                ' each, and the last result wins.
+                ' If several client processes share this session, the dialog is shown over the
+                ' first one only.
                 For i As Integer = 0 To openProcess.Length - 1
                     If Process.GetCurrentProcess.SessionId = openProcess(i).SessionId Then
                         Dim currentWindow As New WindowWrapper(openProcess(i).MainWindowHandle())
@@ -162,15 +166,17 @@ Public Class WinForm
                         Else
                             WinFormDialogSetting.FileName = ""
                         End If
+                        Exit For
                     End If
                 Next
             Else
                 ' This is caught just below and only shown through SBOApp.MessageBox. The caller
-                ' gets whatever FileName was left over.
+                ' gets an empty FileName.
                 Throw New Exception("No SBO Instances Found.")
             End If
 
         Catch ex As Exception
+            WinFormDialogSetting.FileName = ""
             SBOApp.MessageBox(ex.Message)
         End Try
     End Sub
@@ -194,6 +200,7 @@ Public Class WinForm
                         Else
                             WinFormDialogSetting.FileName = ""
                         End If
+                        Exit For
                     End If
                 Next
             Else
@@ -224,6 +231,7 @@ Public Class WinForm
                         Else
                             WinFormDialogSetting.FileName = ""
                         End If
+                        Exit For
                     End If
                 Next
             Else
@@ -231,6 +239,7 @@ Public Class WinForm
             End If
 
         Catch ex As Exception
+            WinFormDialogSetting.FileName = ""
             SBOApp.MessageBox(ex.Message)
         End Try
     End Sub
