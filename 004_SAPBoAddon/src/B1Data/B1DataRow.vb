@@ -75,7 +75,7 @@ Public Class B1DataRow
     End Function
 
     Private Function getFieldValueSQL(col As DataColumn, value As Object) As String
-        Dim typ As Type = col.DataType.GetType()
+        Dim typ As Type = col.DataType
         ''文本类型
         If typ = GetType(String) Then
             ' Appending "" turns Nothing into an empty string, and quotes are doubled, so it's
@@ -83,10 +83,10 @@ Public Class B1DataRow
             Return "'" & Replace(value & "", "'", "''") & "'"
             ''整数类型
         ElseIf typ = GetType(Int32) Then
-            Return CStr(value)
+            Return If(IsDBNull(value), "NULL", CStr(value))
             ''价格类型
         ElseIf typ = GetType(Decimal) Then
-            Return CStr(value)
+            Return If(IsDBNull(value), "NULL", CDec(value).ToString(System.Globalization.CultureInfo.InvariantCulture))
             ''时间类型
         ElseIf typ = GetType(DateTime) Then
             Return "'" & value & "'"
