@@ -412,7 +412,7 @@ Namespace B1Data
         Public Sub SetValues(ByVal SQL As String)
             Dim rowNew As DataRow
             Dim nField As Integer
-            Dim rs As Recordset
+            Dim rs As Recordset = Nothing
 
             Try
                 rs = SboCompany.GetBusinessObject(BoObjectTypes.BoRecordset)
@@ -441,6 +441,10 @@ Namespace B1Data
 
             Catch ex As Exception
                 Throw ex
+            Finally
+                If Not rs Is Nothing AndAlso Runtime.InteropServices.Marshal.IsComObject(rs) Then
+                    Runtime.InteropServices.Marshal.ReleaseComObject(rs)
+                End If
             End Try
         End Sub
 
@@ -492,6 +496,7 @@ Namespace B1Data
             With DataRow
                 'set row doc entry
                 If Me.TableType = BoUTBTableType.bott_Document Then
+                    If Me._PrimaryKeyRule Is Nothing Then Me.setPrimaryKey()
                     ' NextCode returns one above the current code, e.g. 42 once 41 was loaded.
                     ' Whether it also advances depends on AutoRecordCode.
                     .Item("DocEntry") = Me.NextPrimaryKeyValue
@@ -511,6 +516,7 @@ Namespace B1Data
             rs.DoQuery("Select getdate()")
 
             MyDate = rs.Fields.Item(0).Value
+            If Runtime.InteropServices.Marshal.IsComObject(rs) Then Runtime.InteropServices.Marshal.ReleaseComObject(rs)
 
             Return MyDate
         End Function
@@ -527,6 +533,7 @@ Namespace B1Data
             rs.DoQuery("Select getdate()")
 
             MyDate = rs.Fields.Item(0).Value
+            If Runtime.InteropServices.Marshal.IsComObject(rs) Then Runtime.InteropServices.Marshal.ReleaseComObject(rs)
 
             ' HHMM as an integer, e.g. 14:05 gives 1405. Seconds are dropped.
             Return MyDate.Hour * 100 + MyDate.Minute
@@ -585,6 +592,7 @@ Namespace B1Data
             If rs.RecordCount > 0 Then
                 _TableType = CInt(rs.Fields.Item("ObjectType").Value)
             End If
+            If Runtime.InteropServices.Marshal.IsComObject(rs) Then Runtime.InteropServices.Marshal.ReleaseComObject(rs)
 
             'set primary key
             Me.setPrimaryKey()
@@ -699,7 +707,7 @@ Namespace B1Data
                 Case BoUTBTableType.bott_MasterData
                     If Key.Length = 1 Then
                         code = Key(0)
-                        rows = Me.Select("Code = '%0' ".Replace("%0", code))
+                        rows = Me.Select("Code = '%0' ".Replace("%0", code.Replace("'", "''")))
                         If rows.Length = 0 Then
                             Return Nothing
                         Else
@@ -724,7 +732,7 @@ Namespace B1Data
                 Case BoUTBTableType.bott_NoObject
                     If Key.Length = 1 Then
                         code = Key(0)
-                        rows = Me.Select("Code = '%0' ".Replace("%0", code))
+                        rows = Me.Select("Code = '%0' ".Replace("%0", code.Replace("'", "''")))
                         If rows.Length = 0 Then
                             Return Nothing
                         Else
