@@ -46,6 +46,7 @@ Namespace B1Data
                 Me.Add(item)
                 rs.MoveNext()
             End While
+            If System.Runtime.InteropServices.Marshal.IsComObject(rs) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(rs)
 
         End Sub
 
@@ -124,7 +125,7 @@ Namespace B1Data
         Private _Column As B1DataColumn ' B1UDF
 
         Private sql_GetValues As String _
-                = "SELECT *  FROM [dbo].[UFD1]  T0 INNER JOIN [dbo].[CUFD] T1 On T0.TableID = T1.TableID AND T0.FieldID = T1.FieldID WHERE T1.TableId = '[%0]' AND T1.AliasID = '[%1]'"
+                = "SELECT T0.FldValue, T0.Descr  FROM [dbo].[UFD1]  T0 INNER JOIN [dbo].[CUFD] T1 On T0.TableID = T1.TableID AND T0.FieldID = T1.FieldID WHERE T1.TableId = '[%0]' AND T1.AliasID = '[%1]'"
 #End Region
 
 
