@@ -59,7 +59,7 @@ Namespace B1Data
         ''' 记录错误信息
         ''' </summary>
         ''' <remarks></remarks>
-        Private _Error As String
+        Protected _Error As String
         ''' <summary>
         ''' 是否回退
         ''' </summary>
