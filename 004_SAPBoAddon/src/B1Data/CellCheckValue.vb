@@ -49,7 +49,7 @@ Namespace B1Data
         ''' 错误信息的存储属性
         ''' </summary>
         ''' <remarks></remarks>
-        Private _Error As String
+        Protected _Error As String
 #End Region
 
     End Class
