@@ -33,7 +33,7 @@ Namespace B1Data
                 Return Me._AutoRecordCode
             End Get
             Set(ByVal value As Boolean)
-                _AutoRecordCode = True
+                _AutoRecordCode = value
             End Set
         End Property
         ''' <summary>
