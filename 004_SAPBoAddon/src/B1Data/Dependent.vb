@@ -4,7 +4,7 @@ Imports System.Linq
 Namespace B1Data
 
     ''' <summary>
-    ''' Columns that follow a master column. GO pushes the master row into every matching row of
+    ''' Columns that follow a master column. GO pushes the master value into every matching row of
     ''' each dependent table.
     ''' </summary>
     Public Class Dependents
@@ -50,7 +50,7 @@ Namespace B1Data
                 Dim rows As B1DataRow() = dpt.Table.Select(dpt.Column.ColumnName + " = " & value)
 
                 For Each dptRow As B1DataRow In rows
-                    dptRow(dpt.Column) = MasterRow
+                    dptRow(dpt.Column) = value
                 Next
             Next
         End Sub
