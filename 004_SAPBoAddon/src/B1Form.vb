@@ -249,6 +249,7 @@ Public MustInherit Class B1Form
                 oEventFilter = oEventFilters.Add(FormEvents(i))
                 oEventFilter.AddEx(FormType)
             Next
+            SBOApp.SetFilter(oEventFilters)
         Catch ex As Exception
             Throw New Exception("Set EventFilter failed." + ex.Message)
         End Try
@@ -554,6 +555,9 @@ Public MustInherit Class B1Form
                     End If
 
                     Raise_AddonBaseEvent(Frm_event, BubbValue) '触发事件
+                    If oForm Is Nothing Then
+                        Exit Sub
+                    End If
 
                     _CurrentForm = oForm
                     '排除开发工具窗体
@@ -1124,6 +1128,7 @@ Public MustInherit Class B1Form
             End If
             CurrentForm.Freeze(False)
         Catch ex As Exception
+            CurrentForm.Freeze(False)
             Throw ex
         End Try
     End Sub

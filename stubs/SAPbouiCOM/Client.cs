@@ -96,9 +96,17 @@ namespace SAPbouiCOM
             if (handler != null) handler(text, type);
         }
 
-        /// <summary>Raises an item event; false when a handler answered BubbleEvent False.</summary>
+        /// <summary>The filters last handed in; none: every event reaches the add-on.</summary>
+        private EventFilters filters;
+
+        public void SetFilter(EventFilters Filters = null) { filters = Filters; }
+
+        private bool Filtered(ClientEvent e) { return filters != null && !filters.Passes(e.EventType, e.FormTypeEx); }
+
+        /// <summary>Raises an item event; false when a handler answered BubbleEvent False. A filtered-out event is not raised.</summary>
         internal bool RaiseItemEvent(ClientEvent e)
         {
+            if (Filtered(e)) return true;
             bool bubble = true;
             var handler = ItemEvent;
             ItemEvent pVal = e;
@@ -117,6 +125,7 @@ namespace SAPbouiCOM
 
         internal bool RaiseFormDataEvent(ClientEvent e)
         {
+            if (Filtered(e)) return true;
             bool bubble = true;
             var handler = FormDataEvent;
             BusinessObjectInfo pVal = e;
@@ -126,6 +135,7 @@ namespace SAPbouiCOM
 
         internal bool RaiseRightClickEvent(ClientEvent e)
         {
+            if (Filtered(e)) return true;
             bool bubble = true;
             var handler = RightClickEvent;
             ContextMenuInfo pVal = e;

@@ -135,17 +135,25 @@ namespace SAPbouiCOM
             filters.Add(f);
             return f;
         }
+
+        /// <summary>True when a filter holds the event type and either names no form type or names this one.</summary>
+        internal bool Passes(BoEventTypes eventType, string formType)
+        {
+            foreach (EventFilter f in filters)
+                if (f.EventType == eventType && (f.FormTypes.Count == 0 || f.FormTypes.Contains(formType))) return true;
+            return false;
+        }
     }
 
     public class EventFilter
     {
-        private readonly ArrayList formTypes = new ArrayList();
+        internal readonly ArrayList FormTypes = new ArrayList();
 
         internal EventFilter(BoEventTypes eventType) { EventType = eventType; }
 
         internal BoEventTypes EventType { get; private set; }
 
-        public void AddEx(string FormType) { formTypes.Add(FormType); }
+        public void AddEx(string FormType) { FormTypes.Add(FormType); }
     }
 
     /// <summary>
