@@ -135,6 +135,12 @@ Public Class B1FormList
                 Return oform
             End With
         Catch ex As Exception
+            If oform IsNot Nothing Then
+                Try
+                    oform.Close()
+                Catch
+                End Try
+            End If
             ' Only the message survives, with a suffix. This includes exceptions thrown by event
             ' handlers.
             Throw New Exception(ex.Message & " by create pelvivio list from.")
@@ -330,8 +336,9 @@ Public Class B1FormList
             ' VB Like treats the typed text as a prefix: "A1" matches "A100". Any ?, #, * or [
             ' typed by the user acts as a wildcard, not a literal.
             Dim findPattern As String = GetValue(oform, "6") & "*"
-            For i As Integer = 0 To omatrix.DataTable.Rows.Count - 1
-                If (omatrix.DataTable.GetValue(findcolumn_index, i) Like findPattern) Then
+            For i As Integer = 0 To omatrix.Rows.Count - 1
+                Dim dtRow As Integer = omatrix.GetDataTableRowIndex(i)
+                If dtRow >= 0 AndAlso (omatrix.DataTable.GetValue(findcolumn_index, dtRow) Like findPattern) Then
                     ' Matches are added to the current selection, which is not cleared first. In
                     ' single mode only the first match is taken.
                     omatrix.Rows.SelectedRows.Add(i)
