@@ -168,7 +168,9 @@ Public Class B1FormSetting
                 If _FormXmlDocument Is Nothing Then
                     _FormXmlDocument = New Xml.XmlDocument
                     If FormFileIsResource Then
-                        _FormXmlDocument.Load(GetFormResource())
+                        Using resourceStream As IO.Stream = GetFormResource()
+                            _FormXmlDocument.Load(resourceStream)
+                        End Using
                     Else
                         _FormXmlDocument.Load(Me.FormFileName())
                     End If
