@@ -137,7 +137,7 @@ Public MustInherit Class B1Menu : Implements IB1MenuEvent
         SBOAddon.ShowForm(CallFormType, InitPar, ShowType)
     End Sub
 
-    Private Sub SBOApp_AppEvent(EventType As SAPbouiCOM.BoAppEventTypes)
+    Private Sub SBOApp_AppEvent(EventType As SAPbouiCOM.BoAppEventTypes) Handles SBOApp.AppEvent
 
         If EventType = BoAppEventTypes.aet_LanguageChanged Then
             Menus.AddMenuToB1byAuth()
