@@ -143,12 +143,12 @@ Public Class B1MenuItems
             addonEvt.BeforeEvent = True
             SBOAddon.RaiseAddonEvent(addonEvt, continueAction)
             If continueAction Then
-                tNow = Date.Now
-                Console.WriteLine("" & " 开始计时 创建菜单 ：" & _MenuItem.MenuString & "   " & tNow.ToString("yyyy-MM-dd HH:mm:ss.fff") & " ***************************************************************")
+                Dim tMenu As DateTime = Date.Now
+                Console.WriteLine("" & " 开始计时 创建菜单 ：" & _MenuItem.MenuString & "   " & tMenu.ToString("yyyy-MM-dd HH:mm:ss.fff") & " ***************************************************************")
                 ' There is no Try here. An exception ends the loop, no after event is raised
                 ' for this menu, and later menus are not created.
                 _MenuItem.AddMenuToB1(SBOApp)
-                tAllTime = DateDiff(DateInterval.Second, tNow, Date.Now())
+                tAllTime = DateDiff(DateInterval.Second, tMenu, Date.Now())
                 Console.WriteLine("" & " 结束计时 创建菜单: " & _MenuItem.MenuString & "   " & Date.Now.ToString("yyyy-MM-dd HH:mm:ss.fff") & "  " & tAllTime.ToString() & " ***************************************************************")
                 ' The same event object is reused for the after event. The value
                 ' continueAction holds afterwards is not checked.
@@ -160,8 +160,7 @@ Public Class B1MenuItems
         Next
 
 
-        ' tNow was last reset when the last created menu started, so this total spans only
-        ' from there.
+        ' tNow was last reset before the loop, so this total spans the whole creation phase.
         tAllTime = DateDiff(DateInterval.Second, tNow, Date.Now())
         Console.WriteLine("" & " 结束计时 创建菜单事件 " & Date.Now.ToString("yyyy-MM-dd HH:mm:ss.fff") & "  " & tAllTime.ToString() & " ***************************************************************")
     End Sub
