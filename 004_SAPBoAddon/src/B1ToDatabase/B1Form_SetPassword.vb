@@ -86,7 +86,7 @@ Public Class B1Form_SetPassword : Inherits B1Form
     Private Sub DbServerChange(ByVal FormUID As String)
         Try
             Dim oForm As SAPbouiCOM.Form = SBOApp.Forms.Item(FormUID)
-            oForm.DataSources.UserDataSources.Item("server").Value = SBOCompany.CompanyDB
+            oForm.DataSources.UserDataSources.Item("database").Value = SBOCompany.CompanyDB
             oForm.DataSources.UserDataSources.Item("username").Value = "sa"
             oForm.DataSources.UserDataSources.Item("password").Value = ""
             oForm.Items.Item("10").Click(SAPbouiCOM.BoCellClickType.ct_Collapsed)
@@ -103,7 +103,7 @@ Public Class B1Form_SetPassword : Inherits B1Form
             oForm.DataSources.UserDataSources.Item("server").Value = Decrypto(SAPBoAddon.B1Assistant.File.ReadConfigNode("configuration/connectionStrings/Server"))
             oForm.DataSources.UserDataSources.Item("database").Value = Decrypto(SAPBoAddon.B1Assistant.File.ReadConfigNode("configuration/connectionStrings/Database"))
             oForm.DataSources.UserDataSources.Item("username").Value = Decrypto(SAPBoAddon.B1Assistant.File.ReadConfigNode("configuration/connectionStrings/Username"))
-            oForm.DataSources.UserDataSources.Item("heid").Value = "*******"
+            oForm.DataSources.UserDataSources.Item("heid").Value = "******"
             oForm.DataSources.UserDataSources.Item("password").Value = Decrypto(SAPBoAddon.B1Assistant.File.ReadConfigNode("configuration/connectionStrings/Password"))
 
             oForm.Mode = SAPbouiCOM.BoFormMode.fm_OK_MODE
