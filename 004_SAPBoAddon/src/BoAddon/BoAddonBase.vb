@@ -87,6 +87,8 @@ Namespace BoAddon
 
                         nowBefore = Date.Now
                         Console.WriteLine(" 开始计时 Add-On事件 " + nowBefore.ToString("yyyy-MM-dd HH:mm:ss.fff") + " ***************************************************************")
+                    Else
+                        Throw New Exception(Me.ProceesName + "连接B1失败。")
                     End If
 
                     Dim adevent As New AddonEvent(EnumBaseEventType.et_AddonIsRuning) '发送事件
@@ -159,7 +161,7 @@ Namespace BoAddon
 
             Try
                 Dim ret As Integer = Addon.Connected(Me.ConnectString, Me.addOnIdentifier, Me.ConnectionType)
-                Me._B1Connected = True
+                Me._B1Connected = (ret = 0)
                 Return ret
             Catch ex As Exception
                 Throw ex
