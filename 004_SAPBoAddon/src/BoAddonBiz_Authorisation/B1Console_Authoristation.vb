@@ -30,7 +30,7 @@ Namespace BoAddonBiz_Authorisation
 
         ''' <summary>
         ''' Returns False and clears CanUse when either table is missing from OUTB or the query
-        ''' throws. A thrown error shows no message. The tables are checked in order, so only the
+        ''' throws. A thrown error is shown in the status bar. The tables are checked in order, so only the
         ''' first missing one is reported.
         ''' </summary>
         Public Overrides Function CheckEnvironment() As Boolean
@@ -58,6 +58,7 @@ Namespace BoAddonBiz_Authorisation
                 _CanUse = True
                 Return True
             Catch ex As Exception
+                B1Addon.b.SBOAddOn.StatusBarMessage("Authorisation can not be started. " & ex.Message, SAPbouiCOM.BoStatusBarMessageType.smt_Error, SAPbouiCOM.BoMessageTime.bmt_Short)
                 _CanUse = False
                 Return False
             End Try
