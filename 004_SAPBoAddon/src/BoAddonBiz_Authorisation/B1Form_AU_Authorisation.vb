@@ -37,9 +37,9 @@ Namespace BoAddonBiz_Authorisation
                 con.Operation = SAPbouiCOM.BoConditionOperation.co_EQUAL
                 dbd_Boby.Query(cons)
                 mtx_Boby.LoadFromDataSource()
-                ' When more than one user is listed, the first row's col_f cell is clicked so that
+                ' When at least one user is listed, the first row's col_f cell is clicked so that
                 ' user is selected.
-                If mtx_Boby.RowCount > 1 Then
+                If mtx_Boby.RowCount > 0 Then
                     mtx_Boby.Columns.Item("col_f").Cells.Item(1).Click(SAPbouiCOM.BoCellClickType.ct_Regular, 0)
                 End If
                 objForm.Freeze(False)
@@ -117,6 +117,8 @@ Namespace BoAddonBiz_Authorisation
                     For s = 0 To DBSource_Data.Size - 1
 
                         SBOApp.StatusBar.SetText("saving %1/%0.".Replace("%1", s + 1).Replace("%0", v1), SAPbouiCOM.BoMessageTime.bmt_Long, SAPbouiCOM.BoStatusBarMessageType.smt_Warning)
+                        '保存数据
+                        Dim v_strSQL_Data_Delete As String = B1Assistant.DBDataSource.ReturnDeleteSQL(DBSource_Data, s, key_fld)
                         ' Lines are renumbered 1..n in their current order before saving, so three
                         ' lines numbered 1, 4 and 7 are written as 1, 2 and 3.
                         DBSource_Data.SetValue("LineId", s, s + 1)
@@ -125,9 +127,6 @@ Namespace BoAddonBiz_Authorisation
                         DBSource_Data.SetValue("U_UserSign", s, Me.SBOCompany.UserSignature)
                         DBSource_Data.SetValue("U_CreateDate", s, B1Assistant.B1Application.GetServerDatedbds())
                         DBSource_Data.SetValue("U_CreateTime", s, B1Assistant.B1Application.GetServerTimedbds())
-
-                        '保存数据
-                        Dim v_strSQL_Data_Delete As String = B1Assistant.DBDataSource.ReturnDeleteSQL(DBSource_Data, s, key_fld)
                         Dim v_strSQL_Data_Insert As String = B1Assistant.DBDataSource.ReturnInsertSQL(DBSource_Data, s)
                         Dim v_strSQL_Data As String = v_strSQL_Data_Delete & vbNewLine & v_strSQL_Data_Insert
                         rsOnline.DoQuery(v_strSQL_Data)
@@ -374,7 +373,7 @@ Namespace BoAddonBiz_Authorisation
                         If Integer.TryParse(v_strUserSign, v_userSignNo) And Integer.TryParse(v_lineid, v_lineNo) Then
                             rsOnline.DoQuery(v_strSQL.Replace("%UserSign", v_userSignNo.ToString()).Replace("%LineId", v_lineNo.ToString()))
                         End If
-                        For j = oDBDataSource.Offset - 1 To 0 Step -1
+                        For j = oDBDataSource.Size - 1 To 0 Step -1
                             If oDBDataSource.GetValue("DocEntry", j) = v_strUserSign AndAlso oDBDataSource.GetValue("LineId", j) = v_lineid Then
                                 oDBDataSource.RemoveRecord(j)
                             End If
