@@ -65,6 +65,9 @@ Public Class MatrixSettings
             .addButtonUID = Nothing
             .delButtonUID = Nothing
             .PaneLevel = 0
+            .AutoAddNewLine = True
+            .AffectsFormModeAddRow = False
+            .AffectsFormModeDelRow = True
             .BeforeSaveDeleteNoValueLine = False
             .BeforeSaveFixDbDataSourceData = False
             .NotAllowNoLineSave = False
