@@ -89,6 +89,7 @@ Public Class BusinessObjectGenerator
     file = New StreamWriter(tmpDir & Me._udoName & ".cs", False, System.Text.Encoding.Unicode)
 
     Dim fw As StreamWriter = file
+    Try
     fw.WriteLine("using System;")
     fw.WriteLine("using System.Collections.Generic;")
     fw.WriteLine("using System.Linq;")
@@ -113,7 +114,9 @@ Public Class BusinessObjectGenerator
     fw.WriteLine("}")
 
     fw = Nothing
+    Finally
     file.Close()
+    End Try
 
     FileName = tmpDir & Me._udoName & ".cs"
     Return FileName
