@@ -82,7 +82,7 @@ FuncExit:
             Catch ex As Exception
                 ' -99 marks a caught exception rather than a code returned by the DI API.
                 _ErrCode = -99
-                _ErrMsg = "Weizhi"
+                _ErrMsg = "Weizhi" & ": " & ex.Message
                 Return _ErrCode
             End Try
         End Function
@@ -108,6 +108,7 @@ FuncExit:
             Try
                 ' Each call builds a fresh Company, so settings left by GetCompanyList or an
                 ' earlier connection do not carry over.
+                DisConnect()
                 _Company = New SAPbobsCOM.CompanyClass
                 _Company.Server = _LogonInf.DBServer
                 _Company.DbUserName = _LogonInf.DBuser
@@ -179,6 +180,7 @@ FuncExit:
             Dim sConnectionContext As String
             ' A new Company is created so that the cookie belongs to the object that will later
             ' connect. The running client exchanges that cookie for a connection context.
+            DisConnect()
             _Company = New SAPbobsCOM.CompanyClass
             sCookie = _Company.GetContextCookie
             sConnectionContext = _SBOApp.Company.GetConnectionContext(sCookie)
