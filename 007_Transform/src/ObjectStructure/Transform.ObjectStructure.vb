@@ -77,7 +77,7 @@ Public Class ObjectStructure
         If System.IO.File.Exists(xmlPath) = True Then
             CreateStruture(xmlPath)
         Else
-            Throw New System.Exception(_ErrMsg)
+            Throw New System.Exception("File not found: " & xmlPath)
         End If
     End Sub
 #End Region
@@ -302,7 +302,7 @@ Public Class UserDefineObjects
         End Get
         Set(ByVal Value As UserDefineObject)
             _UserDefineObjects.Remove(i)
-            _UserDefineObjects.Add(Value, Value.Name)
+            _UserDefineObjects.Add(Value, Value.Code)
         End Set
     End Property
 #End Region
