@@ -53,6 +53,9 @@ Public Class SBOTableIn
                                 If oUserTableMD.Update() <> 0 Then
                                     Throw New Exception(Company.GetLastErrorDescription)
                                 End If
+                                If System.Runtime.InteropServices.Marshal.IsComObject(oUserTableMD) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserTableMD)
+                                oUserTableMD = Nothing
+                                GC.Collect()
                             Else
                                 ' The lookup object is released and collected before a fresh
                                 ' one is taken for the add.
@@ -75,8 +78,8 @@ Public Class SBOTableIn
                     End Select
 
                     For Each sF In T.Fields.FieldsCollection
-                        oUserFieldsMD = Company.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
                         If sF.Name <> "" Then
+                            oUserFieldsMD = Company.GetBusinessObject(SAPbobsCOM.BoObjectTypes.oUserFields)
                             ' GetFieldID gives -1 when the field is unknown, so this lookup
                             ' fails and the field is added. A field that already exists is
                             ' skipped and never updated.
@@ -112,6 +115,9 @@ Public Class SBOTableIn
                                 Throw New Exception(Company.GetLastErrorDescription & "--Talbe:" & oUserFieldsMD.TableName & " --Field:" & oUserFieldsMD.Name)
 
                             End If
+                            If System.Runtime.InteropServices.Marshal.IsComObject(oUserFieldsMD) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(oUserFieldsMD)
+                            oUserFieldsMD = Nothing
+                            GC.Collect()
                         End If
                     Next
                 End If
