@@ -55,7 +55,7 @@ Public Class TableStructure
                 Throw New Exception(_ErrMsg)
             End If
         Else
-            Throw New Exception(_ErrMsg)
+            Throw New Exception("File not found: " & xmlPath)
         End If
     End Sub
     Public Sub Save(ByVal xmlPath As String)
@@ -217,7 +217,7 @@ Public Class TableStructure
     End Sub
 
     Private Sub SaveToXML(ByVal xmlPath As String)
-        Dim xml As XmlTextWriter
+        Dim xml As XmlTextWriter = Nothing
         Dim tbl As SBOTable
         Dim fld As SBOField
         Dim vv As SBOValidValue
@@ -275,6 +275,7 @@ Public Class TableStructure
         Catch ex As Exception
             Throw ex
         Finally
+            If xml IsNot Nothing Then xml.Close()
             xml = Nothing
             tbl = Nothing
             fld = Nothing
@@ -616,9 +617,9 @@ Public Class SBOValidValues
             Return _ValidValues.Item(i)
         End Get
         Set(ByVal value As SBOValidValue)
-            ' Replacing re-adds the entry at the end under its Index as text, not under its Value.
+            ' Replacing re-adds the entry at the end under its Value.
             _ValidValues.Remove(i)
-            _ValidValues.Add(value, CStr(value.Index))
+            _ValidValues.Add(value, value.Value)
         End Set
     End Property
 
