@@ -34,7 +34,7 @@ Public Class SBOObjectIn
     ''' failure, and objects added before it stay registered.
     ''' </summary>
     Public Function InSBO(ByRef [Company] As SAPbobsCOM.Company, ByRef OS As Transform.ObjectStructure.ObjectStructure) As Integer
-        Dim UserObjectsMD As SAPbobsCOM.UserObjectsMD
+        Dim UserObjectsMD As SAPbobsCOM.UserObjectsMD = Nothing
         Dim UserDefineObject As Transform.ObjectStructure.UserDefineObject
         Dim ChildTable As Transform.ObjectStructure.ChildTable
         Dim FindColumn As Transform.ObjectStructure.FindColumn
@@ -102,6 +102,10 @@ Public Class SBOObjectIn
         Catch ex As Exception
             _ErrCode = -1
             _ErrMsg = ex.Message
+            If UserObjectsMD IsNot Nothing AndAlso System.Runtime.InteropServices.Marshal.IsComObject(UserObjectsMD) Then
+                System.Runtime.InteropServices.Marshal.ReleaseComObject(UserObjectsMD)
+                UserObjectsMD = Nothing
+            End If
             Return _ErrCode
         End Try
     End Function
