@@ -44,6 +44,17 @@ Public Class FrameworkTests
     End Sub
 
     <Fact>
+    Public Sub SavingAfterADeletedLineLeavesNoStaleLine()
+        Addon.StartOn("INSERT INTO [@PELVIVIO_AU_AUTHORISE] (DocEntry, LineId, U_Type, U_Target, U_SubTarget, U_AuthValue) VALUES " &
+            "(1, 1, '3-F', 'X1', '', 'N'), (1, 2, '3-F', 'X2', '', 'N'), (1, 3, '3-F', 'X3', '', 'N')",
+            "menu PELVIVIO_AU_Authorise", "clickcell mtx_1 col_f 2", "click del", "select mtx_1 col_8 2 R", "click 1")
+
+        ' The third line is saved again as the second; no copy of it stays behind under its old number.
+        Assert.Equal(2L, Addon.Value("SELECT COUNT(*) FROM [@PELVIVIO_AU_AUTHORISE]"))
+        Assert.Equal("X3", Addon.Value("SELECT U_Target FROM [@PELVIVIO_AU_AUTHORISE] WHERE LineId = 2 AND U_AuthValue = 'R'"))
+    End Sub
+
+    <Fact>
     Public Sub RightsAreInForce()
         Dim output = Addon.StartOn("INSERT INTO [@PELVIVIO_AU_AUTHORISE] (DocEntry, LineId, U_Type, U_Target, U_SubTarget, U_AuthValue) VALUES " &
             "(1, 1, '3-F', 'PELVIVIO_AU_AUTS', '', 'N'), (1, 2, '3-F', 'PELVIVIO_AU_TARGET', '', 'R'), (1, 3, '4-I', 'PELVIVIO_AU_TARGET', 'Group', 'N'), " &
@@ -65,6 +76,7 @@ Public Class FrameworkTests
             "menu PELVIVIO_DbSetPassword", "form")
 
         Assert.Contains("配置文件为空，请与管理员联系！", output)
+        Assert.Contains("4 EDIT = ""server""", output)
         Assert.Contains("6 EDIT = ""SBODemo""", output)
         Assert.Contains("11 EDIT = ""secret"" hidden", output)
         Dim file = IO.File.ReadAllText(Path.Combine(Addon.Folder, "SAPBoAddonConfig.xml"))
