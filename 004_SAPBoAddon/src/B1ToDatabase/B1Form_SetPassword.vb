@@ -68,14 +68,14 @@ Public Class B1Form_SetPassword : Inherits B1Form
             Dim svr As String = SAPBoAddon.B1Assistant.Item.GetValue(oForm, "4")
             Dim cat As String
             cat = SAPBoAddon.B1Assistant.Item.GetValue(oForm, "6")
-            Dim able As String = SAPBoAddon.B1Assistant.Item.GetValue(oForm, "8")
-            Dim bled As String
-            bled = SAPBoAddon.B1Assistant.Item.GetValue(oForm, "11")
+            Dim username As String = SAPBoAddon.B1Assistant.Item.GetValue(oForm, "8")
+            Dim password As String
+            password = SAPBoAddon.B1Assistant.Item.GetValue(oForm, "11")
             If SBOApp.MessageBox("是否要更新？", "2", "是", "否") = 2 Then Exit Sub
             SAPBoAddon.B1Assistant.File.WriteConfigNode("configuration/connectionStrings/Server", Encrypto(svr))
             SAPBoAddon.B1Assistant.File.WriteConfigNode("configuration/connectionStrings/Database", Encrypto(cat))
-            SAPBoAddon.B1Assistant.File.WriteConfigNode("configuration/connectionStrings/Username", Encrypto(able))
-            SAPBoAddon.B1Assistant.File.WriteConfigNode("configuration/connectionStrings/Password", Encrypto(bled))
+            SAPBoAddon.B1Assistant.File.WriteConfigNode("configuration/connectionStrings/Username", Encrypto(username))
+            SAPBoAddon.B1Assistant.File.WriteConfigNode("configuration/connectionStrings/Password", Encrypto(password))
         Catch e As Exception
             SBOApp.MessageBox(e.StackTrace)
             Throw e
