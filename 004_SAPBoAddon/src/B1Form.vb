@@ -985,10 +985,10 @@ Public MustInherit Class B1Form
         Dim bubValue As Boolean = True
 
         Try
-            Dim alway As String
+            Dim browseBy As String
             Dim StrStatus As String
             Dim _BrowseMode As BrowseModeSetting
-            alway = CurrentForm.DataBrowser.BrowseBy
+            browseBy = CurrentForm.DataBrowser.BrowseBy
 
             Dim FAevent As B1FormEvent
             ' The before-event carries the requested edit mode. A subscriber setting bubValue
@@ -1002,17 +1002,17 @@ Public MustInherit Class B1Form
                 CurrentForm.Freeze(True)
                 Select Case frmEditMode
                     Case frmItemEditMode.fe_AddMode
-                        If alway <> "" And CurrentForm.Selected = True And CurrentForm.IsSystem = False Then  '关键字下的控制
+                        If browseBy <> "" And CurrentForm.Selected = True And CurrentForm.IsSystem = False Then  '关键字下的控制
                             ' This is skipped while the key field itself has focus, because
                             ' its Enabled state cannot be changed then. With automatic
                             ' numbering the next key is filled in and the field is locked.
                             ' Otherwise the user must type the key.
-                            If CurrentForm.ActiveItem <> alway Then
+                            If CurrentForm.ActiveItem <> browseBy Then
                                 If FormSetting.AutoGetObjectNextNumber Then
                                     GetFormNextNumber(True)
-                                    CurrentForm.Items.Item(alway).Enabled = False
+                                    CurrentForm.Items.Item(browseBy).Enabled = False
                                 Else
-                                    CurrentForm.Items.Item(alway).Enabled = True
+                                    CurrentForm.Items.Item(browseBy).Enabled = True
                                 End If
                             End If
                         End If
@@ -1029,17 +1029,17 @@ Public MustInherit Class B1Form
                         If FormSetting.Authorisation.FormAuthorisationType = BoAddonBiz_Authorisation.auAuthorisationType.READ Then
                             CurrentForm.Mode = SAPbouiCOM.BoFormMode.fm_VIEW_MODE
                         Else
-                            If alway <> "" And CurrentForm.IsSystem = False Then
+                            If browseBy <> "" And CurrentForm.IsSystem = False Then
                                 ' The key field is disabled right after this. An item cannot
                                 ' be disabled while it has focus, so focus first moves to item
                                 ' "1".
                                 If CurrentForm.Selected = True Then
-                                    If CurrentForm.ActiveItem = alway Then
+                                    If CurrentForm.ActiveItem = browseBy Then
                                         CurrentForm.ActiveItem = "1" '设置为第一个可选择焦点
                                     End If
-                                    CurrentForm.Items.Item(alway).Enabled = False
+                                    CurrentForm.Items.Item(browseBy).Enabled = False
                                 Else
-                                    CurrentForm.Items.Item(alway).Enabled = False
+                                    CurrentForm.Items.Item(browseBy).Enabled = False
                                 End If
                             End If
 
@@ -1059,9 +1059,9 @@ Public MustInherit Class B1Form
 
                         End If
                     Case frmItemEditMode.fe_FindMode
-                        If alway <> "" And CurrentForm.Selected = True And CurrentForm.IsSystem = False Then  '关键字下的控制
-                            If CurrentForm.ActiveItem <> alway Then
-                                CurrentForm.Items.Item(alway).Enabled = True
+                        If browseBy <> "" And CurrentForm.Selected = True And CurrentForm.IsSystem = False Then  '关键字下的控制
+                            If CurrentForm.ActiveItem <> browseBy Then
+                                CurrentForm.Items.Item(browseBy).Enabled = True
                             End If
                         End If
                         '查询模式时
