@@ -667,7 +667,7 @@ Public MustInherit Class B1Form
 #Region "Matix操作事件"
     Private Sub AddDelClsCopy_MatrixLine(ByVal pVal As B1AddonBase.B1MenuEvent, ByRef BubbleEvent As Boolean)
         Dim mtxSetting As MatrixSetting
-        Dim Exitst As Boolean = False
+        Dim autoAddSwitchedOff As Boolean = False
         Try
             If pVal.ItemUID Is Nothing Then
                 Exit Sub
@@ -682,7 +682,7 @@ Public MustInherit Class B1Form
                     ' mode is switched off for this call and switched back on at the end, so
                     ' the menu path also works for matrices that auto-add lines.
                     If (mtxSetting.AutoAddNewLine) = True Then
-                        Exitst = True
+                        autoAddSwitchedOff = True
                         mtxSetting.AutoAddNewLine = False
                     End If
                     mtxSetting.MenuAddNewLine = mtxSetting.MenuAddNewLine
@@ -706,9 +706,9 @@ Public MustInherit Class B1Form
                     End If
                     ' This restores AutoAddNewLine only when it was switched off above. A
                     ' setting that was already False stays False.
-                    If Exitst Then
+                    If autoAddSwitchedOff Then
                         mtxSetting.AutoAddNewLine = True
-                        Exitst = False
+                        autoAddSwitchedOff = False
                     End If
                     mtxSetting.MenuAddNewLine = mtxSetting.MenuAddNewLine
                 End If
