@@ -883,10 +883,10 @@ Public MustInherit Class B1Form
             If CurrentForm.BusinessObject.Type <> "" And CurrentForm.IsSystem = False Then   '不为系统窗体
                 If CurrentForm.Mode = SAPbouiCOM.BoFormMode.fm_ADD_MODE Then '添加模式下
 
-                    Dim AbBub As Boolean = True
+                    Dim bubble As Boolean = True
                     With NumberEvent
-                        B1Addon.b.SBOAddOn.RaiseAddonEvent(NumberEvent, AbBub)
-                        If AbBub Then
+                        B1Addon.b.SBOAddOn.RaiseAddonEvent(NumberEvent, bubble)
+                        If bubble Then
                             If FormSetting.AutoGetObjectNextNumber Then
                                 '为Document赋值
                                 B1Assistant.Form.SetNextObjectKey(CurrentForm, CurrentForm.TypeEx, Msg, True)
@@ -894,13 +894,13 @@ Public MustInherit Class B1Form
                                 ' The after-event is raised whether or not a number was
                                 ' assigned. ActionSucess tells subscribers which of the two
                                 ' cases happened.
-                                AbBub = False
-                                B1Addon.b.SBOAddOn.RaiseAddonEvent(NumberEvent, AbBub)
+                                bubble = False
+                                B1Addon.b.SBOAddOn.RaiseAddonEvent(NumberEvent, bubble)
                             Else
                                 .Message = "No get next object number by formsetting."
                                 .ActionSucess = False
-                                AbBub = False
-                                B1Addon.b.SBOAddOn.RaiseAddonEvent(NumberEvent, AbBub)
+                                bubble = False
+                                B1Addon.b.SBOAddOn.RaiseAddonEvent(NumberEvent, bubble)
                             End If
                         End If
                     End With
