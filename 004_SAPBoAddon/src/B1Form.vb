@@ -1143,8 +1143,8 @@ Public MustInherit Class B1Form
                 Case enFormConfigVarialbe.fc_Create
                     ' User and system variables are both keyed by the form's UniqueID. One
                     ' entry of each is created per opened form.
-                    Dim FormKH As New B1FormVariables(CurrentForm.UniqueID)
-                    FormUserVariables.Add(FormKH)
+                    Dim FormUserVars As New B1FormVariables(CurrentForm.UniqueID)
+                    FormUserVariables.Add(FormUserVars)
                     Dim FormVars As New B1FormVariables(CurrentForm.UniqueID)
                     FormSysVariables.Add(FormVars)
                 Case enFormConfigVarialbe.fc_Remove
