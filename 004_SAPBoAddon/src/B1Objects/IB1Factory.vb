@@ -762,9 +762,7 @@ Namespace B1Objects
                         ' drives the loop, and child n fills column n.
                         For colidx As Integer = 0 To recNode.ChildNodes.Count - 1
                             'none data type fix for date 
-                            If recNode.ChildNodes(colidx).InnerText = "" AndAlso dt.Columns(colidx).DataType IsNot GetType(String) Then
-                                r(colidx) = System.DBNull.Value
-                            ElseIf dt.Columns(colidx).DataType.FullName = "System.DateTime" Then
+                            If dt.Columns(colidx).DataType.FullName = "System.DateTime" Then
                                 If recNode.ChildNodes(colidx).InnerText = "" Then
                                     r(colidx) = System.DBNull.Value
                                 Else
@@ -773,6 +771,8 @@ Namespace B1Objects
                                     ' text throws FormatException, which is rewrapped below.
                                     r(colidx) = Date.ParseExact(recNode.ChildNodes(colidx).InnerText, "yyyyMMdd", Nothing)
                                 End If
+                            ElseIf recNode.ChildNodes(colidx).InnerText = "" AndAlso dt.Columns(colidx).DataType IsNot GetType(String) Then
+                                r(colidx) = System.DBNull.Value
                             ElseIf dt.Columns(colidx).DataType Is GetType(System.Decimal) Then
                                 ' Decimal text uses a point separator, so it is parsed invariantly.
                                 r(colidx) = System.Decimal.Parse(recNode.ChildNodes(colidx).InnerText, System.Globalization.NumberStyles.Float, System.Globalization.CultureInfo.InvariantCulture)
