@@ -185,10 +185,9 @@ namespace TaxService
                         INNER JOIN OCRD T1 ON T0.U_CardCode = T1.CardCode
                     Where T0.U_Status = 'Q' And T0.Canceled = 'Y'";
                 ddb.ExceuteNonQuery(strSql);
-
-                ddb.EndTranscation(TransactionOptions.Commit);
-                ddb.CloseConnection();
             }
+            ddb.EndTranscation(TransactionOptions.Commit);
+            ddb.CloseConnection();
 
             //保存文件
             doc.Save(ConfigurationManager.AppSettings["InvoiceFilePath"].ToString() + "\\Invoice" + DateTime.Now.ToString("yyyyMMddHHmmssffff") + ".xml");
@@ -237,6 +236,8 @@ namespace TaxService
                     {
                         doc.SelectSingleNode("//CODE").InnerText = "1";
                         doc.SelectSingleNode("//MESSAGE").InnerText = INCOME_INVOICE_NUM + " 发票号码不是SAP中有效的单据。（不是SAP传给金额的）";
+                        ddb.EndTranscation(TransactionOptions.Rollback);
+                        ddb.CloseConnection();
                         return doc.OuterXml;
                     }
 
@@ -393,6 +394,8 @@ namespace TaxService
                 {
                     doc.SelectSingleNode("//CODE").InnerText = "1";
                     doc.SelectSingleNode("//MESSAGE").InnerText = "INCOME_INVOICE_NUM 节点值不存在，请检查金税发送XML数据。";
+                    ddb.EndTranscation(TransactionOptions.Rollback);
+                    ddb.CloseConnection();
                     return doc.OuterXml;
                 }
 
@@ -401,6 +404,8 @@ namespace TaxService
                 {
                     doc.SelectSingleNode("//CODE").InnerText = "2";
                     doc.SelectSingleNode("//MESSAGE").InnerText = otid + " 号码在SAP中不存在，不是有效的单据编码，请检查金税发送的XML数据。";
+                    ddb.EndTranscation(TransactionOptions.Rollback);
+                    ddb.CloseConnection();
                     return doc.OuterXml;
                 }
 
@@ -412,6 +417,7 @@ namespace TaxService
                 ddb.ExceuteNonQuery(string.Format(sql, SqlNumber(otid)));                
             }
             ddb.EndTranscation(TransactionOptions.Commit);
+            ddb.CloseConnection();
             doc.SelectSingleNode("//CODE").InnerText = "0";
             doc.SelectSingleNode("//MESSAGE").InnerText = "successful";
             return doc.OuterXml;

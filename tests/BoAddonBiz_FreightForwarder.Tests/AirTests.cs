@@ -217,6 +217,16 @@ public class AirTests
     }
 
     [Fact]
+    public void ABrowsedCustomsApplicationKeepsItsDate()
+    {
+        Addon.StartWith(Bjs + @";INSERT INTO [@PELVIVIO_FF_OATC] (DocEntry, DocNum, Object, U_TransportType, U_DocDate, U_CardCode, U_CardName)
+                VALUES (1, 1, 'PELVIVIO_FF_ApplyCustoms_BJS', 'T', '2026-01-05', 'FFC01', 'Beijing Trading');",
+            "menu PELVIVIO_FF_ApplyCustoms_BJS", "menu 1291", "set 29 999-12345678", "click 1");
+
+        Assert.Equal("2026-01-05|999-12345678", Addon.Value("SELECT SUBSTR(U_DocDate, 1, 10) || '|' || U_MainBill FROM [@PELVIVIO_FF_OATC]"));
+    }
+
+    [Fact]
     public void BjsCustomsClearancesAreSavedOneAfterTheOtherWithTheirSerialNumbers()
     {
         Airlines();

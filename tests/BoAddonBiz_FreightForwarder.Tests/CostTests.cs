@@ -47,6 +47,17 @@ public class CostTests
     }
 
     [Fact]
+    public void FeeLinesOfAJobAreSavedWhileAnotherJobsFeesAreOpen()
+    {
+        Run(SeaJob + @"INSERT INTO [@PELVIVIO_SE_OBNO] (DocEntry, DocNum, UserSign, U_SerialNum, U_Status, U_CardCode, U_CardName, U_ReceApproved, U_PayApproved)
+                VALUES (2, 2, 1, 'SE2026002', 'A', 'C001', 'Ocean Buyer', 'N', 'N');",
+            OpenFees[0], "menu 1290", OpenFees[2], "click 67", "choose mtx_0 col_1 1 FRT", "cell mtx_0 col_Price 1 100",
+            "activate PELVIVIO_SE_BusinessOpera_1", "menu 1291", OpenFees[2], "activate PELVIVIO_FF_CreateCost_1", "click 1");
+
+        Assert.Equal("1|FRT|100", Addon.Value("SELECT T1.U_BoEntry || '|' || ItemCode || '|' || CAST(Price AS INT) FROM ORDR T0 JOIN RDR1 T1 ON T0.DocEntry = T1.DocEntry"));
+    }
+
+    [Fact]
     public void AReviewRequestOfOpenFeesIsSentToCustomerService()
     {
         string output = Run(SeaJob + "INSERT INTO OHPS (posID, name) VALUES (1, '客服');", OpenFees[0], OpenFees[1], OpenFees[2],
@@ -178,6 +189,15 @@ public class CostTests
         Assert.Equal("C001|150,S001|90", Addon.Value("SELECT GROUP_CONCAT(U_CardCode || '|' || CAST(U_Amount AS INT)) FROM (SELECT * FROM [@PELVIVIO_OIR1] ORDER BY LineId)"));
     }
 
+    [Fact]
+    public void AnOpeningBalanceNotConfirmedForClosingStaysOpen()
+    {
+        Run("", "menu PELVIVIO_OpenInvoiceAR", "menu 1292", "cell mtx_0 col_1 1 C001", "cell mtx_0 col_2 1 150", "click 1", "menu 1291",
+            "rclick 3", "answer 2", "menu Close", "click 1");
+
+        Assert.Equal("O", Addon.Value("SELECT Status FROM [@PELVIVIO_OOIR]"));
+    }
+
     /// <summary>Two open statements (invoice drafts): A/R 1 of C001 (230), A/P 2 of S001 (50).</summary>
     const string Statements = @"
         UPDATE OITM SET ItmsGrpCod = 101;
@@ -201,6 +221,18 @@ public class CostTests
         Assert.Equal("Ocean freight|2,Documentation fee|1", Addon.Value("SELECT GROUP_CONCAT(U_CargoName || '|' || CAST(U_Quantity AS INT)) FROM (SELECT * FROM [@PELVIVIO_INV1] ORDER BY LineId)"));
         Assert.Equal("I|1", Addon.Value("SELECT U_Direction || '|' || U_BaseEntry FROM [@PELVIVIO_INV2]"));
         Assert.Equal("230|Y", Addon.Value("SELECT CAST(U_InvoiceAmount AS INT) || '|' || U_IsInvoice FROM ODRF WHERE DocEntry = 1"));
+    }
+
+    [Fact]
+    public void AnInvoiceOverTwoStatementsGivesEachItsShare()
+    {
+        Run(Statements + "INSERT INTO ODRF (DocEntry, DocNum, ObjType, CardCode, CardName, DocDate, DocCur, DocRate, DocTotal, CurSource, CreateDate) VALUES (3, 3, '13', 'C001', 'Ocean Buyer', '2026-01-12', 'RMB', 1, 100, 'L', '2026-01-12');"
+            + "INSERT INTO DRF1 (DocEntry, LineNum, ItemCode, Quantity, Price, Rate, LineTotal) VALUES (3, 0, 'DOC', 1, 100, 1, 100);",
+            "menu PELVIVIO_Invoice", "choose 42 C001", "select 49 P", "set Invoice Ocean Buyer Ltd", "click mtx_0",
+            "menu 1292", "choose mtx_0 col_0 1 FRT", "cell mtx_0 col_2 1 3", "cell mtx_0 col_3 1 110",
+            "click 57", "clickcell Grid RowsHeader 0", "clickcell Grid RowsHeader 2 ctrl", "click 1", "click 1");
+
+        Assert.Equal("1|230|Y,3|100|Y", Addon.Value("SELECT GROUP_CONCAT(DocEntry || '|' || CAST(U_InvoiceAmount AS INT) || '|' || U_IsInvoice) FROM ODRF WHERE ObjType = '13'"));
     }
 
     [Fact]

@@ -164,6 +164,19 @@ public class MasterDataTests
     }
 
     [Fact]
+    public void TheQuoteFindSearchesByACargoFieldAlone()
+    {
+        // grid row 37 of the find settings is the cargo line's name
+        string output = Addon.StartWith(
+            "INSERT INTO [@PELVIVIO_SE_OQOT] (DocEntry, DocNum, Object, U_CardCode, U_Status, U_SerialNum, UserSign) VALUES "
+            + "(1, 1, 'PELVIVIO_SE_Quote', 'C001', 'P', 'SQ-0001', 1), (2, 2, 'PELVIVIO_SE_Quote', 'C002', 'P', 'SQ-0002', 1);"
+            + "INSERT INTO [@PELVIVIO_SE_QOT3] (DocEntry, LineId, U_CargoName) VALUES (1, 1, 'Valves'), (2, 1, 'Pumps');",
+            "menu PELVIVIO_SE_QuoteFind", "clickcell Grid IsFind 37", "click 1", "set txt1_1 Pumps", "click 1", "form");
+
+        Assert.Contains("154 EDIT = \"SQ-0002\"", output);
+    }
+
+    [Fact]
     public void AServerTemplateOfTheQuoteIsPrintedOnTheUsersPrinter()
     {
         string folder = Path.Combine(Path.GetTempPath(), "printservice" + Guid.NewGuid().ToString("N"));

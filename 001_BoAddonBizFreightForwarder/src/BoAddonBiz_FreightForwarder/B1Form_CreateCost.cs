@@ -19,10 +19,22 @@ namespace BoAddonBiz_FreightForwarder
         private Dictionary<string, string> Dic_ColField = new Dictionary<string, string>();
 
         /// <summary>
-        /// This static field is shared by every open instance of this window, and each load clears
-        /// it.
+        /// The order lines of each open window of this screen, by its form UID; each load clears
+        /// its window's lines.
         /// </summary>
-        internal static OrderLines B1Order = new OrderLines();
+        internal static Dictionary<string, OrderLines> B1Orders = new Dictionary<string, OrderLines>();
+
+        /// <summary>
+        /// The order lines of the current window.
+        /// </summary>
+        internal OrderLines B1Order
+        {
+            get
+            {
+                if (!B1Orders.ContainsKey(CurrentForm.UniqueID)) B1Orders[CurrentForm.UniqueID] = new OrderLines();
+                return B1Orders[CurrentForm.UniqueID];
+            }
+        }
 
         /// <summary>
         /// 生成新的单号时存储当前箱型的数量<key:boxtype,value:boxtypecount>
@@ -492,7 +504,7 @@ namespace BoAddonBiz_FreightForwarder
         private void LoadFormData()
         {
 
-            // The shared static cache is cleared so lines from a previously opened job do not mix
+            // This window's cache is cleared so lines from a previously opened job do not mix
             // with this one.
             B1Order.Clear();
             SAPbouiCOM.DataTable dt_Use = CurrentForm.DataSources.DataTables.Item("DT_Rece");

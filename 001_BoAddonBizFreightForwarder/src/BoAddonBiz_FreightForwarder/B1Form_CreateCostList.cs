@@ -296,9 +296,9 @@ namespace BoAddonBiz_FreightForwarder
             SAPbouiCOM.DataTable dt_Use = oParentForm.DataSources.DataTables.Item(Table);
             SAPbouiCOM.Matrix oMatrix = oParentForm.Items.Item(MatrixUID).Specific;
 
-            // The new order line is registered in B1Form_CreateCost.B1Order before the matrix row
-            // exists. Its LineNum and DocEntry are copied into the table below.
-            line = B1Form_CreateCost.B1Order.Add(ordertyp);
+            // The new order line is registered in the parent window's B1Form_CreateCost.B1Orders
+            // before the matrix row exists. Its LineNum and DocEntry are copied into the table below.
+            line = B1Form_CreateCost.B1Orders[oParentForm.UniqueID].Add(ordertyp);
 
             var index = 0;
             // When the matrix already has rows, the new Index is the last table row's Index + 1,

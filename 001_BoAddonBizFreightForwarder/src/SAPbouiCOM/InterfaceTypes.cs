@@ -27,11 +27,11 @@ namespace SAPbouiCOM
 	{
 		/// <summary>
 		/// Tells Select and SelectExclusive how to read the Index argument; by-value is the default
-		/// when none is given.
+		/// when none is given. The numbers are the host's.
 		/// </summary>
-		psk_ByValue,
-		psk_ByDescription,
-		psk_Index
+		psk_ByValue = 1,
+		psk_ByDescription = 2,
+		psk_Index = 0
 	}
 
 	[Guid("26433FA4-6CB5-4A57-AD75-E0AD6564EA68")]

@@ -62,7 +62,7 @@ Public Class SendMessage
             sboMsg.Text = msgText
 
 
-            For Each UserCode In List_RecipientUserCode
+            For Each UserCode In New String() {List_RecipientUserCode}
 
                 ' Add appends an empty recipient, and RecipientIndex points at it, so each user
                 ' code fills the entry just added.
@@ -116,35 +116,37 @@ Public Class SendMessage
             oRs = SBOCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
 
             sboMsgSrv = SBOCompany.GetCompanyService.GetBusinessService(SAPbobsCOM.ServiceTypes.MessagesService)
-            sboMsg = sboMsgSrv.GetDataInterface(SAPbobsCOM.MessagesServiceDataInterfaces.msdiMessage)
-
-            MDCs = sboMsg.MessageDataColumns
-            sboRec = sboMsg.RecipientCollection
-
-            sboMsg.User = SBOCompany.UserSignature
-            ' A null or empty msgText leaves the message text unset instead of writing an empty
-            ' string.
-            If Not String.IsNullOrEmpty(msgText) Then
-                sboMsg.Text = msgText
-            End If
-            sboMsg.Subject = Subject
-
-            For Each UserCode In List_RecipientUserCode
-
-                sboRec.Add()
-                sboRec.Item(RecipientIndex).SendInternal = SAPbobsCOM.BoYesNoEnum.tYES
-                sboRec.Item(RecipientIndex).UserCode = UserCode
-
-                RecipientIndex = RecipientIndex + 1
-            Next
 
             oRs.DoQuery(msgSQL)
 
-            ' Assigning to an Integer rounds the quotient. For example, 1200 rows with RowsInAMsg
-            ' 500 gives 2 (from 2.4), and the loop below then runs for j = 0, 1 and 2.
-            MsgCount = oRs.RecordCount / RowsInAMsg
+            ' One message for each RowsInAMsg rows, and one with the columns alone for no rows. For
+            ' example, 1200 rows with RowsInAMsg 500 give 3 messages, j = 0, 1 and 2.
+            MsgCount = (oRs.RecordCount - 1) \ RowsInAMsg
 
             For j = 0 To MsgCount
+                sboMsg = sboMsgSrv.GetDataInterface(SAPbobsCOM.MessagesServiceDataInterfaces.msdiMessage)
+                RecipientIndex = 0
+                ColumnIndex = 1
+
+                MDCs = sboMsg.MessageDataColumns
+                sboRec = sboMsg.RecipientCollection
+
+                sboMsg.User = SBOCompany.UserSignature
+                ' A null or empty msgText leaves the message text unset instead of writing an empty
+                ' string.
+                If Not String.IsNullOrEmpty(msgText) Then
+                    sboMsg.Text = msgText
+                End If
+                sboMsg.Subject = Subject
+
+                For Each UserCode In List_RecipientUserCode
+
+                    sboRec.Add()
+                    sboRec.Item(RecipientIndex).SendInternal = SAPbobsCOM.BoYesNoEnum.tYES
+                    sboRec.Item(RecipientIndex).UserCode = UserCode
+
+                    RecipientIndex = RecipientIndex + 1
+                Next
 
                 For Each oField In oRs.Fields
                     MDC = MDCs.Add()
@@ -160,6 +162,11 @@ Public Class SendMessage
 
                     oRs.MoveFirst()
                     For RecordIndex = 1 To oRs.RecordCount
+                        ' Only the rows of message j go into it.
+                        If (RecordIndex - 1) \ RowsInAMsg <> j Then
+                            oRs.MoveNext()
+                            Continue For
+                        End If
 
                         MDL = colMDL.Add()
                         MDL.Value = oField.Value
@@ -180,9 +187,8 @@ Public Class SendMessage
 
                 Next oField
 
+                sboMsgSrv.SendMessage(sboMsg)
             Next j
-
-            sboMsgSrv.SendMessage(sboMsg)
 
         Catch ex As Exception
             ' Errors are shown in a message box instead of being raised, so the caller cannot tell

@@ -36,7 +36,8 @@ Namespace B1Data
             ' Field 0 is read as the value and field 1 as the description. Entries are appended
             ' without clearing, so a second call duplicates the list.
             Dim rs As SAPbobsCOM.Recordset = _Column.Table.SboCompany.GetBusinessObject(SAPbobsCOM.BoObjectTypes.BoRecordset)
-            rs.DoQuery(sql_GetValues)
+            ' The table is named as CUFD keeps it (with its @) and the field without its U_.
+            rs.DoQuery(sql_GetValues.Replace("[%0]", _Column.Table.TableName.Replace("'", "''")).Replace("[%1]", If(_Column.ColumnName.StartsWith("U_"), _Column.ColumnName.Substring(2), _Column.ColumnName).Replace("'", "''")))
 
             While rs.EoF = False
                 Dim item As New B1ValidValue

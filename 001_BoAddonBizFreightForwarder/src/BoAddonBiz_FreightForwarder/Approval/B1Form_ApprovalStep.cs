@@ -142,11 +142,11 @@ namespace BoAddonBiz_FreightForwarder.Approval
                                 FROM [@PELVIVIO_OWDD] T0
 	                                INNER JOIN [@PELVIVIO_WDD1] T1 ON T0.Code = T1.Code And T1.LineId = (SELECT MAX(LineId) LineId FROM [@PELVIVIO_WDD1] Where Code = T0.Code)
                                 Where T0.DocEntry = '{5}'";
-                            // The date uses the culture's short date format, and the time is a
-                            // 4-digit 24-hour value, for example 14:05 gives "1405".
+                            // The date is written as yyyyMMdd, which reads the same on any culture,
+                            // and the time is a 4-digit 24-hour value, for example 14:05 gives "1405".
                             oRecordset.DoQuery(string.Format(sql, SqlEscape(dbDataSource.GetValue("U_WstCode", dbDataSource.Offset).Trim()),
                                 SBOCompany.UserSignature.ToString(), SqlEscape(dbDataSource.GetValue("U_Response", dbDataSource.Offset).Trim()),
-                                DateTime.Now.ToShortDateString(), DateTime.Now.ToString("HHmm"), SqlEscape(dbDataSource.GetValue("DocEntry", dbDataSource.Offset).Trim())));
+                                DateTime.Now.ToString("yyyyMMdd"), DateTime.Now.ToString("HHmm"), SqlEscape(dbDataSource.GetValue("DocEntry", dbDataSource.Offset).Trim())));
                             //发送审批通过消息
                             SendMessage("审批通过", UserID + " 单据编号：" + DocEntry + " 流水号：" + SerialNum + " 审核通过。\r\n" + Response, User_Code);
                             break;
@@ -172,7 +172,7 @@ namespace BoAddonBiz_FreightForwarder.Approval
                                 Where T0.DocEntry = '{5}'";
                             oRecordset.DoQuery(string.Format(sql, SqlEscape(dbDataSource.GetValue("U_WstCode", dbDataSource.Offset).Trim()),
                                 SBOCompany.UserSignature.ToString(), SqlEscape(dbDataSource.GetValue("U_Response", dbDataSource.Offset).Trim()),
-                                DateTime.Now.ToShortDateString(), DateTime.Now.ToString("HHmm"), SqlEscape(dbDataSource.GetValue("DocEntry", dbDataSource.Offset).Trim())));
+                                DateTime.Now.ToString("yyyyMMdd"), DateTime.Now.ToString("HHmm"), SqlEscape(dbDataSource.GetValue("DocEntry", dbDataSource.Offset).Trim())));
                             //发送审批拒绝消息
                             SendMessage("审批未通过", UserID + " 单据编号：" + DocEntry + " 流水号：" + SerialNum + " 审核未通过。\r\n原因：\r\n" + Response, User_Code);
                             break;
@@ -207,8 +207,8 @@ namespace BoAddonBiz_FreightForwarder.Approval
             // Finds every approver assigned to the current step of this approval record and
             // returns one row per matching approver with their login code. The LEFT JOIN only
             // narrows which answer rows pair up, so it does not drop an approver who has already
-            // answered.
-            string sql = @"SELECT T0.U_WtmCode,T0.U_WstCode,T6.USER_CODE
+            // answered; DISTINCT keeps it from repeating an approver once per answer line.
+            string sql = @"SELECT DISTINCT T0.U_WtmCode,T0.U_WstCode,T6.USER_CODE
                                                 FROM [@PELVIVIO_OWDD] T0
 	                                                INNER JOIN [@PELVIVIO_OWTM] T1 ON T0.U_WtmCode = T1.U_AppCode
 	                                                INNER JOIN [@PELVIVIO_WTM2] T2 ON T1.Code = T2.Code And T0.U_WstCode = T2.U_WstCode

@@ -39,9 +39,19 @@ namespace BoAddonBiz_FreightForwarder.Cost
 
             foreach (Condition item in m_ConditionList)
             {
-                // Conditions with an empty value are skipped completely, brackets and connectors
-                // included, so skipping one can leave brackets unbalanced.
-                if (!string.IsNullOrEmpty(item.CondVal))
+                // Conditions with an empty value are skipped, but not their brackets: an opening
+                // one stands before the next condition, and a closing one after the last, which
+                // then takes the skipped condition's connector; a group left empty is dropped.
+                if (string.IsNullOrEmpty(item.CondVal))
+                {
+                    if (item.BracketOpenNum == item.BracketCloseNum) continue;
+                    if (item.BracketOpenNum) { strSQLWhere += " ( "; continue; }
+                    if (strSQLWhere.EndsWith(" ( ")) { strSQLWhere = strSQLWhere.Substring(0, strSQLWhere.Length - 3); continue; }
+                    if (strSQLWhere.EndsWith(" AND ")) strSQLWhere = strSQLWhere.Substring(0, strSQLWhere.Length - 5);
+                    if (strSQLWhere.EndsWith(" OR ")) strSQLWhere = strSQLWhere.Substring(0, strSQLWhere.Length - 4);
+                    strSQLWhere += " ) " + (item.Relationship == ConditionRelationship.cr_AND ? " AND " : item.Relationship == ConditionRelationship.cr_OR ? " OR " : "");
+                }
+                else
                 {
                     strTempSQLWhere = "";
                     if (item.BracketOpenNum) strTempSQLWhere += " ( ";

@@ -422,7 +422,8 @@ namespace BoAddonBiz_FreightForwarder.ObjectFind
                 _field.field = oLine.TableName + "." + oLine.Field;
                 _field.fieldName = string.Format("[{0}]", oLine.FieldName);
             }
-            if (oLine.IsDisplay || oLine.IsFind)
+            // The master table always stands in the query, which starts from its DocEntry.
+            if (oLine.IsDisplay || oLine.IsFind || oLine.Master)
             {
                 if (!_tables.Exists(oLine.TableName))
                 {

@@ -629,6 +629,7 @@ namespace BoAddonBiz_FreightForwarder.Sea
                                 CurrentForm.DataSources.DBDataSources.Item(PELVIVIO_OBNO).SetValue("U_ServiceType", 0, CurrentForm.DataSources.DBDataSources.Item(PELVIVIO_BNO4).GetValue("U_BoxQty", 0));
                                 CurrentForm.Freeze(false);
                             }
+                            BubbleEvent = false;
                         }
                         break;
                 }

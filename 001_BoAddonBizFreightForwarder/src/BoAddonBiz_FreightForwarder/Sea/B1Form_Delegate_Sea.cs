@@ -165,6 +165,7 @@ namespace BoAddonBiz_FreightForwarder.Sea
                         {
                             B1Assistant.Matrix.DeleteRowAndDbdsLine(CurrentForm, mtx.Columns.Item("col_f").DataBind.TableName, "LineId", CurrentForm.Settings.MatrixUID, "col_f", mtx.GetCellFocus().rowIndex, true);
                         }
+                        BubbleEvent = false;
                     }
                 }
             }

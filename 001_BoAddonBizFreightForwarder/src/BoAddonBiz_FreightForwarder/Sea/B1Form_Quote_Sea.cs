@@ -122,6 +122,7 @@ namespace BoAddonBiz_FreightForwarder.Sea
                         {
                             B1Assistant.Matrix.DeleteRowAndDbdsLine(CurrentForm, mtxService.Columns.Item("col_f").DataBind.TableName, "LineId", CurrentForm.Settings.MatrixUID, "col_f", mtxService.GetCellFocus().rowIndex);
                         }
+                        BubbleEvent = false;
                     }
                 }
             }

@@ -147,6 +147,7 @@ namespace BoAddonBiz_FreightForwarder.Sea
                                 CurrentForm.Settings.MatrixUID, "col_f",
                                 oMatrix.GetCellFocus().rowIndex, true);
                         }
+                        BubbleEvent = false;
                     }
                 }
             }

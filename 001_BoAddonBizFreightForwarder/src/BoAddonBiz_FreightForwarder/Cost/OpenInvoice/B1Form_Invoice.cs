@@ -243,9 +243,12 @@ namespace BoAddonBiz_FreightForwarder.Cost.OpenInvoice
                 dds.SetValue("U_DeliverTaxNo", dds.Offset, pVal.SelectedDataTable.GetValue("U_TaxNo", 0));
                 dds.SetValue("U_DeliverAddress", dds.Offset, pVal.SelectedDataTable.GetValue("AdrPhe", 0));
                 dds.SetValue("U_DeliverBank", dds.Offset, pVal.SelectedDataTable.GetValue("BankNo", 0));
-                // Same one-shot unsubscribe as the title picker; the form mode is not changed
-                // here.
+                // Same one-shot unsubscribe and switch to Update mode as the title picker.
                 SAPBoAddon.B1Addon.b.B1FormList.B1ListFormEvent -= new B1FormList.B1FormList.B1ListFormEventEventHandler(B1FormList_B1ListFormEvent_Deliver);
+                if (base.CurrentForm.Mode != BoFormMode.fm_ADD_MODE && base.CurrentForm.Mode != BoFormMode.fm_UPDATE_MODE)
+                {
+                    base.CurrentForm.Mode = BoFormMode.fm_UPDATE_MODE;
+                }
             }
         }
 
@@ -425,13 +428,14 @@ namespace BoAddonBiz_FreightForwarder.Cost.OpenInvoice
                 {
                     return;
                 }
-                // Adds this invoice's header U_Amount to each linked statement draft: INV2
+                // Adds this invoice's header U_Amount to the linked statement drafts, each its
+                // share by DocTotal (330 over drafts of 230 and 100 adds 230 and 100): INV2
                 // direction 'I' matches receivable drafts (ObjType 13), 'O' matches payable drafts
                 // (ObjType 18). A draft is flagged U_IsInvoice = 'Y' once its running invoiced
                 // total reaches DocTotal, e.g. 600 already invoiced + 400 now against a DocTotal
                 // of 1000 gives 'Y'. Each call adds the amount again, so running it twice for one
                 // invoice counts it twice.
-                strSql = @"UPDATE T2 SET T2.U_InvoiceAmount = ISNULL(T2.U_InvoiceAmount,0) + ISNULL(T0.U_Amount,0),T2.U_IsInvoice = (Case When ISNULL(T2.U_InvoiceAmount,0) + ISNULL(T0.U_Amount,0) >= T2.DocTotal Then 'Y' Else 'N' End )
+                strSql = @"UPDATE T2 SET T2.U_InvoiceAmount = ISNULL(T2.U_InvoiceAmount,0) + ISNULL(T0.U_Amount,0) * T2.DocTotal / " + DraftsTotal + @",T2.U_IsInvoice = (Case When ISNULL(T2.U_InvoiceAmount,0) + ISNULL(T0.U_Amount,0) * T2.DocTotal / " + DraftsTotal + @" >= T2.DocTotal Then 'Y' Else 'N' End )
                         FROM [@PELVIVIO_OINV] T0
 	                        INNER JOIN [@PELVIVIO_INV2] T1 ON T0.DocEntry = T1.DocEntry
 	                        INNER JOIN ODRF T2 ON ((T1.U_Direction = 'I' And T2.ObjType = '13') Or (T1.U_Direction = 'O' And T2.ObjType = '18')) And T2.DocEntry = T1.U_BaseEntry
@@ -439,6 +443,13 @@ namespace BoAddonBiz_FreightForwarder.Cost.OpenInvoice
                 rsUpd.DoQuery(string.Format(CultureInfo.InvariantCulture, strSql, intBaseEntry));
             }
         }
+
+        /// <summary>
+        /// The DocTotal of all the statement drafts of invoice T0, over which its amount is shared.
+        /// </summary>
+        internal const string DraftsTotal = @"(SELECT SUM(D.DocTotal) FROM [@PELVIVIO_INV2] L
+                INNER JOIN ODRF D ON ((L.U_Direction = 'I' And D.ObjType = '13') Or (L.U_Direction = 'O' And D.ObjType = '18')) And D.DocEntry = L.U_BaseEntry
+            Where L.DocEntry = T0.DocEntry)";
         #endregion
     }
 }

@@ -269,19 +269,16 @@ namespace BoAddonBiz_FreightForwarder.Cost.OpenInvoice
             DBDataSource DSMaster = CurrentForm.DataSources.DBDataSources.Item(MasterTable);
             if (DSMaster.GetValue("Status", DSMaster.Offset).Trim() == "O" && DSMaster.GetValue("Canceled", DSMaster.Offset).Trim() == "N")
             {
-                // Status and form mode change before the confirmation prompt. Answering "否" leaves
-                // the form in update mode with Status already "C" in the data source, unsaved.
+                // MessageBox returns the 1-based index of the button pressed, so 1 means "是".
+                // Answering "否" leaves the status and the form mode as they were.
+                if (SBOApp.MessageBox("是否要关闭此单据？", 2, "是", "否", "") != 1) return;
                 DSMaster.SetValue("Status", DSMaster.Offset, "C");
                 if (CurrentForm.Mode != BoFormMode.fm_UPDATE_MODE)
                 {
                     CurrentForm.Mode = BoFormMode.fm_UPDATE_MODE;
                 }
 
-                // MessageBox returns the 1-based index of the button pressed, so 1 means "是".
-                if (SBOApp.MessageBox("是否要关闭此单据？", 2, "是", "否", "") == 1)
-                {
-                    CurrentForm.Items.Item("1").Click(SAPbouiCOM.BoCellClickType.ct_Regular);
-                }
+                CurrentForm.Items.Item("1").Click(SAPbouiCOM.BoCellClickType.ct_Regular);
             }
             else
             {

@@ -81,14 +81,13 @@ namespace BoAddonBiz_FreightForwarder.Air.AirPortWork.Custom
                 switch (pVal.MenuUID)
                 {
                     // In SAP Business One, menu "1282" is Add (new document). The serial number is
-                    // fetched only after the new empty record exists.
+                    // fetched only after the new empty record exists; the document date is set
+                    // to today in yyyyMMdd format with it.
                     case "1282":
                         GetSerialNumberByProc(CurrentForm);
+                        CurrentForm.DataSources.DBDataSources.Item("@PELVIVIO_FF_OATC").SetValue("U_DocDate", 0, DateTime.Now.ToString("yyyyMMdd"));
                         break;
                 }
-                // This runs after every menu action on this form, not only "1282", so any handled
-                // menu event resets the document date to today in yyyyMMdd format.
-                CurrentForm.DataSources.DBDataSources.Item("@PELVIVIO_FF_OATC").SetValue("U_DocDate", 0, DateTime.Now.ToString("yyyyMMdd"));
 
             }
         }
