@@ -141,7 +141,7 @@ namespace BoAddonBiz_FreightForwarder.Cost.OpenInvoice
             CurrentForm.Items.Item("1").Click(BoCellClickType.ct_Regular);
             if (CurrentForm.Mode != BoFormMode.fm_OK_MODE) return;
             Recordset rs = SBOCompany.GetBusinessObject(BoObjectTypes.BoRecordset);
-            rs.DoQuery(string.Format(CultureInfo.InvariantCulture, @"UPDATE T2 SET T2.U_InvoiceAmount = ISNULL(T2.U_InvoiceAmount,0) - ISNULL(T0.U_Amount,0) * T2.DocTotal / " + DraftsTotal + @",T2.U_IsInvoice = 'N'
+            rs.DoQuery(string.Format(CultureInfo.InvariantCulture, @"UPDATE T2 SET T2.U_InvoiceAmount = ISNULL(T2.U_InvoiceAmount,0) - " + DraftShare + @",T2.U_IsInvoice = 'N'
                         FROM [@PELVIVIO_OINV] T0
                             INNER JOIN [@PELVIVIO_INV2] T1 ON T0.DocEntry = T1.DocEntry
                             INNER JOIN ODRF T2 ON ((T1.U_Direction = 'I' And T2.ObjType = '13') Or (T1.U_Direction = 'O' And T2.ObjType = '18')) And T2.DocEntry = T1.U_BaseEntry

@@ -435,7 +435,7 @@ namespace BoAddonBiz_FreightForwarder.Cost.OpenInvoice
                 // total reaches DocTotal, e.g. 600 already invoiced + 400 now against a DocTotal
                 // of 1000 gives 'Y'. Each call adds the amount again, so running it twice for one
                 // invoice counts it twice.
-                strSql = @"UPDATE T2 SET T2.U_InvoiceAmount = ISNULL(T2.U_InvoiceAmount,0) + ISNULL(T0.U_Amount,0) * T2.DocTotal / " + DraftsTotal + @",T2.U_IsInvoice = (Case When ISNULL(T2.U_InvoiceAmount,0) + ISNULL(T0.U_Amount,0) * T2.DocTotal / " + DraftsTotal + @" >= T2.DocTotal Then 'Y' Else 'N' End )
+                strSql = @"UPDATE T2 SET T2.U_InvoiceAmount = ISNULL(T2.U_InvoiceAmount,0) + " + DraftShare + @",T2.U_IsInvoice = (Case When ISNULL(T2.U_InvoiceAmount,0) + " + DraftShare + @" >= T2.DocTotal Then 'Y' Else 'N' End )
                         FROM [@PELVIVIO_OINV] T0
 	                        INNER JOIN [@PELVIVIO_INV2] T1 ON T0.DocEntry = T1.DocEntry
 	                        INNER JOIN ODRF T2 ON ((T1.U_Direction = 'I' And T2.ObjType = '13') Or (T1.U_Direction = 'O' And T2.ObjType = '18')) And T2.DocEntry = T1.U_BaseEntry
@@ -445,9 +445,10 @@ namespace BoAddonBiz_FreightForwarder.Cost.OpenInvoice
         }
 
         /// <summary>
-        /// The DocTotal of all the statement drafts of invoice T0, over which its amount is shared.
+        /// Statement draft T2's share of invoice T0's amount: by its DocTotal over that of all the
+        /// invoice's drafts.
         /// </summary>
-        internal const string DraftsTotal = @"(SELECT SUM(D.DocTotal) FROM [@PELVIVIO_INV2] L
+        internal const string DraftShare = @"ISNULL(T0.U_Amount,0) * T2.DocTotal / (SELECT SUM(D.DocTotal) FROM [@PELVIVIO_INV2] L
                 INNER JOIN ODRF D ON ((L.U_Direction = 'I' And D.ObjType = '13') Or (L.U_Direction = 'O' And D.ObjType = '18')) And D.DocEntry = L.U_BaseEntry
             Where L.DocEntry = T0.DocEntry)";
         #endregion
